@@ -1,0 +1,13 @@
+namespace IXRARIX.ConcreteSection.Data
+{
+    // enumeration types for ConcreteData
+    public enum StrengthReduction
+    {
+        /// <summary>
+        /// Numeric values are fixed explicitly, so reordering keeps stored numbers.
+        /// </summary>
+        None = 0,
+        ACI = 1,
+        CSA = 2
+    }
+}

@@ -1,0 +1,45 @@
+using IXRARIX.ConcreteSection.Data.Structure;
+using IXRARIX.UI.Graphics;
+using IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Model;
+using System.ComponentModel;
+using System.Windows.Media.Media3D;
+using IXRARIX.ConcreteSection.Graphics.UserInteraction;
+
+namespace IXRARIX.ConcreteSection.Graphics.Layers.Model
+{
+	/// <summary>
+	/// Keeps vertex and area visuals in separate child groups under one layer.
+	/// </summary>
+	public class AreaLayer : GraphicObjectLayer
+	{
+		public readonly GraphicObjectLayer VertexGroup;
+		public readonly GraphicObjectLayer AreasGroup;
+		#region Controller Notifications - Hear about the things that happens.
+		private void Filter_PropertyChanged(object sender, PropertyChangedEventArgs e)
+		{
+			if (e.PropertyName == "AreaSnapPoints")
+			{
+				// Only AreaVisual children are updated; other children in the group are skipped.
+				foreach (Visual3D areaVis in AreasGroup.Children)
+				{
+					if (areaVis is AreaVisual)
+					{
+						((AreaVisual)areaVis).UpdateSnapPoints();
+					}
+				}
+			}
+		}
+		#endregion
+		/// <summary>
+		/// The new visual is placed in VertexGroup and attached to the vertex.
+		/// </summary>
+		private void MakeVertexVisual(Vertex v)
+		{
+			v.SetVisual(new VertexVisual(v, VertexGroup));
+		}
+		private void MakeAreaVisual(Area a)
+		{
+			a.SetVisual(new AreaVisual(a, AreasGroup));
+		}
+	}
+}

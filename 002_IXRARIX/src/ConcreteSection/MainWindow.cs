@@ -1,0 +1,7 @@
+namespace IXRARIX.ConcreteSection
+{
+    public partial class MainWindow
+    {
+
+    }
+}

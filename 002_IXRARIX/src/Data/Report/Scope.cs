@@ -1,0 +1,11 @@
+namespace IXRARIX.Data.Report
+{
+    /// <summary>
+    /// Extremes are found across the whole table or per object.
+    /// </summary>
+    public enum Scope
+    {
+        TableWide,
+        ByObject,
+    }
+}
