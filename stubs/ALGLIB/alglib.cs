@@ -72,12 +72,6 @@ public class alglib
 		state.Scale = s.Take(state.N).Select(v => v == 0 ? 1.0 : Math.Abs(v)).ToArray();
 	}
 
-	/// <summary>Scales given as whole numbers (the caller's `new[] { 10, 1000 }`).</summary>
-	public static void minlmsetscale(minlmstate state, int[] s)
-	{
-		minlmsetscale(state, s.Select(v => (double)v).ToArray());
-	}
-
 	public static void minlmoptimize(minlmstate state, ndimensional_fvec fvec, ndimensional_rep rep, object obj)
 	{
 		int n = state.N;

@@ -9,6 +9,7 @@ using System.Windows.Controls.Primitives;
 using System.Windows.Media;
 using System.Windows.Media.Media3D;
 using System.Windows.Input;
+using Ab3d.Controls;
 using IXRARIX.Core.Geometry;
 using IXRARIX.Data;
 using IXRARIX.Data.UI;

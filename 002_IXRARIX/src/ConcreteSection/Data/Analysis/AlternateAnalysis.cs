@@ -1234,7 +1234,7 @@ namespace IXRARIX.ConcreteSection.Data.Analysis
 				new[] { surface.Alpha.Min(), surface.Delta.Min() },
 				new[] { surface.Alpha.Max(), surface.Delta.Max() });
 			alglib.minlmsetcond(state, 0.000000000001, 0);
-			alglib.minlmsetscale(state, new[] { 10, 1000 });
+			alglib.minlmsetscale(state, new[] { 10.0, 1000.0 });
 			alglib.minlmoptimize(state, Residual, null, this);
 			alglib.minlmresults(state, out double[] x, out alglib.minlmreport report);
 			if (report.terminationtype > 0 && Math.Abs(AxialError(x)) < 0.01)
