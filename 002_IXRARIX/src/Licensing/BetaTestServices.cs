@@ -21,7 +21,7 @@ namespace IXRARIX.Licensing
         static DateTime betaExpires;
         static Core.Licensing.IXRARIXProduct product;
         static bool useBetaWebPortal;
-        static string baseURL = @"https://beta.vendor.example";
+        static string baseURL = Environment.GetEnvironmentVariable ("IXRARIX_BETA_PORTAL") ?? @"http://127.0.0.1";
         static Func<string> getProjectFilePath;
 
         [MethodImpl(MethodImplOptions.NoInlining)]

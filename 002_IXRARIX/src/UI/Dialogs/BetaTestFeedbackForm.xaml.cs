@@ -11,6 +11,12 @@ namespace IXRARIX.UI.Dialogs
 	/// </summary>
 	public partial class BetaTestFeedbackForm : Window
 	{
+		public BetaTestFeedbackForm(bool canSaveProject)
+		{
+			this.InitializeComponent();
+			this.mSendProjectFile.IsEnabled = canSaveProject;
+		}
+
 		public string Message
 		{ get; private set; }
 

@@ -14,6 +14,12 @@ namespace IXRARIX.UI.Dialogs
             InitializeComponent();
         }
 
+        public BetaTestUserDialog(IXRARIX.Core.Licensing.IXRARIXProduct product, string engineer, string email) : this()
+        {
+            mName.Text = engineer ?? "";
+            mEmail.Text = email ?? "";
+        }
+
         private void OnSubmitClicked(object sender, RoutedEventArgs e)
         {
             if (string.IsNullOrEmpty(mName.Text))

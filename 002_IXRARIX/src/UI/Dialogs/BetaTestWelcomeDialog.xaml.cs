@@ -9,6 +9,14 @@ namespace IXRARIX.UI.Dialogs
 	/// </summary>
 	public partial class BetaTestWelcomeDialog : Window
 	{
+		public BetaTestWelcomeDialog(string pageUrl, System.DateTime expires)
+		{
+			this.InitializeComponent();
+			this.mPageUrl = pageUrl;
+			this.mExpires.Content = "This beta version expires on " + expires.ToLongDateString() + ".";
+			this.mBrowserHolder.Navigate(new System.Uri(pageUrl));
+		}
+
 		private void Run_Click(object sender, RoutedEventArgs e)
 		{
 			this.DialogResult = true;
