@@ -11,7 +11,7 @@ using IXRARIX.Data.Management;
 using IXRARIX.Licensing;
 using IXRARIX.UI.Controls;
 using IXRARIX.UI.Utilities;
-using IXRARIX.UI.Validation.Validator;
+using IXRARIX.UI.Validation;
 using IXRARIX.ConcreteSection.Validation;
 
 namespace IXRARIX.ConcreteSection
