@@ -6,7 +6,7 @@ using System.Linq;
 using System.Runtime.CompilerServices;
 
 namespace IXRARIX.Core.Engineering.Integration {
-	public class TriangleIntegration {
+	public partial class TriangleIntegration {
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public static double Integrate_Phi(TriangleResult result, IReadOnlyList<IPoint3D> element) {
 			// Integrates the interpolated value alone, giving the element's zeroth moment.
@@ -89,6 +89,11 @@ namespace IXRARIX.Core.Engineering.Integration {
 		public readonly double A;
 		public readonly double B;
 		public readonly double C;
+		public TriangleResult(double a, double b, double c) {
+			A = a;
+			B = b;
+			C = c;
+		}
 		public TriangleResult With(int index, double value) {
 			// An equal value within 1e-10 returns this instance unchanged. Otherwise a new
 			// instance is returned, and an index outside 0 to 2 throws.

@@ -1,0 +1,9 @@
+namespace IXRARIX.Core.Interfaces
+{
+    /// <summary>
+    /// A model vertex that area boundaries are built from.
+    /// </summary>
+    public interface IVertex : IPoint3D
+    {
+    }
+}
