@@ -61,5 +61,19 @@ namespace IXRARIX.ConcreteSection.Tests.Core
             var shortSegment = new Line2D(new Point2D(0, 0), new Point2D(1, 1));
             Assert.False(shortSegment.intersection(other, ref pt));
         }
+
+        [Fact]
+        public void LongRayMeetsOnlyTheSegmentAhead()
+        {
+            // As the unity check does: a ray from the origin through the demand, 1e11 times as long.
+            var ray = new Line3D(Point3D.Origin, new Point3D(3e11, 4e11));
+            var ahead = new Line3D(new Point3D(6, -10), new Point3D(6, 20));
+            var behind = new Line3D(new Point3D(-6, -10), new Point3D(-6, 20));
+
+            Point3D crossing = ahead.SegmentIntersection(ray);
+            Assert.Equal(6.0, crossing.X, 6);
+            Assert.Equal(8.0, crossing.Y, 6);
+            Assert.Null(behind.SegmentIntersection(ray));
+        }
     }
 }

@@ -96,17 +96,22 @@ namespace IXRARIX.Core.Geometry
             {
                 return null;
             }
-            double tol = DoubleUtility.Tolerance;
-            if (s < -tol || s > 1.0 + tol || t < -tol || t > 1.0 + tol)
+            Point3D p = PointAtRatio(s);
+            Point3D q = other.PointAtRatio(t);
+            // Rounding grows with the size of the coordinates, so the tolerance is scaled by them.
+            // It is a distance: a ratio tolerance would let a very long segment (a ray) reach far
+            // past its ends.
+            double tol = DoubleUtility.Tolerance * Math.Max(1.0, Math.Max(Math.Abs(p.X), Math.Max(Math.Abs(p.Y), Math.Abs(p.Z))));
+            if (!WithinEnds(s, Length, tol) || !WithinEnds(t, other.Length, tol))
             {
                 return null;
             }
-            Point3D p = PointAtRatio(s);
-            Point3D q = other.PointAtRatio(t);
-            // Rounding grows with the size of the coordinates, so the gap is judged relative to
-            // them.
-            double scale = Math.Max(1.0, Math.Max(Math.Abs(p.X), Math.Max(Math.Abs(p.Y), Math.Abs(p.Z))));
-            return p.DistanceTo(q) <= tol * scale ? p : null;
+            return p.DistanceTo(q) <= tol ? p : null;
+        }
+
+        private static bool WithinEnds(double ratio, double length, double tol)
+        {
+            return Math.Max(-ratio, ratio - 1.0) * length <= tol;
         }
 
         /// <summary>
