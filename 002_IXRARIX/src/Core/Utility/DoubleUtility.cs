@@ -24,11 +24,11 @@ namespace IXRARIX.Core.Utility
 
         public static bool EqualsWithTolerance(double a, double b, double tolerance) => Math.Abs(a - b) <= tolerance;
 
-        public static bool IsZero(double value) => IsZeroWithTolerance(value, Tolerance);
+        public static bool IsZero(this double value) => IsZeroWithTolerance(value, Tolerance);
 
         public static bool IsZeroWithTolerance(double value, double tolerance) => Math.Abs(value) <= tolerance;
 
-        public static bool NotZero(double value) => !IsZero(value);
+        public static bool NotZero(this double value) => !IsZero(value);
 
         public static bool NotZeroWithTolerance(double value, double tolerance) => !IsZeroWithTolerance(value, tolerance);
 

@@ -116,7 +116,7 @@ namespace IXRARIX.Core.Utility
             if (fileNameAndPath == null)
             {
                 if (asExample)
-                    directoryPath = Path.Combine(DataFolders.ExecutingDirectory().FullName, Strings.RestartApplication);
+                    directoryPath = Path.Combine(DataFolders.ExecutingDirectory().FullName, Strings.ExamplesFolder);
 
                 // A null result means the user cancelled; nothing changes and false is returned.
                 fileNameAndPath = ShowOpenFileDialog(this, directoryPath);

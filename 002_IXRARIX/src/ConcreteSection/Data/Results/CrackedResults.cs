@@ -1,9 +1,8 @@
 using IXRARIX.Core;
+using Units = IXRARIX.Core.Units;
 using IXRARIX.Core.Utility;
 using IXRARIX.Core.Utility.Reflection;
-using IXRARIX.ConcreteSection.Data.Collections;
 using IXRARIX.Core.Utility.Reporting;
-using IXRARIX.ConcreteSection.Utility.Reporting;
 using System.ComponentModel;
 using System.Reflection;
 using System.Linq;

@@ -1,0 +1,10 @@
+namespace IXRARIX.Core.Units.Support
+{
+    /// <summary>
+    /// Shared text for the commands that change how many decimals are shown.
+    /// </summary>
+    public static class DisplayPrecision
+    {
+        public const string PrecisionTooltip = "Show one more decimal place for the displayed values of physical quantities.";
+    }
+}

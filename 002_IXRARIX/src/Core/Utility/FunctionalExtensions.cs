@@ -1,0 +1,17 @@
+using System;
+
+namespace IXRARIX.Core.Utility
+{
+    /// <summary>
+    /// Applying a function to a value inside an expression.
+    /// </summary>
+    public static class FunctionalExtensions
+    {
+        public static TResult Map<T, TResult>(this T value, Func<T, TResult> function) => function(value);
+
+        /// <summary>
+        /// The function's result when the condition holds, the value unchanged otherwise.
+        /// </summary>
+        public static T MapIf<T>(this T value, bool condition, Func<T, T> function) => condition ? function(value) : value;
+    }
+}
