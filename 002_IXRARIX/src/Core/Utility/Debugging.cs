@@ -1,3 +1,5 @@
+using System;
+using System.Collections.Generic;
 using System.Diagnostics;
 
 namespace IXRARIX.Core.Utility
@@ -43,6 +45,15 @@ namespace IXRARIX.Core.Utility
         {
             AssertObject(value, message);
             return value;
+        }
+
+        /// <summary>
+        /// The message of the exception and of each inner exception, outermost first.
+        /// </summary>
+        public static IEnumerable<string> GetExceptionMessages(this Exception exception)
+        {
+            for (var e = exception; e != null; e = e.InnerException)
+                yield return e.Message;
         }
 
         private static void Fail(string message)

@@ -13,5 +13,14 @@ namespace IXRARIX.Core.Utility
         /// The function's result when the condition holds, the value unchanged otherwise.
         /// </summary>
         public static T MapIf<T>(this T value, bool condition, Func<T, T> function) => condition ? function(value) : value;
+
+        /// <summary>
+        /// Runs the action on the value and passes the value on.
+        /// </summary>
+        public static T Tee<T>(this T value, Action<T> action)
+        {
+            action(value);
+            return value;
+        }
     }
 }

@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Security.Cryptography;
 using System.Text;
 using System.Text.RegularExpressions;
@@ -37,5 +38,35 @@ namespace IXRARIX.Core.Utility
         public static string NullIfWhiteSpace(this string text) => string.IsNullOrWhiteSpace(text) ? null : text;
 
         public static string YesNoText(this bool value) => value ? "Yes" : "No";
+
+        /// <summary>
+        /// The lines joined by line breaks, each broken between words so no line is longer than
+        /// width (a longer word keeps a line of its own).
+        /// </summary>
+        public static string WordWrap(this IEnumerable<string> lines, int width)
+        {
+            var builder = new StringBuilder();
+            foreach (var line in lines)
+            {
+                int length = 0;
+                foreach (var word in line.Split(' ', StringSplitOptions.RemoveEmptyEntries))
+                {
+                    if (length > 0 && length + 1 + word.Length > width)
+                    {
+                        builder.AppendLine();
+                        length = 0;
+                    }
+                    else if (length > 0)
+                    {
+                        builder.Append(' ');
+                        length++;
+                    }
+                    builder.Append(word);
+                    length += word.Length;
+                }
+                builder.AppendLine();
+            }
+            return builder.ToString().TrimEnd();
+        }
     }
 }
