@@ -54,7 +54,7 @@ namespace IXRARIX.Core.Utility
         /// <summary>
         /// Parses an invariant-culture number; null when the text is not one.
         /// </summary>
-        public static double? TryParse(string text)
+        public static double? TryParse(this string text)
         {
             return double.TryParse(text, NumberStyles.Float, CultureInfo.InvariantCulture, out double value) ? value : (double?)null;
         }

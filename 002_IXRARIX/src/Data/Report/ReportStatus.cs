@@ -1,4 +1,3 @@
-using IXRARIX.Core.Utility.Serialization;
 
 
 namespace IXRARIX.Data.Report {

@@ -1,5 +1,5 @@
 using IXRARIX.ConcreteSection.Data.Loads;
-using IXRARIX.Core.Solution;
+using Reflection = IXRARIX.Core.Utility.Reflection;
 using IXRARIX.Core.Units;
 using IXRARIX.Core.Utility;
 using IXRARIX.Data;

@@ -1,6 +1,6 @@
 using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.Core.Geometry;
-using IXRARIX.Core.Solution;
+using Reflection = IXRARIX.Core.Utility.Reflection;
 using IXRARIX.Core.Units;
 using IXRARIX.Core.Utility;
 using IXRARIX.Data;

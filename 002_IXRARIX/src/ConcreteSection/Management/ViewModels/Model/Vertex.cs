@@ -9,7 +9,7 @@ using IXRARIX.Core.Interfaces;
 using IXRARIX.Core.Utility;
 using IXRARIX.Core.Units;
 using IXRARIX.Core.Geometry;
-using IXRARIX.Core.Solution;
+using Reflection = IXRARIX.Core.Utility.Reflection;
 
 using IXRARIX.Data;
 
