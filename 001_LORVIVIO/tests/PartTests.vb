@@ -72,6 +72,25 @@ Public Class PartTests
     End Sub
 
     <Fact>
+    Public Sub CylinderHasNoFlats()
+        ' CreateSection's round tube, D = 6, t = 0.06: four quarter corners of inside radius
+        ' D/2 - t on 6.0 outside sides; A = 2 pi r t with r = 2.97.
+        Dim Sct As New Section(), Flag As Boolean, Msg As String = String.Empty
+        With Sct.Part(1)
+            For i As Integer = 1 To 4
+                .Element(i).Len = 6 : .Element(i).Ang = CSng((i - 1) * Math.PI / 2) : .Element(i).Rad = 2.94F
+            Next
+            .nElem = 4 : .Closed = True : .Thickness = 0.06
+            .Geometry(Flag, Msg)
+        End With
+        Sct.nPart = 1
+        Sct.CalcProperties(Msg, False)
+        Assert.True(Sct.SctProp, Msg)
+        Assert.True(Sct.IsCylinder())
+        Near(2 * Math.PI * 2.97 * 0.06, Sct.Prop.A, 0.00001)
+    End Sub
+
+    <Fact>
     Public Sub GeometryRejectsAnOpenLoop()
         Dim P As New Part(), Flag As Boolean = True, Msg As String = String.Empty
         Dim L() As Single = {0, 4, 8, 4, 7}

@@ -85,7 +85,9 @@ Friend Class Part
                 c = Math.Cos(.Ang) : s = Math.Sin(.Ang)
                 Lc = .Len
                 If Not Centerline Then Lc -= Ot(i) + Ot(i + 1)
-                .Wid = CSng(Lc - Tn(i) - Tn(i + 1))
+                ' A flat that vanishes (a round tube) may come out a rounding error below zero.
+                r = Lc - Tn(i) - Tn(i + 1)
+                .Wid = CSng(If(r < 0 And r > -0.00001 * Math.Abs(.Len), 0, r))
                 .X0 = CSng(X + Tn(i) * c) : .Y0 = CSng(Y + Tn(i) * s)
                 .X1 = CSng(X + (Lc - Tn(i + 1)) * c) : .Y1 = CSng(Y + (Lc - Tn(i + 1)) * s)
                 ' The corner centre lies on the side the part turns to, a centerline radius away.
