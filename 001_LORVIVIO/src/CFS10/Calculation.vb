@@ -1070,7 +1070,7 @@ Namespace CFS10
                         SctData.fWebAngle = Math.PI / 2
                         ' Width is the part's x extent, not an element length. Depth comes from
                         ' Ytop + Ybottom above.
-                        SctData.fFlange = Part.Xright - Part.Xleft
+                        SctData.fFlange = Part.Xright + Part.Xleft
                     End If
                 End If
 
