@@ -15,6 +15,9 @@ Public Class SectionFileTests
         Assert.Equal(3, sct.Part(1).nElem)
         ' Geometry ran: the web's flat width is its length less the two corners.
         Assert.Equal(8 - 2 * (0.1 + 0.06), sct.Part(1).Element(2).Wid, 3)
+        ' What LoadSection does next works on it.
+        sct.CalcProperties(msg, False)
+        Assert.True(sct.SctProp, msg)
         File.Delete(path)
     End Sub
 
