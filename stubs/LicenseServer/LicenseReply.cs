@@ -19,5 +19,7 @@ namespace LicenseServer
         public int LicenseType { get; }
         /// <summary>The product level (the program's ProductLevel) as a number.</summary>
         public int ProductLevel { get; }
+        /// <summary>When a granted licence ends.</summary>
+        public System.DateTime Expires { get; }
     }
 }

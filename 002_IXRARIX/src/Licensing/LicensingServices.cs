@@ -2,6 +2,7 @@ using System;
 using System.Runtime.CompilerServices;
 using System.Windows;
 using IXRARIX.Core.Licensing;
+using IXRARIX.Core.Utility;
 using LicenseServer;
 
 namespace IXRARIX.Licensing
@@ -18,16 +19,27 @@ namespace IXRARIX.Licensing
         internal const int RefusedExitCode = 0;
 
         /// <summary>
+        /// When the granted licence ends; a beta-test licence shows it in its welcome dialog.
+        /// </summary>
+        static DateTime sExpires;
+
+        /// <summary>
         /// Asks for a licence for Product.Information. App.OnStartup does not check the result, so a refusal
         /// shows why and ends the process here, before the validation or normal start. A granted beta-test
-        /// licence starts BetaTestServices with useBetaWebPortal once that class is in the build.
+        /// licence starts BetaTestServices with the build number (the last part of ProductBuild) and useBetaWebPortal;
+        /// the framework has no project path to hand it, so feedback offers no project upload.
         /// </summary>
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static bool CommercialStartup (bool useBetaWebPortal)
         {
             string refusal = RequestLicense ();
-            if (refusal == null)
+            if (refusal == null) {
+                if (LicenseeInformation.License == LicenseType.BetaTest) {
+                    string build = Product.Information.ProductBuild;
+                    BetaTestServices.Startup (StringHelpers.atoi (build.Substring (build.LastIndexOf ('.') + 1)), sExpires, useBetaWebPortal, null);
+                }
                 return true;
+            }
 
             ShowRefusal (refusal);
             Environment.Exit (RefusedExitCode);
@@ -50,6 +62,7 @@ namespace IXRARIX.Licensing
             LicenseeInformation.LicenseID = reply.Granted ? reply.LicenseId : 0;
             LicenseeInformation.License = reply.Granted ? (LicenseType)reply.LicenseType : LicenseType.None;
             LicenseeInformation.Level = reply.Granted ? (ProductLevel)reply.ProductLevel : ProductLevel.None;
+            sExpires = reply.Granted ? reply.Expires : DateTime.MinValue;
 
             if (reply.Granted)
                 return null;
@@ -58,11 +71,13 @@ namespace IXRARIX.Licensing
 
         /// <summary>
         /// Runs once the main window is shown. Only a beta-test licence has a start-up UI,
-        /// BetaTestServices.ShowBetaTestUI, called from here once that class is in the build.
+        /// BetaTestServices.ShowBetaTestUI.
         /// </summary>
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static void ShowStartupUI (Window owner)
         {
+            if (LicenseeInformation.License == LicenseType.BetaTest)
+                BetaTestServices.ShowBetaTestUI (owner);
         }
 
         /// <summary>

@@ -2,7 +2,6 @@ using System;
 using IXRARIX.Core.Utility;
 using IXRARIX.Core.Units;
 using IXRARIX.Data;
-using IXRARIX.Data.Annotations;
 using IXRARIX.Data.Report;
 using IXRARIX.Data.Preferences;
 
