@@ -3,7 +3,7 @@ using System;
 namespace IXRARIX.Core.Utility
 {
     /// <summary>
-    /// Bold and italic, alone or together.
+    /// Bold and italic, alone or together; the values are those of the drawing libraries.
     /// </summary>
     [Flags]
     public enum IXRARIXFontStyle
