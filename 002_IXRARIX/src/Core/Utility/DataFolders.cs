@@ -10,7 +10,7 @@ namespace IXRARIX.Core.Utility
     public static class DataFolders
     {
         private static string CustomerFolder =>
-            Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "IXRARIX", "ConcreteSection");
+            Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData, Environment.SpecialFolderOption.Create), "IXRARIX", "ConcreteSection");
 
         /// <summary>
         /// The path of a file in the user's data folder; the folder is created when missing.
