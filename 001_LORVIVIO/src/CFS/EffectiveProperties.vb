@@ -184,11 +184,12 @@ Module EffectiveProperties
                 ' Simple lip: ka = 5.25 - 5D/w <= 4; out of range the other-shapes ka = 4 is taken.
                 Dim ka As Single = IIf(blnRange, Min(5.25 - 5 * D0 / w, 4), 4)
                 k = (ka - 0.43) * RI ^ nExp + 0.43
-            End If
-            If Not blnRange Then
-                Eff.RationalAnalysis = True
-                If Theta < 0.6981 Or Theta > 2.4435 Then AddMsg(Eff, Prt.Name & " element " & CStr(L) & " lip angle is not between 40° and 140°.")
-                If D0 / w > 0.8 Then AddMsg(Eff, Prt.Name & " element " & CStr(L) & " D/w exceeds 0.8.")
+                ' A flange that needs its stiffener has no rule for a lip out of range.
+                If Not blnRange Then
+                    Eff.RationalAnalysis = True
+                    If Theta < 0.6981 Or Theta > 2.4435 Then AddMsg(Eff, Prt.Name & " element " & CStr(L) & " lip angle is not between 40° and 140°.")
+                    If D0 / w > 0.8 Then AddMsg(Eff, Prt.Name & " element " & CStr(L) & " D/w exceeds 0.8.")
+                End If
             End If
             Rh = Rho(k, w, t, f, E, Lam)
             Dim b As Single = Rh * w
