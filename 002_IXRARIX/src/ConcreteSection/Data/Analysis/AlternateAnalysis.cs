@@ -335,7 +335,7 @@ namespace IXRARIX.ConcreteSection.Data.Analysis
 		{
 			// figure out strain to give for current point                
 			double strain = me0;
-			if (mFailureStrain == IXRARIX.ConcreteSection.Data.FailureStrain.Eps0)
+			if (mFailureStrain == IXRARIX.ConcreteSection.Data.FailureStrain.Epso)
 			{
 				return strain;
 			}

@@ -779,7 +779,7 @@ namespace IXRARIX.ConcreteSection.Management.ViewModels
       {
         // Transverse reinforcement is only used to determine Phi, so it is hidden when no strength
         // reduction applies.
-        return StrengthReduction != StrengthReduction.NONE;
+        return StrengthReduction != StrengthReduction.None;
       }
       else if (propertyName == nameof(Epsu))
       {

@@ -1,4 +1,4 @@
-namespace IXRARIX.ConcreteSection.Data
+namespace IXRARIX.ConcreteSection.Data.Analysis
 {
     // enumeration types for ConcreteData
     public enum StrengthReduction
@@ -8,6 +8,7 @@ namespace IXRARIX.ConcreteSection.Data
         /// </summary>
         None = 0,
         ACI = 1,
-        CSA = 2
+        CSA = 2,
+        Euro = 3
     }
 }
