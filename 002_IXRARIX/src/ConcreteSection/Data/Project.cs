@@ -4,6 +4,7 @@ using System.IO;
 using System.Linq;
 using IXRARIX.ConcreteSection.Data.Analysis;
 using IXRARIX.ConcreteSection.Data.Loads;
+using IXRARIX.Data.Load;
 using IXRARIX.ConcreteSection.Data.Loads.Manager;
 using IXRARIX.ConcreteSection.Data.Meshing;
 using IXRARIX.ConcreteSection.Data.Pipeline;

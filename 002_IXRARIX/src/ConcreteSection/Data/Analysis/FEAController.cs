@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 
 using IXRARIX.ConcreteSection.Data.Loads;
+using IXRARIX.Data.Load;
 using IXRARIX.ConcreteSection.Data.Results;
 using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.ConcreteSection.Data.Structure.Model;

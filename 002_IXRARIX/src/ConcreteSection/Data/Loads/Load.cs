@@ -7,10 +7,7 @@ using System;
 using System.IO;
 using System.Runtime.CompilerServices;
 using System.Windows.Media.Media3D;
-using ConcreteSection.Model.Methods;
-using IXRARIX.IXRARIXStudio.Viewport.Viewer.Methods;
 using System.Windows;
-using IXRARIX.IXRARIXStudio.Viewport.Viewer;
 
 namespace IXRARIX.ConcreteSection.Data.Loads
 {

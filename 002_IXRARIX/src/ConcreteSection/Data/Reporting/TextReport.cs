@@ -5,6 +5,7 @@ using System.Linq;
 using IXRARIX.Core.Utility;
 using IXRARIX.Data.Report;
 using IXRARIX.ConcreteSection.Data.Loads;
+using IXRARIX.Data.Load;
 using IXRARIX.ConcreteSection.Data.Results;
 using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.Data.Materials;

@@ -4,6 +4,7 @@ using System.Collections.Immutable;
 using System.Linq;
 using IXRARIX.ConcreteSection.Data.Analysis;
 using IXRARIX.ConcreteSection.Data.Loads;
+using IXRARIX.Data.Load;
 using IXRARIX.Core.Interfaces;
 using IXRARIX.Core.Utility;
 

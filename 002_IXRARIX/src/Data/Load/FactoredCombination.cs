@@ -1,10 +1,10 @@
 using IXRARIX.Core;
-using IXRARIX.Data.Load;
+using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.Core.Interfaces;
 using IXRARIX.Core.Utility;
 using IXRARIX.Core.Units;
 using System.Runtime.CompilerServices;
-namespace IXRARIX.ConcreteSection.Data.Loads
+namespace IXRARIX.Data.Load
 {
     /// <summary>
     /// A specific implementation for factored combination.
