@@ -1,5 +1,4 @@
 using System.IO;
-using IXRARIX.Core.Data.Color;
 using IXRARIX.Core.Interfaces;
 using IXRARIX.Core.Utility;
 using IXRARIX.Data.Materials;
@@ -19,7 +18,7 @@ namespace IXRARIX.ConcreteSection.Data.Structure
         private Steel mSteel;
         public static ReinforcementSection CreateDefault(ShapeSource source)
         {
-            return new ReinforcementSection(source == ShapeSource.Parametric ? DefaultParametric() : GetEight());
+            return new ReinforcementSection(source == ShapeSource.StandardParametric ? DefaultParametric() : GetEight());
         }
         private static ISection DefaultParametric()
         {

@@ -1,0 +1,24 @@
+using System.Linq;
+using IXRARIX.Core.Geometry;
+using IXRARIX.Core.Interfaces;
+
+namespace IXRARIX.Data.Shapes
+{
+    /// <summary>
+    /// Bounding box of a shape's outlines.
+    /// </summary>
+    public static class ShapeGeometryExtensions
+    {
+        public static Point3D MaxBoundary(this IShapeGeometry shape)
+        {
+            var corners = Enumerable.Range(0, shape.Outlines).SelectMany(i => shape.OutlinePolygon(i).CornerPoints).ToList();
+            return new Point3D(corners.Max(p => p.X), corners.Max(p => p.Y));
+        }
+
+        public static Point3D MinBoundary(this IShapeGeometry shape)
+        {
+            var corners = Enumerable.Range(0, shape.Outlines).SelectMany(i => shape.OutlinePolygon(i).CornerPoints).ToList();
+            return new Point3D(corners.Min(p => p.X), corners.Min(p => p.Y));
+        }
+    }
+}
