@@ -33,6 +33,12 @@ namespace IXRARIX.Core.Utility
         private readonly Action<BinaryWriter, int> saveToStream;
         private readonly Func<BinaryReader, string> loadFromStream;
 
+        public ProjectFile(string fileExtension, string fileDescription, string isChangedWarning, Action<BinaryWriter, int> saveToStream, Func<BinaryReader, string> loadFromStream)
+        {
+            FileExtension = fileExtension; FileDescription = fileDescription; IsChangedWarning = isChangedWarning;
+            this.saveToStream = saveToStream; this.loadFromStream = loadFromStream;
+        }
+
         public string FileExtension { [MethodImpl(MethodImplOptions.NoInlining)] get; }
         public string FileDescription { [MethodImpl(MethodImplOptions.NoInlining)] get; }
 
