@@ -98,9 +98,7 @@ namespace IXRARIX.Data
             mID = -1;
             mIsSelected = false;
             mVisual = null;
-            foreach (var subject in mSubjects)
-                subject.mObservers.Remove(this);
-            mSubjects.Clear();
+            StopObservingAll();
         }
 
         /// <summary>
@@ -109,7 +107,18 @@ namespace IXRARIX.Data
         public void PrivateProjectSetCollection(System.Action leave)
         {
             mLeaveCollection = leave;
+            foreach (var subject in mSubjects)
+            {
+                if (!subject.mObservers.Contains(this))
+                    subject.mObservers.Add(this);
+            }
         }
+
+        /// <summary>
+        /// Only objects held by a collection of the project take part; a template depends on no
+        /// object.
+        /// </summary>
+        private bool IsInProject => mLeaveCollection != null;
 
         #endregion
 
@@ -183,14 +192,15 @@ namespace IXRARIX.Data
 
         /// <summary>
         /// Makes this object depend on subject: deleting subject deletes this object, and changing
-        /// subject changes it.
+        /// subject changes it. The link holds while this object is in a collection of the project.
         /// </summary>
         protected void Observe(BaseData subject)
         {
             if (subject == null || mSubjects.Contains(subject))
                 return;
             mSubjects.Add(subject);
-            subject.mObservers.Add(this);
+            if (IsInProject)
+                subject.mObservers.Add(this);
         }
 
         protected void StopObservingAll()

@@ -3,29 +3,31 @@ using System;
 namespace IXRARIX.Core.Utility
 {
     /// <summary>
-    /// The message boxes that code without a user interface of its own shows. The user interface
-    /// assigns the hooks at start; until it does, nothing is shown: a question is answered with
-    /// Cancel (null) or No, and a warning is only logged.
+    /// How WPF-free code asks the user a question or warns them. The UI assigns its message boxes
+    /// at start (UIAssignment.SetUI); until then, as in a run without a UI, a question is answered
+    /// Cancel or No and a warning goes to the log.
     /// </summary>
     public static class MessageBoxLink
     {
-        public static Func<string, string, bool?> YesNoOrCancel = (message, caption) => NoUI(message);
-        public static Func<string, string, bool> YesOrNo = (message, caption) => NoUI(message) ?? false;
-        public static Action<string, string> Warning = (message, caption) => NoUI(message);
+        /// <summary>
+        /// (message, caption): true for Yes, false for No, null for Cancel.
+        /// </summary>
+        public static Func<string, string, bool?> AskYesNoOrCancel = (message, caption) => Unasked<bool?>(message, null);
 
         /// <summary>
-        /// True for Yes, false for No, null for Cancel.
+        /// (message, caption): true for Yes.
         /// </summary>
-        public static bool? AskYesNoOrCancel(string message, string caption) => YesNoOrCancel(message, caption);
+        public static Func<string, string, bool> AskYesOrNo = (message, caption) => Unasked(message, false);
 
-        public static bool AskYesOrNo(string message, string caption) => YesOrNo(message, caption);
+        /// <summary>
+        /// (message, caption).
+        /// </summary>
+        public static Action<string, string> ShowWarning = (message, caption) => Log.Warning(message);
 
-        public static void ShowWarning(string message, string caption) => Warning(message, caption);
-
-        private static bool? NoUI(string message)
+        private static T Unasked<T>(string question, T answer)
         {
-            Log.Warning("No user interface to show: " + message);
-            return null;
+            Log.Warning("No UI to ask \"" + question + "\"; answered " + (answer?.ToString() ?? "Cancel"));
+            return answer;
         }
     }
 }

@@ -1,0 +1,39 @@
+using System.Collections.Generic;
+using IXRARIX.ConcreteSection.Data.Results;
+using IXRARIX.ConcreteSection.Data.Structure;
+using IXRARIX.Core.Pipeline;
+using IXRARIX.Data;
+using IXRARIX.Data.UI;
+
+namespace IXRARIX.ConcreteSection.Data
+{
+    /// <summary>
+    /// The open project as the user interface and the reports read it; every change goes through
+    /// the controller's commands.
+    /// </summary>
+    public interface IReadOnlyProject
+    {
+        IReadonlyModel Model { get; }
+        IReadonlyLoadManager LoadManager { get; }
+
+        IReadOnlyList<Area> Areas { get; }
+        IEnumerable<Vertex> Vertices { get; }
+        ColumnLines ColumnLines { get; }
+        void UpdateColumnLines();
+        IEnumerable<StickeyNote> Notes { get; }
+        IReadOnlyList<NamedPoint> GetNamedPoints();
+
+        IEnumerable<BaseData> AllSelectableObjects { get; }
+        IEnumerable<StructureObject> AllSelectableModelObjects { get; }
+        IEnumerable<BaseData> SelectedItems { get; }
+        IEnumerable<StructureObject> SelectedModelObjects { get; }
+        bool HaveSelection { get; }
+
+        bool CanAnalyze { get; }
+        IEventTaskProgress Progress { get; }
+        TaskInfo MeshingInfo { get; }
+        TaskInfo AnalysisInfo { get; }
+        UncrackedResults UncrackedResults { get; }
+        CrackedResults CrackedResults { get; }
+    }
+}

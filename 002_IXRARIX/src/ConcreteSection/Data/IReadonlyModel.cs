@@ -1,0 +1,31 @@
+using System.Collections.Generic;
+using IXRARIX.ConcreteSection.Data.Structure;
+using IXRARIX.Core.Geometry;
+
+namespace IXRARIX.ConcreteSection.Data
+{
+    /// <summary>
+    /// The section model as the analysis, the reports and the user interface read it.
+    /// </summary>
+    public interface IReadonlyModel
+    {
+        IReadOnlyList<Area> Areas { get; }
+        IEnumerable<Vertex> Vertices { get; }
+
+        /// <summary>
+        /// The extent of the model in X and Y.
+        /// </summary>
+        Point3D Size { get; }
+
+        Point3D GeometricCentroid { get; }
+
+        Box3D BoundingBox(bool selectedItems);
+
+        /// <summary>
+        /// What keeps the model from being analysed.
+        /// </summary>
+        IEnumerable<string> Problems();
+
+        IEnumerable<string> Warnings();
+    }
+}
