@@ -164,7 +164,7 @@ namespace IXRARIX.Core.Units
 
         /// <summary>
         /// Writes an internal value in the current display unit. digits is the number of decimals
-        /// (the display unit's default when negative); NICE_UNIT drops trailing zeros.
+        /// (the display unit's default, plus DisplayPrecision.ExtraDecimals, when negative); NICE_UNIT drops trailing zeros.
         /// </summary>
         public static string show(ETUnit unit, double value, ETUnitFormat format, int digits, ETShowUnit showUnit)
         {
@@ -178,7 +178,7 @@ namespace IXRARIX.Core.Units
                 text = v.ToString("0." + new string('#', digits < 0 ? 3 : digits) + "E+0", CultureInfo.CurrentCulture);
             else
             {
-                int decimals = digits < 0 ? option.Decimals : digits;
+                int decimals = digits < 0 ? option.Decimals + Support.DisplayPrecision.ExtraDecimals : digits;
                 // A value that rounds to zero is written without a minus sign.
                 if (Math.Round(v, Math.Min(decimals, 15)) == 0.0)
                     v = 0.0;
