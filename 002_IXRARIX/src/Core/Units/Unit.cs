@@ -153,6 +153,32 @@ namespace IXRARIX.Core.Units
         /// </summary>
         public static IEnumerable<string> unitOptionNames(ETUnit unit) => sOptions[unit].Select(o => o.Name);
 
+        /// <summary>
+        /// The quantities that have display units.
+        /// </summary>
+        public static IEnumerable<ETUnit> Quantities => sOptions.Keys;
+
+        /// <summary>
+        /// The display unit the named unit style chooses for the quantity.
+        /// </summary>
+        public static string styleUnitName(ETUnit unit, string style)
+        {
+            var options = sOptions[unit];
+            return options[Math.Min(Math.Max(Array.IndexOf(sStyleNames, style), 0), options.Length - 1)].Name;
+        }
+
+        /// <summary>
+        /// Makes the named unit the quantity's display unit, until the unit style is set again.
+        /// </summary>
+        public static void SetDisplayUnit(ETUnit unit, string unitName)
+        {
+            var option = Find(unit, unitName);
+            if (option == null)
+                throw new ArgumentException("Unknown unit " + unitName + " for " + unit);
+            lock (sCurrent)
+                sCurrent[unit] = option;
+        }
+
         #endregion
 
         #region Formatting
