@@ -1,47 +1,31 @@
-using System.Windows;
-using IXRARIX.Core.Licensing;
+using System;
 
 namespace IXRARIX.Core.Utility
 {
     /// <summary>
-    /// Message boxes tied to the program's main window, so they open over it and block it while
-    /// they are shown. Without a caption the product's name is the title.
+    /// The message boxes that code without a user interface of its own shows. The user interface
+    /// assigns the hooks at start; until it does, nothing is shown: a question is answered with
+    /// Cancel (null) or No, and a warning is only logged.
     /// </summary>
     public static class MessageBoxLink
     {
-        public static void ShowWarning(string message, string caption)
-        {
-            Show(message, caption, MessageBoxButton.OK, MessageBoxImage.Warning);
-        }
-
-        public static bool AskYesOrNo(string question, string caption)
-        {
-            return Show(question, caption, MessageBoxButton.YesNo, MessageBoxImage.Question) == MessageBoxResult.Yes;
-        }
+        public static Func<string, string, bool?> YesNoOrCancel = (message, caption) => NoUI(message);
+        public static Func<string, string, bool> YesOrNo = (message, caption) => NoUI(message) ?? false;
+        public static Action<string, string> Warning = (message, caption) => NoUI(message);
 
         /// <summary>
-        /// True for Yes, false for No, null for Cancel (or the box closed).
+        /// True for Yes, false for No, null for Cancel.
         /// </summary>
-        public static bool? AskYesNoOrCancel(string question, string caption)
-        {
-            switch (Show(question, caption, MessageBoxButton.YesNoCancel, MessageBoxImage.Question))
-            {
-                case MessageBoxResult.Yes:
-                    return true;
-                case MessageBoxResult.No:
-                    return false;
-                default:
-                    return null;
-            }
-        }
+        public static bool? AskYesNoOrCancel(string message, string caption) => YesNoOrCancel(message, caption);
 
-        private static MessageBoxResult Show(string text, string caption, MessageBoxButton buttons, MessageBoxImage image)
+        public static bool AskYesOrNo(string message, string caption) => YesOrNo(message, caption);
+
+        public static void ShowWarning(string message, string caption) => Warning(message, caption);
+
+        private static bool? NoUI(string message)
         {
-            caption = caption ?? Product.Information?.Name ?? string.Empty;
-            var owner = Application.Current?.MainWindow;
-            return owner != null && owner.IsVisible
-                ? MessageBox.Show(owner, text, caption, buttons, image)
-                : MessageBox.Show(text, caption, buttons, image);
+            Log.Warning("No user interface to show: " + message);
+            return null;
         }
     }
 }
