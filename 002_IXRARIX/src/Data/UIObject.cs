@@ -78,6 +78,15 @@ namespace IXRARIX.Data
         }
 
         /// <summary>
+        /// The rows the inspector shows for this object: by default one for each of its public
+        /// properties (UIPropertyInfo); the inspector keeps the visible ones.
+        /// </summary>
+        public virtual IEnumerable<IXRARIXPropertyInfo> BrowsableProperties()
+        {
+            return UIPropertyInfo.Rows(this);
+        }
+
+        /// <summary>
         /// Null when the values can be used, otherwise a message for the user.
         /// </summary>
         public virtual string IsValid()
