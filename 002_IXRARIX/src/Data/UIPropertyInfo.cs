@@ -33,14 +33,29 @@ namespace IXRARIX.Data
         }
 
         /// <summary>
-        /// A row for each public property the object's class adds to UIObject, visible or not.
+        /// A row for each public property the object's class adds to UIObject, visible or not. A
+        /// property holding another UIObject (a part, such as a location) gives that object's rows
+        /// in its place, when the owner shows the part.
         /// </summary>
         public static IEnumerable<IXRARIXPropertyInfo> Rows(UIObject obj)
         {
-            return obj.GetType()
-                      .GetProperties(BindingFlags.Public | BindingFlags.Instance)
-                      .Where(p => p.DeclaringType != typeof(UIObject) && p.GetGetMethod() != null && p.GetIndexParameters().Length == 0)
-                      .Select(p => new UIPropertyInfo(obj, p));
+            var properties = obj.GetType()
+                                .GetProperties(BindingFlags.Public | BindingFlags.Instance)
+                                .Where(p => p.DeclaringType != typeof(UIObject) && p.GetGetMethod() != null && p.GetIndexParameters().Length == 0);
+            foreach (var property in properties)
+            {
+                if (!typeof(UIObject).IsAssignableFrom(property.PropertyType))
+                {
+                    yield return new UIPropertyInfo(obj, property);
+                }
+                else if (property.GetValue(obj) is UIObject part && obj.Visible(property.Name, obj.Category(property.Name)))
+                {
+                    foreach (var row in part.BrowsableProperties())
+                    {
+                        yield return row;
+                    }
+                }
+            }
         }
         #endregion
 

@@ -23,20 +23,28 @@ namespace IXRARIX.ConcreteSection.Tests.UI
 
             public double Spacing { get; set; }
 
+            public UICover Cover { get; } = new UICover();
+
             // The object hides spacing from the inspector while the bar is a hole.
             public override bool Visible(string propertyName, string categoryName) =>
                 !(propertyName == nameof(Spacing) && IsHole) && base.Visible(propertyName, categoryName);
         }
 
+        private class UICover : UIObject
+        {
+            public double Clear { get; set; }
+        }
+
         private static IXRARIXPropertyInfo Row(Inspector inspector, string id) => inspector.Items.Single(i => i.ID == id);
 
-        // Browsable(false) and the object's own Visible rule hide rows; UIObject's members are never rows.
+        // Browsable(false) and the object's own Visible rule hide rows; UIObject's members are never rows;
+        // a part that is itself a UIObject shows its own rows.
         [Fact]
         public void InspectorShowsTheVisiblePropertiesOfTheObject()
         {
             var inspector = new SingleInspector<UIBar>(new UIBar { IsHole = true });
 
-            Assert.Equal(new[] { "Diameter", "IsHole" }, inspector.Items.Select(i => i.ID).OrderBy(id => id));
+            Assert.Equal(new[] { "Clear", "Diameter", "IsHole" }, inspector.Items.Select(i => i.ID).OrderBy(id => id));
             Assert.Equal("Yes", Row(inspector, "IsHole").DisplayBoolean());
         }
 
