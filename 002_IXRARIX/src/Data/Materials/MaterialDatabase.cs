@@ -78,6 +78,11 @@ namespace IXRARIX.Data.Materials
         }
 
         /// <summary>
+        /// Every material of the library, in library order.
+        /// </summary>
+        public IReadOnlyList<BaseMaterial> Materials => mMaterials;
+
+        /// <summary>
         /// Null when the library has no material at that path.
         /// </summary>
         public BaseMaterial MaterialFromPath(string path)

@@ -7,6 +7,7 @@ using System.Windows.Media;
 using System.Windows.Threading;
 using IXRARIX.Data;
 using IXRARIX.Data.Management;
+using IXRARIX.Data.Preferences;
 using IXRARIX.UI.Dialogs;
 
 namespace IXRARIX.UI.Controls
@@ -148,6 +149,11 @@ namespace IXRARIX.UI.Controls
         {
             var dialog = new MultipleChoice(this, mProductName, question, options);
             return dialog.ShowDialog() == true ? dialog.Choice : (int?)null;
+        }
+
+        public void ShowPreferencesUI(UserPreferences prefs, UserPreferences settings)
+        {
+            new UserPreferencesDialog(mProductName + " Preferences", prefs, settings, null) { Owner = this }.ShowDialog();
         }
 
         /// <summary>

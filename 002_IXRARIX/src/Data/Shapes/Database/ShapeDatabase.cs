@@ -27,6 +27,11 @@ namespace IXRARIX.Data.Shapes.Database
         }
 
         /// <summary>
+        /// Every shape of the library, in library order.
+        /// </summary>
+        public IReadOnlyList<DB_Base> Shapes => mShapes;
+
+        /// <summary>
         /// Null when no shape has that path.
         /// </summary>
         public DB_Base FindShapeByPath(string path, bool ignoreCase)
