@@ -27,8 +27,8 @@ namespace IXRARIX.UI.Utilities
         {
             ToolTipTitle = toolTipTitle;
             ToolTipDescription = toolTipDescription;
-            LargeImageSource = new Uri(largeImage, UriKind.RelativeOrAbsolute);
-            SmallImageSource = new Uri(smallImage, UriKind.RelativeOrAbsolute);
+            LargeImageSource = largeImage;
+            SmallImageSource = smallImage;
         }
         #endregion
 
@@ -37,9 +37,12 @@ namespace IXRARIX.UI.Utilities
 
         public string ToolTipDescription { get; }
 
-        public Uri LargeImageSource { get; }
+        /// <summary>
+        /// Pack URI of the 32 pixel icon, as an image source binding takes it.
+        /// </summary>
+        public string LargeImageSource { get; }
 
-        public Uri SmallImageSource { get; }
+        public string SmallImageSource { get; }
         #endregion
 
         #region Methods
