@@ -41,7 +41,7 @@ namespace IXRARIX.Core.Utility
         /// <summary>
         /// Clamps value to the range [min, max].
         /// </summary>
-        public static double Bound(double value, double min, double max) => Math.Max(min, Math.Min(max, value));
+        public static double Bound(this double value, double min, double max) => Math.Max(min, Math.Min(max, value));
 
         /// <summary>
         /// Moves value into the range [min, max].

@@ -2,14 +2,10 @@ using System;
 
 using MathNet.Numerics.LinearAlgebra.Double;
 
-using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.ConcreteSection.Data.Results;
-using IXRARIX.ConcreteSection.Data.Shapes;
 using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.ConcreteSection.Data.Meshing;
 using IXRARIX.Core.Utility;
-using IXRARIX.Core.Meshing;
-using IXRARIX.Core.Loads;
 using IXRARIX.Core.Pipeline;
 
 namespace IXRARIX.ConcreteSection.Data.Analysis

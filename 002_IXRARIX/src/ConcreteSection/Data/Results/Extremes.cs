@@ -3,12 +3,9 @@ using Units = IXRARIX.Core.Units;
 using IXRARIX.Core.Engineering;
 using IXRARIX.Core.Engineering.Results;
 using IXRARIX.ConcreteSection.Data.Results;
-using IXRARIX.ConcreteSection.Engineering.Materials;
-using IXRARIX.Core.Utility.Data;
 using IXRARIX.Core.Utility.Reporting;
 using System.Collections.Generic;
 using System.Linq;
-using IXRARIX.ConcreteSection.Engineering.Concrete.Models;
 
 namespace IXRARIX.ConcreteSection.Data.Results {
 /// <summary>

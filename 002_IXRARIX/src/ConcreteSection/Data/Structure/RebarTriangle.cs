@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using IXRARIX.Core.Data.Color;
 using IXRARIX.Core.Geometry;
 using IXRARIX.Core.Interfaces;
 using IXRARIX.Core.Utility;
