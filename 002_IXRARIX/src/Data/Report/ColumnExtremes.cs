@@ -1,6 +1,5 @@
 #region
 
-using ConcreteSection.Controller.Report;
 using IXRARIX.Core.Utility;
 
 #endregion

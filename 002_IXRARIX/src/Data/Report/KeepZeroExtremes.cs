@@ -1,7 +1,6 @@
 #region
 
 using System;
-using ConcreteSection.Controller.Report;
 using IXRARIX.Core.Utility;
 
 #endregion

@@ -11,5 +11,6 @@ namespace IXRARIX.Data.Report
         Results,
         Design,
         Graphic,
+        Core,
     }
 }
