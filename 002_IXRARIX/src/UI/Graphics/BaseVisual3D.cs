@@ -1,0 +1,598 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Windows;
+using System.Windows.Media;
+using System.Windows.Media.Media3D;
+using IXRARIX.UI.Filters;
+
+namespace IXRARIX.UI.Graphics
+{
+    /// <summary>
+    /// The visual of one data object in the 3D scene. It keeps two sets of geometry, one for the
+    /// picture view and one for the line view, each with its transform; Update places, shapes,
+    /// colours and shows or hides it by the filter of its view. Every visual made is known to the
+    /// class, so the viewport can clear, rebuild or recolour them all at once.
+    /// </summary>
+    public abstract class BaseVisual3D : ModelVisual3D
+    {
+        #region Types
+
+        /// <summary>
+        /// Which view a visual belongs to.
+        /// </summary>
+        public enum VisualObjectType
+        {
+            MODEL_OBJECT,
+            RESULT_OBJECT,
+        }
+
+        /// <summary>
+        /// What changed about a visual's object: its position, its shape, or anything.
+        /// </summary>
+        public enum ETGraphicChangeType
+        {
+            Everything,
+            Position,
+            Shape,
+        }
+
+        /// <summary>
+        /// The size and brushes a kind of visual is drawn with. The size is in pixels; an opacity
+        /// below one draws the visual see-through.
+        /// </summary>
+        public class PreferenceData
+        {
+            public PreferenceData(double pixelSize, Brush normalBrush, Brush lineBrush, double opacity = 1.0)
+            {
+                PixelSize = pixelSize;
+                Opacity = opacity;
+                NormalBrush = WithOpacity(normalBrush, opacity);
+                LineBrush = lineBrush;
+            }
+
+            public double PixelSize { get; }
+
+            public double Opacity { get; }
+
+            public Brush NormalBrush { get; }
+
+            public Brush LineBrush { get; }
+
+            /// <summary>
+            /// The brush of the object's material, when the filter colours by material.
+            /// </summary>
+            public Brush MaterialBrush { get; set; }
+
+            public Brush SelectedBrush => new SolidColorBrush(selectedMaterialColor);
+
+            public Brush HighlightedBrush => new SolidColorBrush(highlightedColor);
+
+            private static Brush WithOpacity(Brush brush, double opacity)
+            {
+                if (brush == null || opacity >= 1.0) return brush;
+                Brush clone = brush.Clone();
+                clone.Opacity = opacity;
+                return clone;
+            }
+        }
+
+        #endregion
+
+        #region Static Fields
+
+        private static readonly List<BaseVisual3D> sAllVisuals = new List<BaseVisual3D>();
+
+        protected static Color selectedMaterialColor = Colors.Orange;
+        protected static Color highlightedColor = Colors.Gold;
+        protected static Color adornerColor = Colors.DeepSkyBlue;
+        protected static double AdornerPixelSize = 8;
+        protected static double loadArrowPixelLength = 40;
+        protected static double loadArrowPixelLineThickness = 2;
+        protected static int maximumLoadArrowCount = 5;
+
+        #endregion
+
+        #region Private Data
+
+        protected readonly object dataObject;
+        protected GraphicObjectLayer myLayer;
+        protected Material myMaterial;
+        protected bool mSelected;
+
+        protected ModelVisual3D pictureViewVisuals = new ModelVisual3D();
+        protected ModelVisual3D lineViewVisuals = new ModelVisual3D();
+        protected GeometryModel3D pictureViewLines;
+        protected VisualTransform pictureViewTransform;
+        protected VisualTransform lineViewTransform;
+
+        #endregion
+
+        #region Constructors
+
+        protected BaseVisual3D(object o, VisualObjectType type, GraphicObjectLayer layer)
+        {
+            dataObject = o;
+            ObjectType = type;
+            myLayer = layer;
+            InitializeClass();
+            myMaterial = new DiffuseMaterial(Preferences?.NormalBrush ?? Brushes.Gray);
+            lock (sAllVisuals)
+            {
+                sAllVisuals.Add(this);
+            }
+        }
+
+        #endregion
+
+        #region Accessors
+
+        public object DataObject => dataObject;
+
+        public VisualObjectType ObjectType { get; }
+
+        public Material Material => myMaterial;
+
+        /// <summary>
+        /// The size of a screen pixel in model units.
+        /// </summary>
+        public static double PixelSize => BaseGraphics.PixelSize;
+
+        /// <summary>
+        /// The transform of the geometry now drawn.
+        /// </summary>
+        public VisualTransform CurrentTransform
+        {
+            get
+            {
+                bool lines = DrawingQuality == GraphicObjectLayer.DrawingQualityType.LINE_VIEW_QUALITY ||
+                             DrawingQuality == GraphicObjectLayer.DrawingQualityType.TRANSPARENT_LINE_VIEW_QUALITY;
+                return (lines ? lineViewTransform : pictureViewTransform) ?? lineViewTransform ?? pictureViewTransform;
+            }
+        }
+
+        /// <summary>
+        /// The filter's quality, see-through when this kind of visual is drawn with an opacity
+        /// below one.
+        /// </summary>
+        public GraphicObjectLayer.DrawingQualityType DrawingQuality
+        {
+            get
+            {
+                bool transparent = Preferences != null && Preferences.Opacity < 1.0;
+                if (ModelDrawingQuality == GraphicQuality.LINE_VIEW)
+                {
+                    return transparent ? GraphicObjectLayer.DrawingQualityType.TRANSPARENT_LINE_VIEW_QUALITY
+                                       : GraphicObjectLayer.DrawingQualityType.LINE_VIEW_QUALITY;
+                }
+                return transparent ? GraphicObjectLayer.DrawingQualityType.TRANSPARENT_PICTURE_VIEW_QUALITY
+                                   : GraphicObjectLayer.DrawingQualityType.PICTURE_VIEW_QUALITY;
+            }
+        }
+
+        public abstract IBaseFilter Filter { get; }
+
+        protected abstract PreferenceData Preferences { get; }
+
+        public virtual GraphicQuality ModelDrawingQuality => Filter?.DrawingQuality ?? GraphicQuality.PICTURE_VIEW;
+
+        public virtual GraphicMode ActiveViewType => GraphicMode.Model;
+
+        /// <summary>
+        /// Whether the filter shows the object.
+        /// </summary>
+        public virtual bool FilterVisible => true;
+
+        /// <summary>
+        /// Whether the object is to be drawn now: shown by its filter, in a shown layer.
+        /// </summary>
+        public virtual bool CurrentlyVisible => FilterVisible && IsLayerVisible(myLayer);
+
+        public virtual bool DrawLoadsAway => false;
+
+        public virtual List<GraphicText> Text => null;
+
+        public virtual string FlyOverText => null;
+
+        protected virtual Brush DrawingBrush => Preferences?.NormalBrush ?? Brushes.Gray;
+
+        protected virtual double DisplacementAmplificationFactor => 0;
+
+        protected virtual bool HaveSnapPoints => false;
+
+        #endregion
+
+        #region Static Methods
+
+        /// <summary>
+        /// Takes every visual out of the scene and forgets them all (a project closed or opened).
+        /// </summary>
+        public static void ClearAllVisuals()
+        {
+            foreach (var visual in AllVisuals())
+            {
+                visual.Detach();
+            }
+            lock (sAllVisuals)
+            {
+                sAllVisuals.Clear();
+            }
+        }
+
+        /// <summary>
+        /// Rebuilds the geometry of every visual of the type (after the drawing quality changed).
+        /// </summary>
+        public static void CreateVisualGeometry(VisualObjectType type)
+        {
+            foreach (var visual in AllVisuals().Where(v => v.ObjectType == type))
+            {
+                visual.Update();
+            }
+        }
+
+        public static void UpdateVisualMaterial(VisualObjectType type)
+        {
+            foreach (var visual in AllVisuals().Where(v => v.ObjectType == type))
+            {
+                visual.SetMaterial();
+            }
+        }
+
+        /// <summary>
+        /// Scales the pixel-sized geometry of every visual to a new pixel size (after a zoom).
+        /// </summary>
+        public static void UpdatePixelSizeTransform(double pixelSize)
+        {
+            foreach (var visual in AllVisuals())
+            {
+                visual.lineViewTransform?.UpdatePixelSize(pixelSize);
+                visual.pictureViewTransform?.UpdatePixelSize(pixelSize);
+            }
+        }
+
+        /// <summary>
+        /// Gives every visual its material again, for the selection and highlight colours now set.
+        /// </summary>
+        public static void UpdateStaticObjects()
+        {
+            foreach (var visual in AllVisuals())
+            {
+                visual.SetMaterial();
+            }
+        }
+
+        /// <summary>
+        /// A straight arrow along dir, built in pixels: a shaft of the given length and thickness
+        /// and a head of headRatio thicknesses each side. A negative arrow points back to the
+        /// origin instead of away from it.
+        /// </summary>
+        protected static MeshGeometry3D Arrow(Vector3D dir, double length, double thickness, bool negative, int headRatio)
+        {
+            dir.Normalize();
+            double head = thickness * headRatio * 2;
+            Point3D origin = new Point3D();
+            Point3D end = origin + dir * length;
+            var mesh = new MeshGeometry3D();
+            if (negative)
+            {
+                AddBox(mesh, origin + dir * head, end, thickness);
+                AddCone(mesh, origin + dir * head, origin, thickness * headRatio);
+            }
+            else
+            {
+                AddBox(mesh, origin, end - dir * head, thickness);
+                AddCone(mesh, end - dir * head, end, thickness * headRatio);
+            }
+            return mesh;
+        }
+
+        /// <summary>
+        /// A curved arrow about axis (a moment), built in pixels: an arc of the given radius
+        /// through angle radians with a head at its end, or at its start when negative.
+        /// </summary>
+        protected static MeshGeometry3D ArcArrow(Vector3D axis, double radius, double thickness, bool negative, double angle)
+        {
+            axis.Normalize();
+            Vector3D u = Vector3D.CrossProduct(axis, Math.Abs(axis.Z) < 0.9 ? new Vector3D(0, 0, 1) : new Vector3D(1, 0, 0));
+            u.Normalize();
+            Vector3D v = Vector3D.CrossProduct(axis, u);
+            const int segments = 12;
+            var mesh = new MeshGeometry3D();
+            Point3D At(double a) => new Point3D() + u * (radius * Math.Cos(a)) + v * (radius * Math.Sin(a));
+            for (int i = 0; i < segments; i++)
+            {
+                AddBox(mesh, At(angle * i / segments), At(angle * (i + 1) / segments), thickness);
+            }
+            double headAngle = Math.Min(angle / 4, thickness * 6 / Math.Max(radius, 1e-9));
+            if (negative)
+            {
+                AddCone(mesh, At(headAngle), At(0), thickness * 3);
+            }
+            else
+            {
+                AddCone(mesh, At(angle - headAngle), At(angle), thickness * 3);
+            }
+            return mesh;
+        }
+
+        /// <summary>
+        /// A square bar from start to end of the given thickness.
+        /// </summary>
+        protected static MeshGeometry3D Line(Point3D start, Point3D end, double thickness)
+        {
+            var mesh = new MeshGeometry3D();
+            AddBox(mesh, start, end, thickness);
+            return mesh;
+        }
+
+        private static List<BaseVisual3D> AllVisuals()
+        {
+            lock (sAllVisuals)
+            {
+                return sAllVisuals.ToList();
+            }
+        }
+
+        private static void Square(Vector3D along, out Vector3D a, out Vector3D b)
+        {
+            a = Vector3D.CrossProduct(along, Math.Abs(along.Z) < 0.9 ? new Vector3D(0, 0, 1) : new Vector3D(1, 0, 0));
+            a.Normalize();
+            b = Vector3D.CrossProduct(along, a);
+            b.Normalize();
+        }
+
+        private static void AddBox(MeshGeometry3D mesh, Point3D start, Point3D end, double thickness)
+        {
+            Vector3D along = end - start;
+            if (along.Length <= 0) return;
+            Square(along, out Vector3D a, out Vector3D b);
+            a *= thickness / 2;
+            b *= thickness / 2;
+            int first = mesh.Positions.Count;
+            foreach (Point3D p in new[] { start, end })
+            {
+                mesh.Positions.Add(p - a - b);
+                mesh.Positions.Add(p + a - b);
+                mesh.Positions.Add(p + a + b);
+                mesh.Positions.Add(p - a + b);
+            }
+            for (int i = 0; i < 4; i++)
+            {
+                int j = (i + 1) % 4;
+                AddQuad(mesh, first + i, first + j, first + 4 + j, first + 4 + i);
+            }
+            AddQuad(mesh, first + 3, first + 2, first + 1, first);
+            AddQuad(mesh, first + 4, first + 5, first + 6, first + 7);
+        }
+
+        private static void AddCone(MeshGeometry3D mesh, Point3D baseCenter, Point3D tip, double radius)
+        {
+            Vector3D along = tip - baseCenter;
+            if (along.Length <= 0) return;
+            Square(along, out Vector3D a, out Vector3D b);
+            const int sides = 8;
+            int first = mesh.Positions.Count;
+            mesh.Positions.Add(tip);
+            mesh.Positions.Add(baseCenter);
+            for (int i = 0; i < sides; i++)
+            {
+                double t = 2 * Math.PI * i / sides;
+                mesh.Positions.Add(baseCenter + a * (radius * Math.Cos(t)) + b * (radius * Math.Sin(t)));
+            }
+            for (int i = 0; i < sides; i++)
+            {
+                int p = first + 2 + i;
+                int q = first + 2 + (i + 1) % sides;
+                mesh.TriangleIndices.Add(first);
+                mesh.TriangleIndices.Add(p);
+                mesh.TriangleIndices.Add(q);
+                mesh.TriangleIndices.Add(first + 1);
+                mesh.TriangleIndices.Add(q);
+                mesh.TriangleIndices.Add(p);
+            }
+        }
+
+        private static void AddQuad(MeshGeometry3D mesh, int a, int b, int c, int d)
+        {
+            mesh.TriangleIndices.Add(a);
+            mesh.TriangleIndices.Add(b);
+            mesh.TriangleIndices.Add(c);
+            mesh.TriangleIndices.Add(a);
+            mesh.TriangleIndices.Add(c);
+            mesh.TriangleIndices.Add(d);
+        }
+
+        #endregion
+
+        #region Public Methods
+
+        /// <summary>
+        /// Places, shapes and colours the visual and shows or hides it.
+        /// </summary>
+        public virtual void Update()
+        {
+            SetTransformation(ETGraphicChangeType.Everything);
+            RefreshGeometry();
+            SetMaterial(false);
+            UpdateFilterVisibility();
+        }
+
+        /// <summary>
+        /// Marks the visual selected or not and draws it so.
+        /// </summary>
+        public void SetSelected(bool selected)
+        {
+            mSelected = selected;
+            UpdateSelection();
+        }
+
+        public virtual void UpdateSelection()
+        {
+            lineViewTransform?.UpdateSelection(mSelected);
+            if (pictureViewTransform != lineViewTransform)
+            {
+                pictureViewTransform?.UpdateSelection(mSelected);
+            }
+            SetMaterial(false);
+        }
+
+        public virtual void UpdateSnapPoints()
+        {
+        }
+
+        /// <summary>
+        /// Enters the visual in its layer when it is to be drawn and takes it out when not.
+        /// </summary>
+        public virtual void UpdateFilterVisibility()
+        {
+            if (myLayer == null) return;
+            bool inLayer = myLayer.Children.Contains(this);
+            if (CurrentlyVisible && !inLayer)
+            {
+                myLayer.Children.Add(this);
+            }
+            else if (!CurrentlyVisible && inLayer)
+            {
+                myLayer.Children.Remove(this);
+            }
+        }
+
+        /// <summary>
+        /// Colours the visual: the highlight colour, the selection colour or its drawing brush.
+        /// </summary>
+        public virtual void SetMaterial(bool highlight = false)
+        {
+            Brush brush = highlight ? Preferences?.HighlightedBrush
+                        : mSelected ? Preferences?.SelectedBrush
+                        : DrawingBrush;
+            myMaterial = new DiffuseMaterial(brush ?? Brushes.Gray);
+            foreach (var visuals in new[] { pictureViewVisuals, lineViewVisuals }.Distinct())
+            {
+                if (visuals.Content != null) AssignMaterial(visuals.Content);
+                foreach (var child in visuals.Children.OfType<ModelVisual3D>())
+                {
+                    if (child.Content != null) AssignMaterial(child.Content);
+                }
+            }
+        }
+
+        /// <summary>
+        /// Draws the visual with another brush, or with its own again for null.
+        /// </summary>
+        public void ReplaceNormalBrush(Brush brush)
+        {
+            if (brush == null)
+            {
+                SetMaterial(false);
+                return;
+            }
+            myMaterial = new DiffuseMaterial(brush);
+            if (pictureViewVisuals.Content != null) AssignMaterial(pictureViewVisuals.Content);
+        }
+
+        /// <summary>
+        /// Takes the visual out of the scene and forgets it.
+        /// </summary>
+        public void RemoveVisual()
+        {
+            Detach();
+            lock (sAllVisuals)
+            {
+                sAllVisuals.Remove(this);
+            }
+        }
+
+        public virtual int loadArrowCount(double loadLength, double loadArrowLength)
+        {
+            if (loadArrowLength <= 0) return 1;
+            return Math.Max(1, Math.Min(maximumLoadArrowCount, (int)(loadLength / loadArrowLength)));
+        }
+
+        #endregion
+
+        #region Protected Methods
+
+        /// <summary>
+        /// Once per visual, before anything else: builds the shared geometry of the kind.
+        /// </summary>
+        protected virtual void InitializeClass()
+        {
+        }
+
+        /// <summary>
+        /// Shows the geometry of the drawing quality now chosen.
+        /// </summary>
+        protected virtual void RefreshGeometry()
+        {
+            bool lines = DrawingQuality == GraphicObjectLayer.DrawingQualityType.LINE_VIEW_QUALITY ||
+                         DrawingQuality == GraphicObjectLayer.DrawingQualityType.TRANSPARENT_LINE_VIEW_QUALITY;
+            ModelVisual3D wanted = lines ? lineViewVisuals : pictureViewVisuals;
+            if (Children.Count == 1 && Children[0] == wanted) return;
+            Children.Clear();
+            Children.Add(wanted);
+        }
+
+        /// <summary>
+        /// Gives the geometry the transform of the drawing quality now chosen, at the present
+        /// pixel size; the derived visual then sets its position or line.
+        /// </summary>
+        protected virtual void SetTransformation(ETGraphicChangeType type = ETGraphicChangeType.Everything)
+        {
+            if (lineViewTransform != null)
+            {
+                lineViewTransform.UpdatePixelSize(PixelSize);
+                lineViewVisuals.Transform = lineViewTransform.Transform;
+            }
+            if (pictureViewTransform != null)
+            {
+                pictureViewTransform.UpdatePixelSize(PixelSize);
+                pictureViewVisuals.Transform = pictureViewTransform.Transform;
+            }
+        }
+
+        protected virtual void AssignMaterial(Model3D model)
+        {
+            if (model is Model3DGroup group)
+            {
+                foreach (Model3D child in group.Children)
+                {
+                    AssignMaterial(child);
+                }
+            }
+            else if (model is GeometryModel3D geometry && !geometry.IsFrozen)
+            {
+                geometry.Material = myMaterial;
+            }
+        }
+
+        /// <summary>
+        /// Where a model point falls on the text canvas of the view.
+        /// </summary>
+        protected virtual Point GetTextCanvasPoint(Point3D pt)
+        {
+            return new Point();
+        }
+
+        /// <summary>
+        /// Whether the layer and every layer above it are shown.
+        /// </summary>
+        protected static bool IsLayerVisible(GraphicObjectLayer layer)
+        {
+            for (var l = layer; l != null; l = l.Parent)
+            {
+                if (!l.Visible) return false;
+            }
+            return true;
+        }
+
+        #endregion
+
+        private void Detach()
+        {
+            if (myLayer != null && myLayer.Children.Contains(this))
+            {
+                myLayer.Children.Remove(this);
+            }
+        }
+    }
+}
