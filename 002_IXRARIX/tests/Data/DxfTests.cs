@@ -1,0 +1,114 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using IXRARIX.Core.Geometry;
+using IXRARIX.Core.Interfaces;
+using IXRARIX.Core.Utility;
+using Xunit;
+
+namespace IXRARIX.ConcreteSection.Tests.Data
+{
+    public class DxfTests
+    {
+        /// <summary>
+        /// Export DXF as Model.ExportDxf calls it (bars as points on the point-support layer, the
+        /// outlines as polygons and circle areas as circles on the area layer), read back as
+        /// Model.ImportDxf asks for it: the same outline and the same number of bars.
+        /// </summary>
+        [Fact]
+        public void ExportedOutlineAndBarsReadBackTheSame()
+        {
+            var outline = new Polygon3D(new Point3D(0, 0), new Point3D(12, 0), new Point3D(12, 20), new Point3D(0, 20));
+            var bars = new List<IPoint3D> { new Point3D(2.5, 2.5), new Point3D(9.5, 2.5), new Point3D(9.5, 17.5), new Point3D(2.5, 17.5) };
+            var circles = new List<Tuple<double, IPoint3D>> { Tuple.Create(3.0, (IPoint3D)new Point3D(30, 10)) };
+            string path = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".dxf");
+            try
+            {
+                DXFSupport.Instance.WriteCADFile(path, bars, "0", new List<IPoint3D>(), "0", new List<IPoint3D>(), "0",
+                    new List<ILine3D>(), "0", new List<ILine3D>(), "0", new List<IPolygon3D> { outline }, "Boundaries", circles);
+
+                DXFSupport.Instance.GetCadFileCounts(path, out var layers, out Point3D pointLineCircle, out Point3D polylineEllipseSolid);
+                Assert.Equal(new[] { "0", "Boundaries" }, layers.Select(l => l.Layer));
+                Assert.Equal(4, pointLineCircle.X);
+                Assert.Equal(1, pointLineCircle.Z);
+                Assert.Equal(1, polylineEllipseSolid.X);
+
+                DXFSupport.Instance.GetCadObjects(path,
+                    false, out var loadPoints, true, out var pointSupports, false, out var vertices,
+                    false, out var rebar, false, out var beams, false, out var lineSupports, false, out var walls,
+                    true, out var circleAreas, true, out var ellipses, true, out var polylines, true, out var solids,
+                    null, 36);
+
+                Assert.Equal(bars.Count, pointSupports.Count);
+                Assert.Empty(loadPoints);
+                Assert.Empty(vertices);
+                var read = Assert.Single(polylines);
+                Assert.Equal("Boundaries", read.Item2);
+                Assert.Equal(outline.CornerPoints.Select(p => (p.X, p.Y)), read.Item1.CornerPoints.Select(p => (p.X, p.Y)));
+                var circle = Assert.Single(circleAreas);
+                Assert.Equal(36, circle.Item1.CornerCount);
+                Assert.Equal(30.0, circle.Item1.Centroid.X, 6);
+            }
+            finally
+            {
+                File.Delete(path);
+            }
+        }
+
+        /// <summary>
+        /// A drawing from another program: an LWPOLYLINE whose top side bulges into a half circle
+        /// (bulge 1), on a layer that is read, beside a POINT on a layer that is left out.
+        /// </summary>
+        [Fact]
+        public void BulgedPolylineBecomesArcPiecesAndOtherLayersAreSkipped()
+        {
+            string path = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".dxf");
+            try
+            {
+                File.WriteAllLines(path, new[]
+                {
+                    "0", "SECTION", "2", "ENTITIES",
+                    "0", "LWPOLYLINE", "8", "Outline", "90", "4", "70", "1",
+                    "10", "0", "20", "0", "10", "10", "20", "0", "10", "10", "20", "10", "42", "1", "10", "0", "20", "10",
+                    "0", "POINT", "8", "Other", "10", "5", "20", "5", "30", "0",
+                    "0", "ENDSEC", "0", "EOF",
+                });
+
+                DXFSupport.Instance.GetCadObjects(path,
+                    false, out _, true, out var points, false, out _,
+                    false, out _, false, out _, false, out _, false, out _,
+                    false, out _, false, out _, true, out var polylines, false, out _,
+                    new List<string> { "Outline" }, 24);
+
+                Assert.Empty(points);
+                var polygon = Assert.Single(polylines).Item1;
+                // 4 corners plus 11 arc points (24 pieces a full turn, 12 for the half circle).
+                Assert.Equal(15, polygon.CornerCount);
+                Assert.Equal(100.0 + Math.PI * 25.0 / 2.0, polygon.Area, 0.5);
+                Assert.True(polygon.CornerPoints.Max(p => p.Y) > 14.9);
+            }
+            finally
+            {
+                File.Delete(path);
+            }
+        }
+
+        [Fact]
+        public void DwgIsRefused()
+        {
+            string path = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".dwg");
+            try
+            {
+                File.WriteAllText(path, "AC1015\0\0\0\0\0");
+                var error = Assert.Throws<IXRARIXException>(() =>
+                    DXFSupport.Instance.GetCadFileCounts(path, out _, out _, out _));
+                Assert.Contains("DWG", error.Message);
+            }
+            finally
+            {
+                File.Delete(path);
+            }
+        }
+    }
+}
