@@ -288,7 +288,7 @@ namespace IXRARIX.ConcreteSection
         {
             // Pack URI into the ConcreteSection assembly's resources. Icons must be present under
             // both the 32x32 and 20x20 folders with the matching size suffix.
-            string str = "pack://application:,,,/ConcreteSection;component/Controls/RibbonImages/";
+            string str = "pack://application:,,,/IXRARIX.ConcreteSection;component/Controls/RibbonImages/";
             string str2 = overrideImage ?? cmdName;
             string iconUri = string.Format("{0}32x32/{1}32.png", str, str2);
             string smallUri = string.Format("{0}20x20/{1}20.png", str, str2);

@@ -32,8 +32,8 @@ namespace IXRARIX.ConcreteSection.Controls {
         private bool mMyChange = false;
         private Action mUnitsChange;
         private int mRibbonIndex = 0;
-        private readonly BitmapImage mUndoIcon = new BitmapImage(new Uri("pack://application:,,,/ConcreteSection;component/Controls/RibbonImages/20x20/Undo20.png"));
-        private readonly BitmapImage mRedoIcon = new BitmapImage(new Uri("pack://application:,,,/ConcreteSection;component/Controls/RibbonImages/20x20/Redo20.png"));
+        private readonly BitmapImage mUndoIcon = new BitmapImage(new Uri("pack://application:,,,/IXRARIX.ConcreteSection;component/Controls/RibbonImages/20x20/Undo20.png"));
+        private readonly BitmapImage mRedoIcon = new BitmapImage(new Uri("pack://application:,,,/IXRARIX.ConcreteSection;component/Controls/RibbonImages/20x20/Redo20.png"));
         #region constructors
         /// <summary>
         /// DataContext is set to this control before InitializeComponent, so the XAML bindings

@@ -14,6 +14,7 @@ using IXRARIX.ConcreteSection.Data.Reporting;
 using IXRARIX.ConcreteSection.Data.Results;
 using ModelFilter = IXRARIX.ConcreteSection.Filters.ModelFilter.Filter;
 using ResultFilter = IXRARIX.ConcreteSection.Filters.ResultFilter.Filter;
+using Commands = IXRARIX.ConcreteSection;
 using IXRARIX.ConcreteSection.Graphics;
 using IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals;
 using IXRARIX.ConcreteSection.Graphics.Views;

@@ -117,22 +117,22 @@ namespace IXRARIX.ConcreteSection.Dialogs
             switch (type)
             {
                 case CSModelType.Rectangle:
-                    // nameof(ConcreteSection) yields the text "ConcreteSection", used as the
-                    // assembly name in the pack URI. Renaming that namespace changes every
+                    // nameof(ConcreteSection) yields the text "ConcreteSection", the last part of
+                    // the assembly name in the pack URI. Renaming that namespace changes every
                     // resource path here.
-                    return $"pack://application:,,,/{nameof(ConcreteSection)};component/Resources/RCRectangle.png";
+                    return $"pack://application:,,,/IXRARIX.{nameof(ConcreteSection)};component/Resources/RCRectangle.png";
                 case CSModelType.Tee:
-                    return $"pack://application:,,,/{nameof(ConcreteSection)};component/Resources/RCTee.png";
+                    return $"pack://application:,,,/IXRARIX.{nameof(ConcreteSection)};component/Resources/RCTee.png";
                 case CSModelType.Spandrel:
-                    return $"pack://application:,,,/{nameof(ConcreteSection)};component/Resources/RCSpandrel.png";
+                    return $"pack://application:,,,/IXRARIX.{nameof(ConcreteSection)};component/Resources/RCSpandrel.png";
                 case CSModelType.Circle:
-                    return $"pack://application:,,,/{nameof(ConcreteSection)};component/Resources/RCCircle.png";
+                    return $"pack://application:,,,/IXRARIX.{nameof(ConcreteSection)};component/Resources/RCCircle.png";
                 case CSModelType.Wall:
-                    return $"pack://application:,,,/{nameof(ConcreteSection)};component/Resources/RCWall.png";
+                    return $"pack://application:,,,/IXRARIX.{nameof(ConcreteSection)};component/Resources/RCWall.png";
                 case CSModelType.EncasedRectangle:
-                    return $"pack://application:,,,/{nameof(ConcreteSection)};component/Resources/RCEncasedRectangle.png";
+                    return $"pack://application:,,,/IXRARIX.{nameof(ConcreteSection)};component/Resources/RCEncasedRectangle.png";
                 case CSModelType.EncasedCircle:
-                    return $"pack://application:,,,/{nameof(ConcreteSection)};component/Resources/RCEncasedCircle.png";
+                    return $"pack://application:,,,/IXRARIX.{nameof(ConcreteSection)};component/Resources/RCEncasedCircle.png";
 
                 default:
                     return null;

@@ -127,7 +127,7 @@ namespace IXRARIX.ConcreteSection.Inspectors
 
 		private static void GetPictureWindow()
 		{
-			mStressStrainWindow = new PictureWindow( "pack://application:,,,/ConcreteSection;component/Resources/ConcStressStrain.png", 400, "Concrete Stress-Strain Model", Application.Current.MainWindow );
+			mStressStrainWindow = new PictureWindow( "pack://application:,,,/IXRARIX.ConcreteSection;component/Resources/ConcStressStrain.png", 400, "Concrete Stress-Strain Model", Application.Current.MainWindow );
 		}
 
     }
