@@ -4,7 +4,7 @@ namespace IXRARIX.Data.Materials
     /// A library material. Stresses and moduli are in ksi. Materials don't change once made, so
     /// they are shared freely.
     /// </summary>
-    public abstract class BaseMaterial
+    public abstract class BaseMaterial : IXRARIX.Core.Mesher.IMeshMaterial
     {
         private readonly string mPath;
         private readonly string mShortName;
