@@ -141,7 +141,7 @@ namespace IXRARIX.ConcreteSection.Controls {
         /// <summary>
         /// determines if the case selector is visible
         /// </summary>
-        public System.Windows.Visibility ServiceCaseVisibility => (GraphicsViewport.ActiveViewType == CSGraphicMode.SERVICE_MODEL)
+        public System.Windows.Visibility ServiceCaseVisibility => (GraphicsViewport.ActiveViewType == CSGraphicMode.Model)
             ? Visibility.Visible
             : Visibility.Collapsed;
 
@@ -153,8 +153,7 @@ namespace IXRARIX.ConcreteSection.Controls {
             get
             {
                 CSGraphicMode graphicMode = GraphicsViewport.ActiveViewType;
-                return (graphicMode == CSGraphicMode.RESULT_MODEL_PRIMARY 
-                    || graphicMode == CSGraphicMode.RESULT_MODEL_BOTH)
+                return (graphicMode == CSGraphicMode.Results)
                     ? Visibility.Visible
                     : Visibility.Collapsed;
             }

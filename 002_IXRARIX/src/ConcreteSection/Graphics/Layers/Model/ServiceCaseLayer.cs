@@ -42,7 +42,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Layers.Model
 			get
 			{
 				// When in model mode
-				if (GraphicsViewport.ActiveViewType == IXRARIX.ConcreteSection.Controls.CSGraphicMode.ModelActive)
+				if (GraphicsViewport.ActiveViewType == IXRARIX.ConcreteSection.Controls.CSGraphicMode.Model)
 				{
 					// if the ViseServiceCase is not null, AND
 					if (ModelFilter.Filter.VisibleServiceCase != null &&
