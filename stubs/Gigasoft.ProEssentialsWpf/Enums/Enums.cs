@@ -46,7 +46,7 @@ namespace Gigasoft.ProEssentials.Enums
 
 	public enum ScaleControl { }
 
-	public enum SGraphPlottingMethod { PointsPlusLine }
+	public enum SGraphPlottingMethod { PointsPlusLine, Line }
 
 	public enum SplineBevelStyle { MediumSmooth }
 

@@ -17,6 +17,7 @@ namespace Gigasoft.ProEssentials
 		{
 			public PeArray<double> X { get; } = new PeArray<double>();
 			public PeArray<double> Y { get; } = new PeArray<double>();
+			public PeArray<double> Z { get; } = new PeArray<double>();
 			public PeArray<int> Type { get; } = new PeArray<int>();
 			public PeArray<int> Axis { get; } = new PeArray<int>();
 			public PeArray<bool> Bold { get; } = new PeArray<bool>();

@@ -9,6 +9,7 @@ namespace Gigasoft.ProEssentials
 		public int Points { get; set; }
 		public PeDataArray X { get; } = new PeDataArray();
 		public PeDataArray Y { get; } = new PeDataArray();
+		public PeDataArray Z { get; } = new PeDataArray();
 		public double NullDataValue { get; set; }
 		public double NullDataValueX { get; set; }
 		public int ScaleForYData { get; set; }

@@ -8,6 +8,7 @@ namespace Gigasoft.ProEssentials
 		public string SubTitle { get; set; }
 		public string XAxisLabel { get; set; }
 		public string YAxisLabel { get; set; }
+		public string ZAxisLabel { get; set; }
 		public PeArray<string> MultiSubTitles { get; } = new PeArray<string>();
 		public PeArray<string> MultiBottomTitles { get; } = new PeArray<string>();
 		public PeArray<string> SubsetLabels { get; } = new PeArray<string>();

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using IXRARIX.Core.Interfaces;
-using IXRARIX.Core.Utility;
 using IXRARIX.Data.Preferences;
 
 namespace IXRARIX.Data.Grids
@@ -19,11 +18,12 @@ namespace IXRARIX.Data.Grids
 
         public static readonly GridManager Manager = new GridManager();
 
-        public static readonly ColorPreference GridLineColorPreference =
-            new ColorPreference("Grid Lines", new IXRARIXColor(0xFFD3D3D3));
+        /// <summary>
+        /// The grid colours are the product-wide grid preferences.
+        /// </summary>
+        public static readonly ColorPreference GridLineColorPreference = ProductWidePreferences.GridLineColorPreference;
 
-        public static readonly ColorPreference GridHighlightColorPreference =
-            new ColorPreference("Grid Highlight", new IXRARIXColor(0xFF808080));
+        public static readonly ColorPreference GridHighlightColorPreference = ProductWidePreferences.GridHighlightColorPreference;
 
         #endregion
 

@@ -5,7 +5,8 @@ using IXRARIX.Data.Preferences;
 namespace IXRARIX.Data.Grids
 {
     /// <summary>
-    /// The grids a project starts with: one visible rectangular grid at the default spacings.
+    /// The grids a project starts with: one rectangular grid at the default spacings, shown when
+    /// the product-wide preference to show the default grid is on.
     /// </summary>
     public static class PrePopulatedGrids
     {
@@ -21,7 +22,7 @@ namespace IXRARIX.Data.Grids
         {
             return new List<RectangularGrid>
             {
-                new RectangularGrid("Grid 1", true, DefaultXSpacing.DoubleValue, DefaultYSpacing.DoubleValue,
+                new RectangularGrid("Grid 1", ProductWidePreferences.ShowDefaultGrid.BoolValue, DefaultXSpacing.DoubleValue, DefaultYSpacing.DoubleValue,
                                     DEFAULT_DIVISIONS, DEFAULT_DIVISIONS)
             };
         }

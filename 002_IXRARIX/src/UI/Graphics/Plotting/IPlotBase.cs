@@ -12,9 +12,5 @@ namespace IXRARIX.UI.Graphics.Plotting
         GridStyle GridLines { get; set; }
 
         DataShadows Shadows { get; set; }
-
-        bool Annotations { get; set; }
-
-        void DoCustomizeDialog();
     }
 }
