@@ -7,7 +7,6 @@ using IXRARIX.ConcreteSection.Data.Meshing;
 using IXRARIX.ConcreteSection.Data.Results;
 using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.Core.Engineering.Integration;
-using IXRARIX.Core.Engineering.MeshResults;
 using IXRARIX.Core.Geometry;
 using IXRARIX.Core.Interfaces;
 using IXRARIX.Core.Mesher;
@@ -335,7 +334,7 @@ namespace IXRARIX.ConcreteSection.Data.Analysis
 		{
 			// figure out strain to give for current point                
 			double strain = me0;
-			if (mFailureStrain == IXRARIX.ConcreteSection.Data.FailureStrain.Eps0)
+			if (mFailureStrain == IXRARIX.ConcreteSection.Data.FailureStrain.Epso)
 			{
 				return strain;
 			}
