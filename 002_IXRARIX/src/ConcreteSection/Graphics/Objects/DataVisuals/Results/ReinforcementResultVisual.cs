@@ -13,7 +13,7 @@ using System.Windows;
 using System.Windows.Media;
 using IXRARIX.ConcreteSection.Data.Results;
 using IXRARIX.Core.Units;
-using IXRARIX.ConcreteSection.Filters.ResultFilter;
+using static IXRARIX.ConcreteSection.Filters.ResultFilter;
 using IXRARIX.UI.Graphics.BaseVisual3D;
 using IXRARIX.Core.Geometry;
 using IXRARIX.ConcreteSection.Management;
