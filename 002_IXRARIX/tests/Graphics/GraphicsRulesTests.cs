@@ -1,10 +1,12 @@
+using IXRARIX.ConcreteSection.Filters;
 using IXRARIX.UI.Controls;
 using Xunit;
 
 namespace IXRARIX.ConcreteSection.Tests.Graphics
 {
     /// <summary>
-    /// The scale a result layer gives its colour contour bar from the extremes of the results.
+    /// The scale a result layer gives its colour contour bar from the extremes of the results, and
+    /// the name filter the model layers show areas and bars by.
     /// </summary>
     public class GraphicsRulesTests
     {
@@ -28,6 +30,30 @@ namespace IXRARIX.ConcreteSection.Tests.Graphics
             var flat = new ContourRange(3, 3, 0, null);
             Assert.Equal(1.0 / 3, flat.StopOffsets[1], 12);
             Assert.Equal(7, flat.Normalize(7));
+        }
+
+        [Fact]
+        public void NameFilterShowsPrefixesHidesBangListsAndTakesExpressions()
+        {
+            var filter = new NameFilter();
+            Assert.True(filter.IsMatch("Bar 1"));
+
+            filter.SetFilter("a, B");
+            Assert.True(filter.IsMatch("Area 2"));
+            Assert.True(filter.IsMatch("bar 1"));
+            Assert.False(filter.IsMatch("Column"));
+
+            filter.SetFilter("!C, D");
+            Assert.False(filter.IsMatch("Core"));
+            Assert.True(filter.IsMatch("Area"));
+
+            filter.SetFilter("@^R\\d+$");
+            Assert.True(filter.IsMatch("r12"));
+            Assert.False(filter.IsMatch("R1a"));
+
+            // An expression that does not parse hides nothing.
+            filter.SetFilter("@(");
+            Assert.True(filter.IsMatch("anything"));
         }
     }
 }

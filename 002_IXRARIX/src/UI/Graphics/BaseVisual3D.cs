@@ -4,6 +4,7 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Media;
 using System.Windows.Media.Media3D;
+using IXRARIX.Data;
 using IXRARIX.UI.Filters;
 
 namespace IXRARIX.UI.Graphics
@@ -95,10 +96,9 @@ namespace IXRARIX.UI.Graphics
 
         #region Private Data
 
-        protected readonly object dataObject;
+        protected BaseData dataObject;
         protected GraphicObjectLayer myLayer;
         protected Material myMaterial;
-        protected bool mSelected;
 
         protected ModelVisual3D pictureViewVisuals = new ModelVisual3D();
         protected ModelVisual3D lineViewVisuals = new ModelVisual3D();
@@ -110,7 +110,7 @@ namespace IXRARIX.UI.Graphics
 
         #region Constructors
 
-        protected BaseVisual3D(object o, VisualObjectType type, GraphicObjectLayer layer)
+        protected BaseVisual3D(BaseData o, VisualObjectType type, GraphicObjectLayer layer)
         {
             dataObject = o;
             ObjectType = type;
@@ -127,9 +127,11 @@ namespace IXRARIX.UI.Graphics
 
         #region Accessors
 
-        public object DataObject => dataObject;
+        public BaseData DataObject => dataObject;
 
         public VisualObjectType ObjectType { get; }
+
+        public bool IsSelected => dataObject != null && dataObject.IsSelected;
 
         public Material Material => myMaterial;
 
@@ -418,20 +420,14 @@ namespace IXRARIX.UI.Graphics
         }
 
         /// <summary>
-        /// Marks the visual selected or not and draws it so.
+        /// Draws the visual as its object is selected or not.
         /// </summary>
-        public void SetSelected(bool selected)
-        {
-            mSelected = selected;
-            UpdateSelection();
-        }
-
         public virtual void UpdateSelection()
         {
-            lineViewTransform?.UpdateSelection(mSelected);
+            lineViewTransform?.UpdateSelection(IsSelected);
             if (pictureViewTransform != lineViewTransform)
             {
-                pictureViewTransform?.UpdateSelection(mSelected);
+                pictureViewTransform?.UpdateSelection(IsSelected);
             }
             SetMaterial(false);
         }
@@ -463,7 +459,7 @@ namespace IXRARIX.UI.Graphics
         public virtual void SetMaterial(bool highlight = false)
         {
             Brush brush = highlight ? Preferences?.HighlightedBrush
-                        : mSelected ? Preferences?.SelectedBrush
+                        : IsSelected ? Preferences?.SelectedBrush
                         : DrawingBrush;
             myMaterial = new DiffuseMaterial(brush ?? Brushes.Gray);
             foreach (var visuals in new[] { pictureViewVisuals, lineViewVisuals }.Distinct())

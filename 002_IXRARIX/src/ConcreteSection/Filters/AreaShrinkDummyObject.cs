@@ -1,0 +1,10 @@
+namespace IXRARIX.ConcreteSection.Filters
+{
+    /// <summary>
+    /// Names the kind of object a change of the area vertex settings of the model filter is about, for the filter
+    /// change the views hear.
+    /// </summary>
+    public class AreaShrinkDummyObject
+    {
+    }
+}
