@@ -1,5 +1,4 @@
 using IXRARIX.UI.Graphics;
-using IXRARIX.ConcreteSection.Management.CS;
 
 namespace IXRARIX.ConcreteSection.Graphics.Layers.Model
 {
