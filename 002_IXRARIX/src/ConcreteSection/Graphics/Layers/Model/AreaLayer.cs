@@ -14,6 +14,24 @@ namespace IXRARIX.ConcreteSection.Graphics.Layers.Model
 	{
 		public readonly GraphicObjectLayer VertexGroup;
 		public readonly GraphicObjectLayer AreasGroup;
+
+		/// <summary>
+		/// Vertices and areas make their visuals in this layer's groups; the vertex group shows
+		/// while the model filter shows area vertices.
+		/// </summary>
+		public AreaLayer(GraphicObjectLayer parent)
+			: base("Areas", parent)
+		{
+			VertexGroup = new GraphicObjectLayer("Vertices", this, Filters.ModelFilter.Filter, nameof(Filters.ModelFilter.ShowAreaVertices));
+			AreasGroup = new GraphicObjectLayer("Area Boundaries", this);
+			AddChildLayer(VertexGroup);
+			AddChildLayer(AreasGroup);
+			VertexGroup.UpdateVisibility();
+			AreasGroup.UpdateVisibility();
+			Filters.ModelFilter.Filter.PropertyChanged += Filter_PropertyChanged;
+			Vertex.GraphicsFactory = MakeVertexVisual;
+			Area.GraphicsFactory = MakeAreaVisual;
+		}
 		#region Controller Notifications - Hear about the things that happens.
 		private void Filter_PropertyChanged(object sender, PropertyChangedEventArgs e)
 		{

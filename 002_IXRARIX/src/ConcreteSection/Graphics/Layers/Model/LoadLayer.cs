@@ -12,6 +12,16 @@ namespace IXRARIX.ConcreteSection.Graphics.Layers.Model
 	public class LoadLayer : GraphicObjectLayer
 	{
 		private string serviceCase;
+
+		/// <summary>
+		/// A layer of the loads of one service case, shown while the model filter's setting named
+		/// by visibleProperty is on.
+		/// </summary>
+		public LoadLayer(string name, ServiceCase sc, GraphicObjectLayer parent, string visibleProperty)
+			: base(name, parent, ModelFilter.Filter, visibleProperty)
+		{
+			serviceCase = sc.Name;
+		}
 		public string ServiceCase
 		{
 			get

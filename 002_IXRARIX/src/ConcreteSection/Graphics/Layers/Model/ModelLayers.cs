@@ -64,6 +64,33 @@ namespace IXRARIX.ConcreteSection.Graphics.Layers.Model
         public Action DrawColumnLines;
 
         /// <summary>
+        /// The model's layers, each shown in this one. Reinforcement and loads make their visuals
+        /// here when first drawn; the mesh shows while the model filter shows it.
+        /// </summary>
+        public ModelLayers()
+            : base("Model", null, ModelFilter.Filter)
+        {
+            mNodeLayer = new NodeLayer();
+            mSupportLayer = new SupportLayer();
+            mAreaLayer = new AreaLayer(this);
+            mReinforcementLayer = new ReinforcementLayer();
+            mColumnLineLayer = new ColumnLineLayer();
+            foreach (GraphicObjectLayer layer in new GraphicObjectLayer[] { mNodeLayer, mSupportLayer, mAreaLayer, mReinforcementLayer, mColumnLineLayer })
+            {
+                AddChildLayer(layer);
+                Children.Add(layer);
+            }
+            MeshPlatesGroup = new GraphicObjectLayer("Meshed Plates", this, ModelFilter.Filter, nameof(ModelFilter.ShowMesh));
+            AddChildLayer(MeshPlatesGroup);
+            MeshPlatesGroup.UpdateVisibility();
+            mMeshVisuals = new MeshedPlateVisuals(null, MeshPlatesGroup);
+            mServiceCaseLayers = new List<ServiceCaseLayer>();
+            Reinforcement.GraphicsFactory = AddReinforcement;
+            Load.GraphicsFactory = AddLoad;
+            DrawColumnLines = DoDrawColumnLines;
+        }
+
+        /// <summary>
         /// Only a change to the visible service case with a non-null value is handled here, and it
         /// returns early so the base handler never sees it; a null visible case falls through to
         /// the base handler.

@@ -19,6 +19,20 @@ namespace IXRARIX.ConcreteSection.Graphics.Layers.Model
 		private readonly PointLoadLayer mLoadPointLoadLayer;		
 		private readonly ModelLayers mModelLayersParent;
 
+		/// <summary>
+		/// ModelLayers shows the layer by its Visible; the point loads show inside it while loads
+		/// are shown.
+		/// </summary>
+		public ServiceCaseLayer(ServiceCase sc, ModelLayers parent)
+			: base(sc.Name, parent)
+		{
+			LoadCaseID = sc.ID;
+			mModelLayersParent = parent;
+			mLoadPointLoadLayer = new PointLoadLayer(sc, this);
+			AddChildLayer(mLoadPointLoadLayer);
+			mLoadPointLoadLayer.UpdateVisibility();
+		}
+
 		public void ClearLayers()
 		{
 			// Children are removed before handlers are unsubscribed.

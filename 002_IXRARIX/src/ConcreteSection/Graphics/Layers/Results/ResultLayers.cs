@@ -31,6 +31,30 @@ namespace IXRARIX.ConcreteSection.Graphics.Layers.Results
 		private ResultCase mResultCase;
 		private ConcreteResultVisual mConcreteResultVisual;
 		private Dictionary<string, ReinforcementResultVisual> mReinforcementResultVisuals;
+
+		/// <summary>
+		/// The concrete contour is keyed by the vertical bar and the reinforcement results by the
+		/// reinforcement bar; results make their visuals in this layer's groups when first drawn.
+		/// </summary>
+		public ResultLayers(ColorContourBar horizontalBar, VerticalColorContourBar verticalBar, VerticalColorContourBar sideBar, ColorContourBar reinforcementBar)
+			: base("Results", null, ResultFilter.Filter)
+		{
+			mConcreteColorBar = verticalBar;
+			mReinforcementColorBar = reinforcementBar;
+			mConcreteBrushHandler = ConcreteRangeSliderChanged;
+			mReinforcementBrushHandler = ReinforcementRangeSliderChanged;
+			mConcreteColorBar.VerticalLinearGradientBrushChanged += mConcreteBrushHandler;
+			mReinforcementColorBar.LinearGradientBrushChanged += mReinforcementBrushHandler;
+			mConcreteResultLayer = new GraphicObjectLayer("Concrete Results", this, ResultFilter.Filter, nameof(ResultFilter.ShowConcrete));
+			mReinforcementResultLayer = new GraphicObjectLayer("Reinforcement Results", this, ResultFilter.Filter, nameof(ResultFilter.ShowReinforcement));
+			AddChildLayer(mConcreteResultLayer);
+			AddChildLayer(mReinforcementResultLayer);
+			mConcreteResultLayer.UpdateVisibility();
+			mReinforcementResultLayer.UpdateVisibility();
+			mReinforcementResultVisuals = new Dictionary<string, ReinforcementResultVisual>();
+			ReinforcementResult.GraphicsFactory = SetReinforcementResultVisual;
+			ConcreteResult.GraphicsFactory = SetConcreteResultVisual;
+		}
 		/// <summary>
 		/// Legend toggles only change bar visibility; any other filter change is routed to the
 		/// diagram update once a result case is set, and to the base layer before that.
