@@ -18,6 +18,11 @@ namespace IXRARIX.Core.Utility
         public static IEnumerable<T> Enumerate<T>(params T[] items) => items.AsEnumerable();
 
         /// <summary>
+        /// The items as a plain sequence; the extension form of Enumerate, for an array in hand.
+        /// </summary>
+        public static IEnumerable<T> Enumerate<T>(this IEnumerable<T> items) => items;
+
+        /// <summary>
         /// The head followed by the tail.
         /// </summary>
         public static IEnumerable<T> cons<T>(T head, IEnumerable<T> tail) => head.SequenceOne().Concat(tail);

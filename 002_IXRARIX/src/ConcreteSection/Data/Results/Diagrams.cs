@@ -2,6 +2,7 @@ using System;
 using IXRARIX.Core.Interfaces;
 using IXRARIX.Core.Utility;
 using IXRARIX.ConcreteSection.Data.Analysis;
+using IXRARIX.Data;
 
 namespace IXRARIX.ConcreteSection.Data.Results {
     /// <summary>

@@ -10,7 +10,6 @@ using System.Linq;
 using System.IO;
 using IXRARIX.Core.Utility;
 
-using IXRARIX.ConcreteSection.Data.Main.UserData;
 
 namespace IXRARIX.ConcreteSection.Data.Structure
 {
