@@ -12,6 +12,9 @@ namespace IXRARIX.ConcreteSection.Data.Results {
         public Result( String name )
             : base( name ) {}
 
+        protected Result( Result toCopy )
+            : base( toCopy ) {}
+
         /// <summary>
         /// Returning null means the result is valid. Results come from the analysis, so there are
         /// no user entries to check.
@@ -35,6 +38,14 @@ namespace IXRARIX.ConcreteSection.Data.Results {
             Debugging.AssertObject( obj, "modelObject sent to Result" );
 
             mModelObject = obj;
+        }
+
+        /// <summary>
+        /// The copy belongs to the model object of the same ID in reference (a cloned model).
+        /// </summary>
+        protected Result( Core.Interfaces.IReadReference reference, Result<ModelType> toClone )
+            : base( toClone ) {
+            mModelObject = reference.FindObjectByID<ModelType>( toClone.ModelObject.ID );
         }
 
         /// <summary>
@@ -81,6 +92,14 @@ namespace IXRARIX.ConcreteSection.Data.Results {
         /// Added this as the area does not know about ConcreteResult, so it's graphics can't be built.
         /// </summary>
         public static Action<ConcreteResult> GraphicsFactory;
+
+        /// <summary>
+        /// The concrete's stresses and strains under one load, belonging to the first area.
+        /// </summary>
+        public ConcreteResult( System.Collections.Generic.IReadOnlyList<Structure.Area> areas, LoadResult core )
+            : base( "Concrete", PickArea( areas ) ) {
+            mCore = core;
+        }
 
         #region Graphics
 

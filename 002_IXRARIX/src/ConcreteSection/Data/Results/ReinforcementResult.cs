@@ -21,6 +21,15 @@ namespace IXRARIX.ConcreteSection.Data.Results
 
 		private readonly IReadOnlyList<RebarResult> mPlateResults;
 
+		/// <summary>
+		/// The stresses and strains of one bar's plates under one load.
+		/// </summary>
+		public ReinforcementResult(Reinforcement bar, IEnumerable<RebarResult> plates)
+			: base(bar.Name, bar)
+		{
+			mPlateResults = plates.ToImmutableList();
+		}
+
 		public ReinforcementResult DeepClone(IReadReference reference)
 		{
 			return new ReinforcementResult(reference, this);
