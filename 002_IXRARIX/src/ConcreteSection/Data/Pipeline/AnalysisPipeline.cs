@@ -2,13 +2,9 @@ using IXRARIX.Core;
 using IXRARIX.Core.Pipeline;
 using IXRARIX.Core.Units;
 using IXRARIX.Core.Utility;
-using IXRARIX.IXRARIXStudio.Viewport.Viewer;
-using IXRARIX.IXRARIXStudio.Viewport.Viewer.Methods;
-using ConcreteSection.Model.Methods;
 using System;
 using System.Threading;
 using System.Threading.Tasks;
-using System.Windows;
 namespace IXRARIX.ConcreteSection.Data.Pipeline
 {
     /// <summary>

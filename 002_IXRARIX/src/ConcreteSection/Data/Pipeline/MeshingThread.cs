@@ -1,5 +1,4 @@
 using IXRARIX.Core;
-using IXRARIX.Core.Collections;
 using IXRARIX.Core.Pipeline;
 using IXRARIX.Core.Utility;
 using IXRARIX.ConcreteSection.Data.Meshing;
