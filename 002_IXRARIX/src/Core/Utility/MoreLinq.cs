@@ -23,6 +23,17 @@ namespace IXRARIX.Core.Utility
         public static IEnumerable<T> Enumerate<T>(this IEnumerable<T> items) => items;
 
         /// <summary>
+        /// Adds every item, for collections (a set) that have no AddRange of their own.
+        /// </summary>
+        public static void AddRange<T>(this ICollection<T> collection, IEnumerable<T> items)
+        {
+            foreach (var item in items)
+            {
+                collection.Add(item);
+            }
+        }
+
+        /// <summary>
         /// The head followed by the tail.
         /// </summary>
         public static IEnumerable<T> cons<T>(T head, IEnumerable<T> tail) => head.SequenceOne().Concat(tail);

@@ -29,6 +29,17 @@ namespace IXRARIX.ConcreteSection.Data.Structure
             return ShapeDatabase.DB.FindShape("#8", true, true);
         }
         public static Steel DefaultSteelMaterial => MaterialDatabase.DB.MaterialFromPath("IXRARIX\\Steel\\ASTM A615 Grade 60") as Steel;
+        /// <summary>
+        /// A #8 bar of the default steel, until a project file's section is read in.
+        /// </summary>
+        public ReinforcementSection()
+            : this(GetEight())
+        {
+        }
+        public ReinforcementSection(ReinforcementSection toCopy)
+            : this(toCopy.mShape, toCopy.mSteel)
+        {
+        }
         public ReinforcementSection(ISection shape)
         {
             Debugging.AssertObject(shape, "shape sent to ReinforcementSection");
