@@ -153,6 +153,32 @@ namespace IXRARIX.Core.Units
         /// </summary>
         public static IEnumerable<string> unitOptionNames(ETUnit unit) => sOptions[unit].Select(o => o.Name);
 
+        /// <summary>
+        /// The quantities that have display units.
+        /// </summary>
+        public static IEnumerable<ETUnit> Quantities => sOptions.Keys;
+
+        /// <summary>
+        /// The display unit the named unit style chooses for the quantity.
+        /// </summary>
+        public static string styleUnitName(ETUnit unit, string style)
+        {
+            var options = sOptions[unit];
+            return options[Math.Min(Math.Max(Array.IndexOf(sStyleNames, style), 0), options.Length - 1)].Name;
+        }
+
+        /// <summary>
+        /// Makes the named unit the quantity's display unit, until the unit style is set again.
+        /// </summary>
+        public static void SetDisplayUnit(ETUnit unit, string unitName)
+        {
+            var option = Find(unit, unitName);
+            if (option == null)
+                throw new ArgumentException("Unknown unit " + unitName + " for " + unit);
+            lock (sCurrent)
+                sCurrent[unit] = option;
+        }
+
         #endregion
 
         #region Formatting
@@ -164,7 +190,7 @@ namespace IXRARIX.Core.Units
 
         /// <summary>
         /// Writes an internal value in the current display unit. digits is the number of decimals
-        /// (the display unit's default when negative); NICE_UNIT drops trailing zeros.
+        /// (the display unit's default, plus DisplayPrecision.ExtraDecimals, when negative); NICE_UNIT drops trailing zeros.
         /// </summary>
         public static string show(ETUnit unit, double value, ETUnitFormat format, int digits, ETShowUnit showUnit)
         {
@@ -178,7 +204,7 @@ namespace IXRARIX.Core.Units
                 text = v.ToString("0." + new string('#', digits < 0 ? 3 : digits) + "E+0", CultureInfo.CurrentCulture);
             else
             {
-                int decimals = digits < 0 ? option.Decimals : digits;
+                int decimals = digits < 0 ? option.Decimals + Support.DisplayPrecision.ExtraDecimals : digits;
                 // A value that rounds to zero is written without a minus sign.
                 if (Math.Round(v, Math.Min(decimals, 15)) == 0.0)
                     v = 0.0;
