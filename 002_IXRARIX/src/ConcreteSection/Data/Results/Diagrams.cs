@@ -2,6 +2,7 @@ using System;
 using IXRARIX.Core.Interfaces;
 using IXRARIX.Core.Utility;
 using IXRARIX.ConcreteSection.Data.Analysis;
+using IXRARIX.Data;
 
 namespace IXRARIX.ConcreteSection.Data.Results {
     /// <summary>
@@ -10,6 +11,9 @@ namespace IXRARIX.ConcreteSection.Data.Results {
     public abstract class Result : IXRARIX.Data.BaseData {
         public Result( String name )
             : base( name ) {}
+
+        protected Result( Result toCopy )
+            : base( toCopy ) {}
 
         /// <summary>
         /// Returning null means the result is valid. Results come from the analysis, so there are
@@ -34,6 +38,14 @@ namespace IXRARIX.ConcreteSection.Data.Results {
             Debugging.AssertObject( obj, "modelObject sent to Result" );
 
             mModelObject = obj;
+        }
+
+        /// <summary>
+        /// The copy belongs to the model object of the same ID in reference (a cloned model).
+        /// </summary>
+        protected Result( Core.Interfaces.IReadReference reference, Result<ModelType> toClone )
+            : base( toClone ) {
+            mModelObject = reference.FindObjectByID<ModelType>( toClone.ModelObject.ID );
         }
 
         /// <summary>
@@ -80,6 +92,14 @@ namespace IXRARIX.ConcreteSection.Data.Results {
         /// Added this as the area does not know about ConcreteResult, so it's graphics can't be built.
         /// </summary>
         public static Action<ConcreteResult> GraphicsFactory;
+
+        /// <summary>
+        /// The concrete's stresses and strains under one load, belonging to the first area.
+        /// </summary>
+        public ConcreteResult( System.Collections.Generic.IReadOnlyList<Structure.Area> areas, LoadResult core )
+            : base( "Concrete", PickArea( areas ) ) {
+            mCore = core;
+        }
 
         #region Graphics
 
