@@ -76,6 +76,12 @@ namespace IXRARIX.Core.Engineering.Integration {
 		public readonly double B;
 		public readonly double C;
 		public readonly double D;
+		public QuadResult(double a, double b, double c, double d) {
+			A = a;
+			B = b;
+			C = c;
+			D = d;
+		}
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public QuadResult With(int index, double value) {
 			// A value within 1e-10 of the current one returns the same instance, so callers can

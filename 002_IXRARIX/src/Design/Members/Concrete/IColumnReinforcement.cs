@@ -1,5 +1,4 @@
 using System;
-using IXRARIX.Core.Data;
 using BinaryWriter = System.IO.BinaryWriter;
 using IXRARIX.Data.Shapes;
 

@@ -9,6 +9,12 @@ namespace IXRARIX.Design.Members.Steel
             public double HorizontalShear { get;  }
 
             public int StudsRequired { get;  }
+
+            public Connection (double horizontalShear, int studsRequired)
+            {
+                HorizontalShear = horizontalShear;
+                StudsRequired = studsRequired;
+            }
         }
 
         public double Itr { get; }
@@ -18,6 +24,13 @@ namespace IXRARIX.Design.Members.Steel
         public Connection PartiallyComposite { get; }
 
         public bool PartialCompositeAllowed => PartiallyComposite != null;
+
+        public CompositeDetails (double itr, Connection fullyComposite, Connection partiallyComposite)
+        {
+            Itr = itr;
+            FullyComposite = fullyComposite;
+            PartiallyComposite = partiallyComposite;
+        }
 
         /// <summary>
         /// Combines two results into a governing envelope; if only one result exists it is returned
