@@ -13,7 +13,7 @@ using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.ConcreteSection.Data.Results;
 using IXRARIX.ConcreteSection.Filters;
 using IXRARIX.ConcreteSection.Graphics;
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.Core.Units;
 using IXRARIX.Core.Utility;
 using IXRARIX.UI.Utilities;
@@ -32,8 +32,8 @@ namespace IXRARIX.ConcreteSection.Controls {
         private bool mMyChange = false;
         private Action mUnitsChange;
         private int mRibbonIndex = 0;
-        private readonly BitmapImage mUndoIcon = new BitmapImage(new Uri("pack://application:,,,/ConcreteSection;component/Controls/RibbonImages/20x20/Undo20.png"));
-        private readonly BitmapImage mRedoIcon = new BitmapImage(new Uri("pack://application:,,,/ConcreteSection;component/Controls/RibbonImages/20x20/Redo20.png"));
+        private readonly BitmapImage mUndoIcon = new BitmapImage(new Uri("pack://application:,,,/IXRARIX.ConcreteSection;component/Controls/RibbonImages/20x20/Undo20.png"));
+        private readonly BitmapImage mRedoIcon = new BitmapImage(new Uri("pack://application:,,,/IXRARIX.ConcreteSection;component/Controls/RibbonImages/20x20/Redo20.png"));
         #region constructors
         /// <summary>
         /// DataContext is set to this control before InitializeComponent, so the XAML bindings
@@ -141,7 +141,7 @@ namespace IXRARIX.ConcreteSection.Controls {
         /// <summary>
         /// determines if the case selector is visible
         /// </summary>
-        public System.Windows.Visibility ServiceCaseVisibility => (GraphicsViewport.ActiveViewType == CSGraphicMode.SERVICE_MODEL)
+        public System.Windows.Visibility ServiceCaseVisibility => (GraphicsViewport.ActiveViewType == CSGraphicMode.Model)
             ? Visibility.Visible
             : Visibility.Collapsed;
 
@@ -153,8 +153,7 @@ namespace IXRARIX.ConcreteSection.Controls {
             get
             {
                 CSGraphicMode graphicMode = GraphicsViewport.ActiveViewType;
-                return (graphicMode == CSGraphicMode.RESULT_MODEL_PRIMARY 
-                    || graphicMode == CSGraphicMode.RESULT_MODEL_BOTH)
+                return (graphicMode == CSGraphicMode.Results)
                     ? Visibility.Visible
                     : Visibility.Collapsed;
             }

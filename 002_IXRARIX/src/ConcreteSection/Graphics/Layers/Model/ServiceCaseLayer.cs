@@ -3,7 +3,7 @@ using IXRARIX.UI.Graphics;
 using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.ConcreteSection.Controls;
 using IXRARIX.ConcreteSection.Filters;
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.Core.Engineering;
 using IXRARIX.Core.Utility;
 
@@ -18,6 +18,20 @@ namespace IXRARIX.ConcreteSection.Graphics.Layers.Model
 
 		private readonly PointLoadLayer mLoadPointLoadLayer;		
 		private readonly ModelLayers mModelLayersParent;
+
+		/// <summary>
+		/// ModelLayers shows the layer by its Visible; the point loads show inside it while loads
+		/// are shown.
+		/// </summary>
+		public ServiceCaseLayer(ServiceCase sc, ModelLayers parent)
+			: base(sc.Name, parent)
+		{
+			LoadCaseID = sc.ID;
+			mModelLayersParent = parent;
+			mLoadPointLoadLayer = new PointLoadLayer(sc, this);
+			AddChildLayer(mLoadPointLoadLayer);
+			mLoadPointLoadLayer.UpdateVisibility();
+		}
 
 		public void ClearLayers()
 		{
@@ -42,7 +56,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Layers.Model
 			get
 			{
 				// When in model mode
-				if (GraphicsViewport.ActiveViewType == IXRARIX.ConcreteSection.Controls.CSGraphicMode.ModelActive)
+				if (GraphicsViewport.ActiveViewType == IXRARIX.ConcreteSection.Controls.CSGraphicMode.Model)
 				{
 					// if the ViseServiceCase is not null, AND
 					if (ModelFilter.Filter.VisibleServiceCase != null &&
