@@ -78,6 +78,17 @@ namespace IXRARIX.UI.Graphics
             }
         }
 
+        /// <summary>
+        /// Which material a visual was last given.
+        /// </summary>
+        public enum CurrentMaterialState
+        {
+            UnAssigned,
+            Normal,
+            Selected,
+            Highlighted,
+        }
+
         #endregion
 
         #region Static Fields
@@ -100,9 +111,16 @@ namespace IXRARIX.UI.Graphics
         protected GraphicObjectLayer myLayer;
         protected Material myMaterial;
 
-        protected ModelVisual3D pictureViewVisuals = new ModelVisual3D();
-        protected ModelVisual3D lineViewVisuals = new ModelVisual3D();
+        /// <summary>
+        /// The models of each view; a visual may use one group for both.
+        /// </summary>
+        protected Model3DGroup pictureViewVisuals = new Model3DGroup();
+        protected Model3DGroup lineViewVisuals = new Model3DGroup();
         protected GeometryModel3D pictureViewLines;
+        protected GeometryModel3D pictureViewObject;
+        protected GeometryModel3D lineViewPlane;
+        protected CurrentMaterialState materialState = CurrentMaterialState.UnAssigned;
+        private bool mNoPixelScale;
         protected VisualTransform pictureViewTransform;
         protected VisualTransform lineViewTransform;
 
@@ -196,6 +214,11 @@ namespace IXRARIX.UI.Graphics
 
         public virtual string FlyOverText => null;
 
+        /// <summary>
+        /// Whether the mouse over the visual shows its fly-over text.
+        /// </summary>
+        public virtual bool CanHaveFlyBy => true;
+
         protected virtual Brush DrawingBrush => Preferences?.NormalBrush ?? Brushes.Gray;
 
         protected virtual double DisplacementAmplificationFactor => 0;
@@ -247,8 +270,7 @@ namespace IXRARIX.UI.Graphics
         {
             foreach (var visual in AllVisuals())
             {
-                visual.lineViewTransform?.UpdatePixelSize(pixelSize);
-                visual.pictureViewTransform?.UpdatePixelSize(pixelSize);
+                visual.ApplyPixelSize(pixelSize);
             }
         }
 
@@ -462,13 +484,11 @@ namespace IXRARIX.UI.Graphics
                         : IsSelected ? Preferences?.SelectedBrush
                         : DrawingBrush;
             myMaterial = new DiffuseMaterial(brush ?? Brushes.Gray);
-            foreach (var visuals in new[] { pictureViewVisuals, lineViewVisuals }.Distinct())
+            materialState = highlight ? CurrentMaterialState.Highlighted : IsSelected ? CurrentMaterialState.Selected : CurrentMaterialState.Normal;
+            AssignMaterial(pictureViewVisuals);
+            if (lineViewVisuals != pictureViewVisuals)
             {
-                if (visuals.Content != null) AssignMaterial(visuals.Content);
-                foreach (var child in visuals.Children.OfType<ModelVisual3D>())
-                {
-                    if (child.Content != null) AssignMaterial(child.Content);
-                }
+                AssignMaterial(lineViewVisuals);
             }
         }
 
@@ -483,7 +503,7 @@ namespace IXRARIX.UI.Graphics
                 return;
             }
             myMaterial = new DiffuseMaterial(brush);
-            if (pictureViewVisuals.Content != null) AssignMaterial(pictureViewVisuals.Content);
+            AssignMaterial(pictureViewVisuals);
         }
 
         /// <summary>
@@ -522,10 +542,11 @@ namespace IXRARIX.UI.Graphics
         {
             bool lines = DrawingQuality == GraphicObjectLayer.DrawingQualityType.LINE_VIEW_QUALITY ||
                          DrawingQuality == GraphicObjectLayer.DrawingQualityType.TRANSPARENT_LINE_VIEW_QUALITY;
-            ModelVisual3D wanted = lines ? lineViewVisuals : pictureViewVisuals;
-            if (Children.Count == 1 && Children[0] == wanted) return;
-            Children.Clear();
-            Children.Add(wanted);
+            Model3DGroup wanted = lines ? lineViewVisuals : pictureViewVisuals;
+            if (Content != wanted)
+            {
+                Content = wanted;
+            }
         }
 
         /// <summary>
@@ -534,15 +555,53 @@ namespace IXRARIX.UI.Graphics
         /// </summary>
         protected virtual void SetTransformation(ETGraphicChangeType type = ETGraphicChangeType.Everything)
         {
+            ApplyPixelSize(PixelSize);
             if (lineViewTransform != null)
             {
-                lineViewTransform.UpdatePixelSize(PixelSize);
                 lineViewVisuals.Transform = lineViewTransform.Transform;
             }
             if (pictureViewTransform != null)
             {
-                pictureViewTransform.UpdatePixelSize(PixelSize);
                 pictureViewVisuals.Transform = pictureViewTransform.Transform;
+            }
+        }
+
+        /// <summary>
+        /// Enters the visual in its layer if it is not there yet.
+        /// </summary>
+        protected void AddIfNotInLayer()
+        {
+            if (myLayer != null && !myLayer.Children.Contains(this))
+            {
+                myLayer.Children.Add(this);
+            }
+        }
+
+        /// <summary>
+        /// Drops the pixel scale of the geometry of a visual whose geometry is already built in
+        /// model units.
+        /// </summary>
+        protected void ClearPixelTransformations()
+        {
+            mNoPixelScale = true;
+            ApplyPixelSize(1);
+        }
+
+        /// <summary>
+        /// Adds the positions and triangles of part to whole (made when null).
+        /// </summary>
+        protected static void MergeMeshGeometries(MeshGeometry3D part, ref MeshGeometry3D whole)
+        {
+            if (whole == null) whole = new MeshGeometry3D();
+            if (part == null) return;
+            int first = whole.Positions.Count;
+            foreach (Point3D p in part.Positions)
+            {
+                whole.Positions.Add(p);
+            }
+            foreach (int i in part.TriangleIndices)
+            {
+                whole.TriangleIndices.Add(first + i);
             }
         }
 
@@ -582,6 +641,13 @@ namespace IXRARIX.UI.Graphics
         }
 
         #endregion
+
+        private void ApplyPixelSize(double pixelSize)
+        {
+            double size = mNoPixelScale ? 1 : pixelSize;
+            lineViewTransform?.UpdatePixelSize(size);
+            pictureViewTransform?.UpdatePixelSize(size);
+        }
 
         private void Detach()
         {
