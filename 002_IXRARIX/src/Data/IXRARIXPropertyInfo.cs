@@ -22,7 +22,7 @@ namespace IXRARIX.Data
         bool HasUnits { get; }
         string UnitLabel { get; }
         IntValueRange IntRange { get; }
-        IReadOnlyDictionary<string, Enum> DropDownOptions { get; }
+        IReadOnlyDictionary<string, System.Enum> DropDownOptions { get; }
         IReadOnlyList<string> StringDropDownOptions { get; }
 
         /// <summary>

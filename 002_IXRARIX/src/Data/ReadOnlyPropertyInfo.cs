@@ -33,7 +33,7 @@ namespace IXRARIX.Data
         public bool HasUnits => false;
         public string UnitLabel => null;
         public IntValueRange IntRange => null;
-        public IReadOnlyDictionary<string, Enum> DropDownOptions => null;
+        public IReadOnlyDictionary<string, System.Enum> DropDownOptions => null;
         public IReadOnlyList<string> StringDropDownOptions => null;
 
         /// <summary>

@@ -57,7 +57,7 @@ namespace IXRARIX.Data
         /// <summary>
         /// Display texts of the values of an enum property, or null to show the enum names.
         /// </summary>
-        public virtual IReadOnlyDictionary<string, Enum> EnumConverter(string propertyName)
+        public virtual IReadOnlyDictionary<string, System.Enum> EnumConverter(string propertyName)
         {
             return null;
         }
@@ -125,7 +125,7 @@ namespace IXRARIX.Data
                     return Unit.show(units.Unit, d, format, digits, showUnit ? ETShowUnit.SHOW_UNIT : ETShowUnit.NO_UNIT);
                 case bool b when propertyInfo.GetCustomAttribute<BooleanTextAttribute>() is BooleanTextAttribute text:
                     return b ? text.TrueText : text.FalseText;
-                case Enum e when EnumConverter(propertyName) is IReadOnlyDictionary<string, Enum> names:
+                case System.Enum e when EnumConverter(propertyName) is IReadOnlyDictionary<string, System.Enum> names:
                     return names.FirstOrDefault(n => Equals(n.Value, e)).Key ?? e.ToString();
                 default:
                     return value.ToString();

@@ -35,7 +35,7 @@ namespace IXRARIX.Data.Management
 
         public static string ProductName => Product.Information.Name;
 
-        public static int MajorVersion => Product.Information.MajorVersion;
+        public static string MajorVersion => Product.Information.MajorVersion.ToString();
 
         #region Program overrides
 
