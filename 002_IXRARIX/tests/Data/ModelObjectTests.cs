@@ -132,6 +132,25 @@ namespace IXRARIX.ConcreteSection.Tests.Data
             Assert.Null(lines.Check());
         }
 
+        [Fact]
+        public void SelectedBoundariesMergeIntoTheirUnionAndTheGapBecomesAHole()
+        {
+            // A U of three squares closed by a fourth leaves a 10 x 10 gap in the middle.
+            var squares = new[] { (0, 0), (10, 0), (20, 0), (20, 10), (20, 20), (10, 20), (0, 20), (0, 10) }
+                .Select((c, i) => new Area("B" + i, Corners((c.Item1, c.Item2), (c.Item1 + 10, c.Item2), (c.Item1 + 10, c.Item2 + 10), (c.Item1, c.Item2 + 10))))
+                .ToList();
+            squares.ForEach(a => a.PrivateProjectSelect(SelectAction.Select));
+            var holes = new List<IPolygon3D>();
+            var change = new Change(ChangeType.Data);
+
+            Merger.Merge(Enumerable.Empty<Vertex>(), squares, 0.01, (p, c) => new Vertex("v", p), (h, c) => { holes.Add(h); return true; }, change);
+
+            Assert.Null(change.ErrorMsg);
+            Assert.Equal(900, squares[0].NetArea, 9);
+            Assert.Equal(7, change.Removed.Count());
+            Assert.Equal(100, Assert.Single(holes).Area, 9);
+        }
+
         private class Collection<T> : ManagingCollection<T> where T : BaseData, new()
         {
             public Collection() : base(typeof(T).Name) { }
