@@ -582,7 +582,7 @@ namespace IXRARIX.ConcreteSection.Data
         public Change AddReinforcement(IPoint3D p1)
         {
             var change = StartModelChange();
-            mModel.AddReinforcement(p1, change, null);
+            mModel.AddReinforcement(p1, change, (Reinforcement)null);
             FinishModelChange(change);
             return change;
         }
