@@ -40,7 +40,7 @@ namespace IXRARIX.ConcreteSection.Tests.Data
         {
             Assert.True(mController.NewProject());
             Assert.True(mController.AddRectangle(0, 0, 12, 20));
-            var path = Path.Combine(mFolder, "Column.tsp");
+            var path = Path.Combine(mFolder, "Column.csp");
 
             Assert.True(mController.SaveProjectAs(path));
             Assert.True(mController.OpenProject(path));
@@ -102,7 +102,7 @@ namespace IXRARIX.ConcreteSection.Tests.Data
         [Fact]
         public void OpeningAFileThatIsNotAProjectFails()
         {
-            var path = Path.Combine(mFolder, "Notes.tsp");
+            var path = Path.Combine(mFolder, "Notes.csp");
             File.WriteAllText(path, "just some text that is not a project");
 
             Assert.False(mController.OpenProject(path));
@@ -128,7 +128,7 @@ namespace IXRARIX.ConcreteSection.Tests.Data
 
         private class TestController : Controller<TestProject, Change>
         {
-            public static string FileExtension => ".tsp";
+            public static string FileExtension => ".csp";
 
             public TestProject Project => mCurrentProject;
 
