@@ -9,7 +9,7 @@ using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Reporting;
 using IXRARIX.ConcreteSection.Filters;
 using IXRARIX.ConcreteSection.Graphics;
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.Core.Utility;
 using IXRARIX.Data;
 using IXRARIX.Data.Report;

@@ -7,7 +7,7 @@ using System.Windows.Controls;
 using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Graphics;
 using IXRARIX.ConcreteSection.Inspectors;
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.Core.Utility;
 using IXRARIX.Core.Utility.Reflection;
 using IXRARIX.Data;

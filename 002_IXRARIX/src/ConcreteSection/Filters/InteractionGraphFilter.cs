@@ -7,7 +7,7 @@ using Gigasoft.ProEssentials.Enums;
 using IXRARIX.Data;
 using IXRARIX.Core.Utility.Reflection;
 using IXRARIX.ConcreteSection.Controls;
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.ConcreteSection.Graphics.Views;
 using ETUnit = IXRARIX.Core.Units.ETUnit;
 using Results = IXRARIX.ConcreteSection.Data.Results;

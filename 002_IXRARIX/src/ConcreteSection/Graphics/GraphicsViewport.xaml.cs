@@ -23,7 +23,7 @@ using IXRARIX.ConcreteSection.Filters;
 using IXRARIX.ConcreteSection.Graphics.Layers.Results;
 using IXRARIX.ConcreteSection.Graphics.Layers.Model;
 using IXRARIX.ConcreteSection.Management;
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.Core.Interfaces;
 using IXRARIX.Core.Licensing;
 using IXRARIX.Core.Utility;

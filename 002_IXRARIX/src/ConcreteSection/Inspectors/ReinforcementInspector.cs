@@ -2,7 +2,7 @@ using IXRARIX.ConcreteSection.Controls;
 using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.ConcreteSection.Inspectors.Load;
 using IXRARIX.ConcreteSection.Inspectors.Model;
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.ConcreteSection.Management.ViewModels.Model;
 using IXRARIX.Data;
 using IXRARIX.Data.Materials;

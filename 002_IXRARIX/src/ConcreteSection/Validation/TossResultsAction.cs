@@ -1,4 +1,4 @@
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.UI.Validation;
 
 namespace IXRARIX.ConcreteSection.Validation

@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using IXRARIX.ConcreteSection.Data.Analysis;
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.Core.Utility;
 
 namespace IXRARIX.ConcreteSection.Validation

@@ -38,7 +38,7 @@ using IXRARIX.Core;
 using IXRARIX.Core.Units;
 using System.Collections;
 using System.Runtime.CompilerServices;
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.ConcreteSection.Data.Exceptions;
 using IXRARIX.ConcreteSection.Data.Structure.Exceptions;
 

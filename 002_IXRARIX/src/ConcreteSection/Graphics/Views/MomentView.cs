@@ -9,7 +9,7 @@ using Gigasoft.ProEssentials.Enums;
 using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Analysis;
 using IXRARIX.ConcreteSection.Data.Results;
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.Core.Units;
 using IXRARIX.UI.Graphics.Plotting;
 

@@ -8,7 +8,7 @@ using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Analysis;
 using IXRARIX.ConcreteSection.Data.Results;
 using IXRARIX.ConcreteSection.Graphics.ViewModels;
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.ConcreteSection.Reports;
 
 using IXRARIX.Data.Preferences;

@@ -4,7 +4,7 @@ using IXRARIX.Data;
 using IXRARIX.Core.Interfaces;
 using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.ConcreteSection.Inspectors.Model.Properties;
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.ConcreteSection.Management.ViewModels.Model;
 using IXRARIX.UI.Inspector;
 

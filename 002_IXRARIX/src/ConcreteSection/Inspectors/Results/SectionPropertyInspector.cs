@@ -3,7 +3,7 @@ using System.ComponentModel;
 using System.Linq;
 using IXRARIX.Data;
 using IXRARIX.ConcreteSection.Management.ViewModels.Results;
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.ConcreteSection.Data.Results;
 using IXRARIX.UI.Inspector;
 using IXRARIX.Core.Utility.Reporting;

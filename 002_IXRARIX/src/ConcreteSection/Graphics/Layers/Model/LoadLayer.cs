@@ -2,7 +2,7 @@ using IXRARIX.UI.Graphics;
 using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.ConcreteSection.Controls;
 using IXRARIX.ConcreteSection.Filters;
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 
 namespace IXRARIX.ConcreteSection.Graphics.Layers.Model
 {

@@ -7,7 +7,7 @@ using IXRARIX.UI.Graphics;
 using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Model;
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 using ModelFilter = IXRARIX.ConcreteSection.Filters.ModelFilter;
 using ResultCase = IXRARIX.ConcreteSection.Data.Results.ResultCase;
 

@@ -1,5 +1,5 @@
 using IXRARIX.UI.Graphics;
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 
 namespace IXRARIX.ConcreteSection.Graphics.Layers.Model
 {

@@ -15,7 +15,7 @@ using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.ConcreteSection.Graphics.Layers.Results;
 using IXRARIX.ConcreteSection.Filters;
 using IXRARIX.ConcreteSection.Management;
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 using Controller = IXRARIX.ConcreteSection.Management.CS.Controller;
 using IXRARIX.ConcreteSection.Controls;
 using IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Model;

@@ -17,7 +17,7 @@ using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.ConcreteSection.Filters.ModelFilter;
 using IXRARIX.ConcreteSection.Graphics.Objects.DataObjects;
 using IXRARIX.ConcreteSection.Management;
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.ConcreteSection.Management.Operations;
 using IXRARIX.UI;
 using IXRARIX.UI.Graphics;

@@ -11,7 +11,7 @@ using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.ConcreteSection.Filters.ModelFilter;
 using IXRARIX.ConcreteSection.Graphics.Objects.DataObjects;
 using IXRARIX.ConcreteSection.Management;
-using IXRARIX.ConcreteSection.Management.CS;
+using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.ConcreteSection.Management.Operations;
 using IXRARIX.ConcreteSection.UI.Bars.Inquiries;
 using IXRARIX.UI;
