@@ -124,6 +124,20 @@ namespace IXRARIX.ConcreteSection.Tests.Data
             Assert.False(mController.IsProjectOpen);
         }
 
+        [Fact]
+        public void ACrashLeavesTheProjectForTheNextStartOnce()
+        {
+            mController.NewProject();
+            mController.AddRectangle(0, 0, 12, 20);
+
+            mController.ReportCrash(new InvalidOperationException("lost"));
+            var recovered = RecoveryFile.Instance.FindCrashProtectionProject(".csp");
+
+            Assert.Null(RecoveryFile.Instance.FindCrashProtectionProject(".csp"));
+            Assert.True(mController.OpenProject(recovered, false, false, false));
+            Assert.Single(mController.Project.Areas);
+        }
+
         #region Test project
 
         private class TestController : Controller<TestProject, Change>
