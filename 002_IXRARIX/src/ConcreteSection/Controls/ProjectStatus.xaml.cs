@@ -6,7 +6,7 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
-using static IXRARIX.ConcreteSection.Management.CS;
+using IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.ConcreteSection.WPF;
 using IXRARIX.Core.Utility;
 using IXRARIX.Data.Report;

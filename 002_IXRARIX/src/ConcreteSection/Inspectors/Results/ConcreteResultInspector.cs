@@ -3,7 +3,7 @@ using System.Linq;
 using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Results;
 using IXRARIX.ConcreteSection.Filters.ResultFilter;
-using static IXRARIX.ConcreteSection.Management.CS;
+using IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.ConcreteSection.Management.ViewModels.Results;
 using IXRARIX.Core.Utility;
 using IXRARIX.UI.Inspector;

@@ -2,7 +2,7 @@ using System.Collections.Generic;
 using System.Linq;
 using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Filters.ResultFilter;
-using static IXRARIX.ConcreteSection.Management.CS;
+using IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.ConcreteSection.Management.ViewModels.Results;
 using IXRARIX.Data;
 using IXRARIX.UI.Inspector;

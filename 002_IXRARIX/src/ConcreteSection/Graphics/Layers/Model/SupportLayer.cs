@@ -1,5 +1,5 @@
 using IXRARIX.UI.Graphics;
-using static IXRARIX.ConcreteSection.Management.CS;
+using IXRARIX.ConcreteSection.Management.CS;
 
 namespace IXRARIX.ConcreteSection.Graphics.Layers.Model
 {
