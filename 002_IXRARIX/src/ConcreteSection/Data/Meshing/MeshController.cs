@@ -351,7 +351,7 @@ namespace IXRARIX.ConcreteSection.Data.Meshing
                 {
                     AddSides(t);
                 }
-                MakeDelaunay(mSides.Keys.ToList());
+                MakeDelaunay(mSides.Keys.ToList(), new Stack<int>());
 
                 var work = new Stack<int>(Enumerable.Range(0, mTriangles.Count));
                 while (work.Count > 0)
@@ -368,9 +368,10 @@ namespace IXRARIX.ConcreteSection.Data.Meshing
             /// <summary>
             /// Flips the diagonal of every two triangles of one region whose corners lie on one
             /// another's circumcircle (Lawson's flips), so the ear clipping's slivers become the
-            /// fattest triangles the outline allows before any is cut.
+            /// fattest triangles the outline allows before any is cut. The triangles flipped are
+            /// pushed on flipped, to be looked at again.
             /// </summary>
-            private void MakeDelaunay(IEnumerable<(int, int)> sides)
+            private void MakeDelaunay(IEnumerable<(int, int)> sides, Stack<int> flipped)
             {
                 var work = new Stack<(int, int)>(sides);
                 while (work.Count > 0)
@@ -397,6 +398,8 @@ namespace IXRARIX.ConcreteSection.Data.Meshing
                     mTriangles[t2] = new[] { d, b, c };
                     AddSides(t1);
                     AddSides(t2);
+                    flipped.Push(t1);
+                    flipped.Push(t2);
                     work.Push(Key(a, d));
                     work.Push(Key(d, b));
                     work.Push(Key(b, c));
@@ -426,42 +429,41 @@ namespace IXRARIX.ConcreteSection.Data.Meshing
             /// </summary>
             private void Bisect(int t, Stack<int> work)
             {
-                var path = new Stack<int>();
-                path.Push(t);
-                while (path.Count > 0)
+                // Walk from t towards longer sides until a side is the longest of both its
+                // triangles; cut there. t itself goes back on the work, to be cut in a later round
+                // if it still needs it (the flips after a cut may have changed it).
+                int s = t;
+                var (a, b) = LongestSide(mTriangles[s]);
+                for (int n = Neighbour(s, a, b); n >= 0; n = Neighbour(s, a, b))
                 {
-                    int s = path.Peek();
-                    var (a, b) = LongestSide(mTriangles[s]);
-                    double length = SquaredLength(a, b);
-                    int n = mSides[Key(a, b)].FirstOrDefault(x => x != s, -1);
-                    if (n >= 0)
+                    var (c, d) = LongestSide(mTriangles[n]);
+                    if (SquaredLength(c, d) <= SquaredLength(a, b) * (1 + 1e-9))
                     {
-                        var (c, d) = LongestSide(mTriangles[n]);
-                        if (SquaredLength(c, d) > length * (1 + 1e-9))
-                        {
-                            path.Push(n);
-                            continue;
-                        }
+                        break;
                     }
-                    path.Pop();
-                    if (mTriangles.Count >= cMaximumElements)
-                    {
-                        throw new IXRARIXException("The mesh asked for has more than " + cMaximumElements + " elements.");
-                    }
-                    int m = Node(0.5 * (mX[a] + mX[b]), 0.5 * (mY[a] + mY[b]));
-                    var changed = new List<int>();
-                    foreach (int x in mSides[Key(a, b)].ToList())
-                    {
-                        changed.Add(x);
-                        changed.Add(Split(x, a, b, m));
-                    }
-                    MakeDelaunay(changed.SelectMany(x => Enumerable.Range(0, 3).Select(i => Key(mTriangles[x][i], mTriangles[x][(i + 1) % 3]))).ToList());
-                    foreach (int x in changed)
-                    {
-                        work.Push(x);
-                    }
+                    s = n;
+                    (a, b) = (c, d);
+                }
+                if (mTriangles.Count >= cMaximumElements)
+                {
+                    throw new IXRARIXException("The mesh asked for has more than " + cMaximumElements + " elements.");
+                }
+                int m = Node(0.5 * (mX[a] + mX[b]), 0.5 * (mY[a] + mY[b]));
+                var changed = new List<int>();
+                foreach (int x in mSides[Key(a, b)].ToList())
+                {
+                    changed.Add(x);
+                    changed.Add(Split(x, a, b, m));
+                }
+                MakeDelaunay(changed.SelectMany(x => Enumerable.Range(0, 3).Select(i => Key(mTriangles[x][i], mTriangles[x][(i + 1) % 3]))).ToList(), work);
+                work.Push(t);
+                foreach (int x in changed)
+                {
+                    work.Push(x);
                 }
             }
+
+            private int Neighbour(int t, int a, int b) => mSides[Key(a, b)].FirstOrDefault(x => x != t, -1);
 
             private bool TooLarge(int[] t, Func<IPoint3D, double> maxArea)
             {
