@@ -1,4 +1,6 @@
 using System.Collections.Generic;
+using IXRARIX.ConcreteSection.Data.Analysis;
+using IXRARIX.Data.Load;
 
 namespace IXRARIX.ConcreteSection.Data
 {
@@ -7,6 +9,13 @@ namespace IXRARIX.ConcreteSection.Data
     /// </summary>
     public interface IReadonlyLoadManager
     {
+        IEnumerable<FactoredCombination> FactoredCombinations { get; }
+
+        /// <summary>
+        /// One section load per factored combination, as the analysis solves them.
+        /// </summary>
+        IReadOnlyList<SectionLoad> FactoredLoads { get; }
+
         /// <summary>
         /// What keeps the loads from being analysed.
         /// </summary>

@@ -1,6 +1,8 @@
 using System.Collections.Generic;
+using IXRARIX.ConcreteSection.Data.Meshing;
 using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.Core.Geometry;
+using IXRARIX.Data.Materials;
 
 namespace IXRARIX.ConcreteSection.Data
 {
@@ -10,6 +12,20 @@ namespace IXRARIX.ConcreteSection.Data
     public interface IReadonlyModel
     {
         IReadOnlyList<Area> Areas { get; }
+
+        /// <summary>
+        /// The concrete outline the solid areas make together, with their holes.
+        /// </summary>
+        ModelBoundary Boundary { get; }
+
+        /// <summary>
+        /// Null until the model is meshed.
+        /// </summary>
+        MeshData Mesh { get; }
+
+        IEnumerable<Reinforcement> Reinforcement { get; }
+
+        Concrete Concrete { get; }
         IEnumerable<Vertex> Vertices { get; }
 
         /// <summary>

@@ -27,6 +27,38 @@ namespace IXRARIX.ConcreteSection.Data.Meshing
         #region Meshing
 
         /// <summary>
+        /// Meshes the model's concrete outline and its bars, elements at most the net concrete area
+        /// over the refinement. A model that cannot be meshed gives a result carrying the error.
+        /// </summary>
+        public static MeshingResult RunMesher(MeshingInput input, TaskProgress progress, Action checkForCancel)
+        {
+            progress.StartNew("Meshing");
+            try
+            {
+                var model = input.Model;
+                var concrete = model.Boundary.MeshArea;
+                if (concrete == null)
+                {
+                    return new MeshingResult(new PipelineError("There is no concrete to mesh.",
+                        new[] { "The solid areas must join into one region." }));
+                }
+
+                double size = model.Boundary.NetArea / input.Refinement;
+                progress.ReportProgress("Meshing the section", 0);
+                var mesh = Mesh(concrete, model.Reinforcement.SelectMany(r => r.MeshAreas()), pt => size, checkForCancel);
+                return new MeshingResult(new MeshData(mesh), Enumerable.Empty<string>());
+            }
+            catch (IXRARIXException e)
+            {
+                return new MeshingResult(new PipelineError("Meshing failed.", new[] { e.Message }));
+            }
+            finally
+            {
+                progress.Reset();
+            }
+        }
+
+        /// <summary>
         /// Meshes the concrete region and the bars. maxArea gives the largest element area wanted
         /// at a point; elements are also cut while their longest side is more than twice its root,
         /// so none is a long sliver.
