@@ -1,7 +1,6 @@
 using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.ConcreteSection.Data.Meshing;
 using IXRARIX.ConcreteSection.Data.Results;
-using IXRARIX.ConcreteSection.Data.Structure.Model;
 using IXRARIX.Core.Interfaces;
 using IXRARIX.Core.Utility;
 

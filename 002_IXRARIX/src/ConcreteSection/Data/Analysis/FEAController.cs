@@ -6,7 +6,6 @@ using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.Data.Load;
 using IXRARIX.ConcreteSection.Data.Results;
 using IXRARIX.ConcreteSection.Data.Structure;
-using IXRARIX.ConcreteSection.Data.Structure.Model;
 using IXRARIX.Core.Pipeline;
 using IXRARIX.Core.Utility;
 using IXRARIX.Design.Members.Concrete;
