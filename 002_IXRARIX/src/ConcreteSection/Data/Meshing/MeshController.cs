@@ -13,9 +13,10 @@ namespace IXRARIX.ConcreteSection.Data.Meshing
     /// <summary>
     /// Meshes a section into triangles: the concrete outline with its holes and with the bars cut
     /// out of it, and each bar on its own. Each region is triangulated by ear clipping, its holes
-    /// first joined to the outline by bridges; then every triangle larger than the size asked for
-    /// at its centroid is cut in two across its longest side, together with the triangle on the
-    /// other side of that side, so the mesh stays conforming.
+    /// first joined to the outline by bridges, and its diagonals flipped to a Delaunay
+    /// triangulation; then every triangle larger than the size asked for at its centroid is cut in
+    /// two across its longest side, together with the triangle on the other side of that side, so
+    /// the mesh stays conforming, and flipped again around each cut.
     /// </summary>
     public static class MeshController
     {
