@@ -28,8 +28,9 @@ namespace IXRARIX.ConcreteSection.Data.Meshing
         #region Meshing
 
         /// <summary>
-        /// Meshes the model's concrete outline and its bars, elements at most the net concrete area
-        /// over the refinement. A model that cannot be meshed gives a result carrying the error.
+        /// Meshes the model's concrete outline and its bars, elements at most the outline's net area
+        /// (less its holes) over the refinement. A model that cannot be meshed gives a result
+        /// carrying the error.
         /// </summary>
         public static MeshingResult RunMesher(MeshingInput input, TaskProgress progress, Action checkForCancel)
         {
