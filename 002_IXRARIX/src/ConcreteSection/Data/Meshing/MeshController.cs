@@ -13,9 +13,10 @@ namespace IXRARIX.ConcreteSection.Data.Meshing
     /// <summary>
     /// Meshes a section into triangles: the concrete outline with its holes and with the bars cut
     /// out of it, and each bar on its own. Each region is triangulated by ear clipping, its holes
-    /// first joined to the outline by bridges; then every triangle larger than the size asked for
-    /// at its centroid is cut in two across its longest side, together with the triangle on the
-    /// other side of that side, so the mesh stays conforming.
+    /// first joined to the outline by bridges, and its diagonals flipped to a Delaunay
+    /// triangulation; then every triangle larger than the size asked for at its centroid is cut in
+    /// two across its longest side, together with the triangle on the other side of that side, so
+    /// the mesh stays conforming, and flipped again around each cut.
     /// </summary>
     public static class MeshController
     {
@@ -25,6 +26,39 @@ namespace IXRARIX.ConcreteSection.Data.Meshing
         private const int cMaximumElements = 200000;
 
         #region Meshing
+
+        /// <summary>
+        /// Meshes the model's concrete outline and its bars, elements at most the outline's net area
+        /// (less its holes) over the refinement. A model that cannot be meshed gives a result
+        /// carrying the error.
+        /// </summary>
+        public static MeshingResult RunMesher(MeshingInput input, TaskProgress progress, Action checkForCancel)
+        {
+            progress.StartNew("Meshing");
+            try
+            {
+                var model = input.Model;
+                var concrete = model.Boundary.MeshArea;
+                if (concrete == null)
+                {
+                    return new MeshingResult(new PipelineError("There is no concrete to mesh.",
+                        new[] { "The solid areas must join into one region." }));
+                }
+
+                double size = model.Boundary.NetArea / input.Refinement;
+                progress.ReportProgress("Meshing the section", 0);
+                var mesh = Mesh(concrete, model.Reinforcement.SelectMany(r => r.MeshAreas()), pt => size, checkForCancel);
+                return new MeshingResult(new MeshData(mesh), Enumerable.Empty<string>());
+            }
+            catch (IXRARIXException e)
+            {
+                return new MeshingResult(new PipelineError("Meshing failed.", new[] { e.Message }));
+            }
+            finally
+            {
+                progress.Reset();
+            }
+        }
 
         /// <summary>
         /// Meshes the concrete region and the bars. maxArea gives the largest element area wanted
@@ -351,7 +385,7 @@ namespace IXRARIX.ConcreteSection.Data.Meshing
                 {
                     AddSides(t);
                 }
-                MakeDelaunay(mSides.Keys.ToList());
+                MakeDelaunay(mSides.Keys.ToList(), new Stack<int>());
 
                 var work = new Stack<int>(Enumerable.Range(0, mTriangles.Count));
                 while (work.Count > 0)
@@ -368,9 +402,10 @@ namespace IXRARIX.ConcreteSection.Data.Meshing
             /// <summary>
             /// Flips the diagonal of every two triangles of one region whose corners lie on one
             /// another's circumcircle (Lawson's flips), so the ear clipping's slivers become the
-            /// fattest triangles the outline allows before any is cut.
+            /// fattest triangles the outline allows before any is cut. The triangles flipped are
+            /// pushed on flipped, to be looked at again.
             /// </summary>
-            private void MakeDelaunay(IEnumerable<(int, int)> sides)
+            private void MakeDelaunay(IEnumerable<(int, int)> sides, Stack<int> flipped)
             {
                 var work = new Stack<(int, int)>(sides);
                 while (work.Count > 0)
@@ -397,6 +432,8 @@ namespace IXRARIX.ConcreteSection.Data.Meshing
                     mTriangles[t2] = new[] { d, b, c };
                     AddSides(t1);
                     AddSides(t2);
+                    flipped.Push(t1);
+                    flipped.Push(t2);
                     work.Push(Key(a, d));
                     work.Push(Key(d, b));
                     work.Push(Key(b, c));
@@ -426,42 +463,41 @@ namespace IXRARIX.ConcreteSection.Data.Meshing
             /// </summary>
             private void Bisect(int t, Stack<int> work)
             {
-                var path = new Stack<int>();
-                path.Push(t);
-                while (path.Count > 0)
+                // Walk from t towards longer sides until a side is the longest of both its
+                // triangles; cut there. t itself goes back on the work, to be cut in a later round
+                // if it still needs it (the flips after a cut may have changed it).
+                int s = t;
+                var (a, b) = LongestSide(mTriangles[s]);
+                for (int n = Neighbour(s, a, b); n >= 0; n = Neighbour(s, a, b))
                 {
-                    int s = path.Peek();
-                    var (a, b) = LongestSide(mTriangles[s]);
-                    double length = SquaredLength(a, b);
-                    int n = mSides[Key(a, b)].FirstOrDefault(x => x != s, -1);
-                    if (n >= 0)
+                    var (c, d) = LongestSide(mTriangles[n]);
+                    if (SquaredLength(c, d) <= SquaredLength(a, b) * (1 + 1e-9))
                     {
-                        var (c, d) = LongestSide(mTriangles[n]);
-                        if (SquaredLength(c, d) > length * (1 + 1e-9))
-                        {
-                            path.Push(n);
-                            continue;
-                        }
+                        break;
                     }
-                    path.Pop();
-                    if (mTriangles.Count >= cMaximumElements)
-                    {
-                        throw new IXRARIXException("The mesh asked for has more than " + cMaximumElements + " elements.");
-                    }
-                    int m = Node(0.5 * (mX[a] + mX[b]), 0.5 * (mY[a] + mY[b]));
-                    var changed = new List<int>();
-                    foreach (int x in mSides[Key(a, b)].ToList())
-                    {
-                        changed.Add(x);
-                        changed.Add(Split(x, a, b, m));
-                    }
-                    MakeDelaunay(changed.SelectMany(x => Enumerable.Range(0, 3).Select(i => Key(mTriangles[x][i], mTriangles[x][(i + 1) % 3]))).ToList());
-                    foreach (int x in changed)
-                    {
-                        work.Push(x);
-                    }
+                    s = n;
+                    (a, b) = (c, d);
+                }
+                if (mTriangles.Count >= cMaximumElements)
+                {
+                    throw new IXRARIXException("The mesh asked for has more than " + cMaximumElements + " elements.");
+                }
+                int m = Node(0.5 * (mX[a] + mX[b]), 0.5 * (mY[a] + mY[b]));
+                var changed = new List<int>();
+                foreach (int x in mSides[Key(a, b)].ToList())
+                {
+                    changed.Add(x);
+                    changed.Add(Split(x, a, b, m));
+                }
+                MakeDelaunay(changed.SelectMany(x => Enumerable.Range(0, 3).Select(i => Key(mTriangles[x][i], mTriangles[x][(i + 1) % 3]))).ToList(), work);
+                work.Push(t);
+                foreach (int x in changed)
+                {
+                    work.Push(x);
                 }
             }
+
+            private int Neighbour(int t, int a, int b) => mSides[Key(a, b)].FirstOrDefault(x => x != t, -1);
 
             private bool TooLarge(int[] t, Func<IPoint3D, double> maxArea)
             {
