@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using IXRARIX.Core.Utility.Serialization;
 
 namespace IXRARIX.Data.Report
 {

@@ -1,6 +1,3 @@
-using IXRARIX.Core.FilterSort;
-using IXRARIX.Data.Filters;
-using IXRARIX.Data.Renaming;
 using IXRARIX.Data.Report;
 
 namespace IXRARIX.ConcreteSection.Data.Reporting

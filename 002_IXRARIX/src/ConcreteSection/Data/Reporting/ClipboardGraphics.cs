@@ -1,7 +1,6 @@
 using System.Windows;
 using IXRARIX.ConcreteSection.Data.Reporting;
 using IXRARIX.Data.Report;
-using IXRARIX.Data.Report.Parsers;
 
 namespace IXRARIX.ConcreteSection.Data.Reporting
 {

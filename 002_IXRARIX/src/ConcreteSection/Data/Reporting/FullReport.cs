@@ -1,12 +1,48 @@
 using System.Linq;
 using IXRARIX.ConcreteSection.Data.Reporting;
-using IXRARIX.Data.Filters;
+using IXRARIX.ConcreteSection.Data.Reporting.LoadTables;
+using IXRARIX.ConcreteSection.Data.Reporting.ModelTables;
+using IXRARIX.ConcreteSection.Data.Reporting.ProjectTables;
+using IXRARIX.ConcreteSection.Data.Reporting.ResultTables;
 using IXRARIX.Data.Report;
 
 namespace IXRARIX.ConcreteSection.Data.Reporting
 {
+	/// <summary>
+	/// The report of the whole project: every table the project has data for, input first, then
+	/// results and their graphics, each starting a new page.
+	/// </summary>
 	public class FullReport : TextReport
 	{
+		public FullReport(IReadOnlyProject project) : base(project)
+		{
+			AddTable<ProjectSettingsTable>(project);
+			AddTable<WarningsTable>(project);
+			AddTable<ModelSummaryTable>(project);
+			AddTable<RCSectionView>(project);
+			AddTable<ServiceCaseTable>(project);
+			AddTable<PointLoadTable>(project);
+			AddTable<FactoredCombinationTable>(project);
+			AddTable<ResultCaseTable>(project, breakBefore: true);
+			AddTable<AnalysisLogTable>(project);
+			AddTable<UncrackedResultsTable>(project);
+			AddTable<InitialStiffnessTable>(project);
+			AddTable<InteractionSummary>(project);
+			AddTable<CrackedSectionResultsTable>(project);
+			AddTable<ReinforcementResultTable>(project);
+			AddTable<UnityCheckTable>(project);
+			AddTable<MXDiagramTable>(project);
+			AddTable<MYDiagramTable>(project);
+			AddTable<BendingDiagramTable>(project);
+			AddTable<InteractionSurfaceTable>(project);
+			AddTable<CrackedSectionGraphic>(project, breakBefore: true);
+			AddTable<MomentUnityDiagrams>(project);
+			AddTable<MomentXInteraction>(project);
+			AddTable<MomentYInteraction>(project);
+			AddTable<BendingInteraction>(project);
+			AddTable<SurfaceInteraction>(project);
+		}
+
 		private void AddTable<T>(IReadOnlyProject project, TableWidthType width = TableWidthType.Full, bool breakBefore = false)
 			where T : BaseReportTable
 		{

@@ -23,7 +23,7 @@ namespace IXRARIX.ConcreteSection.Data.Reporting
             ShowColumnHeaders = false;
         }
 
-        public override Type DataType => typeof(Model3D);
+        public override Type DataType => typeof(IReadOnlyProject);
 
         /// <summary>
         /// Nothing to build row by row here; the table is produced whenever the project supports

@@ -2,7 +2,6 @@ using System;
 using System.Linq;
 using IXRARIX.ConcreteSection.Data.Results;
 using IXRARIX.Data.Report;
-using IXRARIX.Data.Sections;
 
 namespace IXRARIX.ConcreteSection.Data.Reporting
 {

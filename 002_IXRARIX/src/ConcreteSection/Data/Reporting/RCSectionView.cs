@@ -1,6 +1,5 @@
 using IXRARIX.Core.Utility;
 using IXRARIX.Data.Report;
-using IXRARIX.Data.Sections;
 
 namespace IXRARIX.ConcreteSection.Data.Reporting
 {

@@ -83,11 +83,11 @@ namespace IXRARIX.ConcreteSection.Data.Reporting
                     return false;
 
                 case ChangeType.Data:
-                    // Tables holding area point loads or the 3D model are treated as dirty on
-                    // every data change, whatever changed.
+                    // Tables of loads or of the whole project are treated as dirty on every data
+                    // change, whatever changed.
                     return mActiveTextReport.IncludedTables.Any(tb =>
                         change.AddedModifiedOrRemoved.Any(d => tb.TableContains(d.GetType(), false))
-                        || tb.TableContains(typeof(AreaPointLoad), true) || tb.TableContains(typeof(Model3D), true));
+                        || tb.TableContains(typeof(Loads.Load), true) || tb.TableContains(typeof(IReadOnlyProject), true));
 
                 case ChangeType.Selection:
                     // A selection only matters when the report filters by selection.
@@ -163,7 +163,7 @@ namespace IXRARIX.ConcreteSection.Data.Reporting
                 case ChangeType.Data:
                     dirty = includedTables.Any(tb =>
                         change.AddedModifiedOrRemoved.Any(d => tb.TableContains(d.GetType(), false))
-                        || tb.TableContains(typeof(AreaPointLoad), true) || tb.TableContains(typeof(Model3D), true));
+                        || tb.TableContains(typeof(Loads.Load), true) || tb.TableContains(typeof(IReadOnlyProject), true));
                     break;
 
                 case ChangeType.ReportSettings:
@@ -174,7 +174,7 @@ namespace IXRARIX.ConcreteSection.Data.Reporting
 
                 case ChangeType.AnalysisDone:
                     dirty = includedTables.Any(tb => tb.TableContains(typeof(MomentInteraction), true)) 
-                            || includedTables.Any(tb => tb.TableContains(typeof(AreaDesignOutput), true));
+                            || includedTables.Any(tb => tb.Group == TableGroup.Results);
                     break;
 
                 case ChangeType.Project:

@@ -1,15 +1,23 @@
+using IXRARIX.ConcreteSection.Data.Loads;
+using IXRARIX.ConcreteSection.Data.Reporting.LoadTables;
+using IXRARIX.ConcreteSection.Data.Reporting.ModelTables;
+using IXRARIX.ConcreteSection.Data.Reporting.ProjectTables;
+using IXRARIX.ConcreteSection.Data.Reporting.ResultTables;
+using IXRARIX.ConcreteSection.Data.Structure;
+
 namespace IXRARIX.ConcreteSection.Data.Reporting
 {
 	public class ReportTypeDefinitions
 	{
 		/// <summary>
-		/// Table types that hold per-case sub-tables, which the filters apply to.
+		/// The object types a report filters (all, the selected ones, or those named with a prefix).
 		/// </summary>
 		internal static System.Type[] FilterTypes =
 		{
-			typeof(MomentUnityDiagrams),
-			typeof(CrackedSectionGraphic),
-			typeof(InteractionDiagram)
+			typeof(Area),
+			typeof(Reinforcement),
+			typeof(Vertex),
+			typeof(Load)
 		};
 
 		/// <summary>
@@ -18,35 +26,27 @@ namespace IXRARIX.ConcreteSection.Data.Reporting
 		/// </summary>
 		public static System.Type[] TableTypes =
 		{
-			typeof(IncludeExcludeReportFilter),
-			typeof(SortOrderReportTable),
-			typeof(HeaderReportTable),
-			typeof(SectionReportTable),
-			typeof(LocationReportTable),
-			typeof(ConcreteParametersReportTable),
-			typeof(ConcreteAreasReportTable),
-			typeof(ReinforcementParametersReportTable),
-			typeof(ReinforcementAreasReportTable),
-			typeof(EmbeddedAreaReportTable),
-			typeof(CoverReportTable),
-			typeof(ChainReportTable),
-			typeof(UniforRebarReportTable),
-			typeof(BundleReportTable),
-			typeof(GroupReportTable),
-			typeof(InteractionDiagramSetReportTable),
-			typeof(BarsCurveReportTable),
-			typeof(MaterialCurveReportTable),
-			typeof(InteractionDiagramReportTable),
-			typeof(PointPointReportTable),
-			typeof(PointChainReportTable),
-			typeof(StressStrainPointReportTable),
-			typeof(StressStrainChainReportTable),
-			typeof(StressStrainBarReportTable),
-			typeof(StressStrainGroupReportTable),
-			typeof(InteractionDiagramsReportTable),
+			typeof(ProjectSettingsTable),
+			typeof(WarningsTable),
+			typeof(ModelSummaryTable),
+			typeof(RCSectionView),
+			typeof(ServiceCaseTable),
+			typeof(PointLoadTable),
+			typeof(FactoredCombinationTable),
+			typeof(ResultCaseTable),
+			typeof(AnalysisLogTable),
+			typeof(UncrackedResultsTable),
+			typeof(InitialStiffnessTable),
+			typeof(InteractionSummary),
+			typeof(CrackedSectionResultsTable),
+			typeof(ReinforcementResultTable),
+			typeof(UnityCheckTable),
+			typeof(MXDiagramTable),
+			typeof(MYDiagramTable),
+			typeof(BendingDiagramTable),
+			typeof(InteractionSurfaceTable),
 			typeof(MomentUnityDiagrams),
 			typeof(CrackedSectionGraphic),
-			typeof(RCSectionView),
 			typeof(MomentXInteraction),
 			typeof(MomentYInteraction),
 			typeof(BendingInteraction),

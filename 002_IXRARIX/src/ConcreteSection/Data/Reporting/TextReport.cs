@@ -281,10 +281,10 @@ namespace IXRARIX.ConcreteSection.Data.Reporting
 					return 1;
 
 				// Not clear from logic, but if it gets here, you have two different values.
-				if (x == typeof(Member.Member) && y == typeof(Member.Member))
+				if (x == typeof(IReadOnlyProject) && y == typeof(IReadOnlyProject))
 					return 0;
 
-				if (x == typeof(Member.Member))
+				if (x == typeof(IReadOnlyProject))
 					return 1;
 
 				return -1;

@@ -31,7 +31,7 @@ namespace IXRARIX.ConcreteSection.Data.Reporting.ResultTables
 
         public override Type DataType
         {
-            get { return typeof(Member.Member); }
+            get { return typeof(IReadOnlyProject); }
         }
 
         /// <summary>
