@@ -1,4 +1,6 @@
 using System.Collections.Generic;
+using IXRARIX.ConcreteSection.Data.Analysis;
+using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.ConcreteSection.Data.Results;
 using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.Core.Pipeline;
@@ -35,5 +37,14 @@ namespace IXRARIX.ConcreteSection.Data
         TaskInfo AnalysisInfo { get; }
         UncrackedResults UncrackedResults { get; }
         CrackedResults CrackedResults { get; }
+
+        IEnumerable<Reinforcement> Reinforcement { get; }
+        IReadOnlyList<ServiceCase> ServiceCases { get; }
+        IEnumerable<Load> Loads { get; }
+        IReadOnlyList<ResultCase> Results { get; }
+        IReadOnlyList<IDiagram> InteractionDiagrams { get; }
+        IEnumerable<Unity> UnityChecks { get; }
+        InitialStiffness InitialStiffness { get; }
+        bool IsModelFreeFromProblems(List<string> listOfMessages, List<string> warningMessages);
     }
 }

@@ -1,4 +1,6 @@
 using System.Collections.Generic;
+using IXRARIX.ConcreteSection.Data.Loads;
+using IXRARIX.Data.Load;
 
 namespace IXRARIX.ConcreteSection.Data
 {
@@ -7,6 +9,9 @@ namespace IXRARIX.ConcreteSection.Data
     /// </summary>
     public interface IReadonlyLoadManager
     {
+        IReadOnlyList<ServiceCase> ServiceCases { get; }
+        IEnumerable<FactoredCombination> FactoredCombinations { get; }
+
         /// <summary>
         /// What keeps the loads from being analysed.
         /// </summary>

@@ -1,6 +1,7 @@
 using System.Collections.Generic;
 using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.Core.Geometry;
+using IXRARIX.Data.Materials;
 
 namespace IXRARIX.ConcreteSection.Data
 {
@@ -11,6 +12,8 @@ namespace IXRARIX.ConcreteSection.Data
     {
         IReadOnlyList<Area> Areas { get; }
         IEnumerable<Vertex> Vertices { get; }
+        ModelBoundary Boundary { get; }
+        Concrete Concrete { get; }
 
         /// <summary>
         /// The extent of the model in X and Y.

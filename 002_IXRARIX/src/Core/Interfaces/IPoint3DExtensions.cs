@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 
 using IXRARIX.Core.Geometry;
+using IXRARIX.Core.Units;
 using IXRARIX.Core.Utility;
 
 namespace IXRARIX.Core.Interfaces
@@ -42,6 +43,14 @@ namespace IXRARIX.Core.Interfaces
         public static bool IsSameLocation(this IPoint3D pt, IPoint3D other)
         {
             return DoubleUtility.Equals(pt.X, other.X) && DoubleUtility.Equals(pt.Y, other.Y) && DoubleUtility.Equals(pt.Z, other.Z);
+        }
+
+        /// <summary>
+        /// X and Y in the current small length unit, as "(3 in, 4.5 in)".
+        /// </summary>
+        public static string PrintXY(this IPoint3D pt)
+        {
+            return "(" + Unit.ShowWithUnit(pt.X, ETUnit.LENGTH_SMALL_UNIT) + ", " + Unit.ShowWithUnit(pt.Y, ETUnit.LENGTH_SMALL_UNIT) + ")";
         }
 
         /// <summary>

@@ -27,7 +27,7 @@ namespace IXRARIX.Core.Utility
         /// <summary>
         /// "ToggleFindTool" becomes "Toggle Find Tool"; a run of capitals stays one word.
         /// </summary>
-        public static string SplitCamelCase(string text) => sWordStart.Replace(text, " ");
+        public static string SplitCamelCase(this string text) => sWordStart.Replace(text, " ");
 
         /// <summary>
         /// The MD5 hash of the UTF-8 text, as 32 lower-case hex digits.

@@ -43,7 +43,7 @@ namespace IXRARIX.ConcreteSection.Data.Reporting.ResultTables
 
 		public override Type DataType
 		{
-			get { return typeof(BendingDiagram); }
+			get { return typeof(InteractionDiagram); }
 		}
 
         public override bool IsAvailableForProject(IReadOnlyProject project)

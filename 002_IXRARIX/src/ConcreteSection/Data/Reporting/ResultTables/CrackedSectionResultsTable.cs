@@ -44,7 +44,7 @@ namespace IXRARIX.ConcreteSection.Data.Reporting.ResultTables
             return new CrackedSectionResultsTable();
         }
 
-        public override System.Type DataType { get => typeof(IAnalysisCase); }
+        public override System.Type DataType { get => typeof(ConcreteResult); }
 
         public override bool IsAvailableForProject(IReadOnlyProject project)
         {

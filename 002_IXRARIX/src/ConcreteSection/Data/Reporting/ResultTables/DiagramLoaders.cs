@@ -48,7 +48,7 @@ namespace IXRARIX.ConcreteSection.Data.Reporting.ResultTables
         }
 
         // The the data type of the object that is the source of the table information - may be null if the table has no source
-        public override Type DataType { get => typeof(IAnalysisCase); }
+        public override Type DataType { get => typeof(InteractionDiagram); }
 
         // Is this table available for the given project
         public override bool IsAvailableForProject(IReadOnlyProject project)
@@ -151,7 +151,7 @@ namespace IXRARIX.ConcreteSection.Data.Reporting.ResultTables
         }
 
         // The the data type of the object that is the source of the table information - may be null if the table has no source
-        public override Type DataType { get => typeof(IAnalysisCase); }
+        public override Type DataType { get => typeof(InteractionDiagram); }
 
         // Is this table available for the given project
         public override bool IsAvailableForProject(IReadOnlyProject project)
@@ -245,7 +245,7 @@ namespace IXRARIX.ConcreteSection.Data.Reporting.ResultTables
         }
 
         // The the data type of the object that is the source of the table information - may be null if the table has no source
-        public override Type DataType { get => typeof(IAnalysisCase); }
+        public override Type DataType { get => typeof(InteractionSurface); }
 
         // Is this table available for the given project
         public override bool IsAvailableForProject(IReadOnlyProject project)

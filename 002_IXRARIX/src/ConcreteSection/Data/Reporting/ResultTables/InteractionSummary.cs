@@ -44,7 +44,7 @@ namespace IXRARIX.ConcreteSection.Data.Reporting.ResultTables
         {
             get
             {
-                return typeof(IAxialCapacity);
+                return typeof(CrackedResults);
             }
         }
 

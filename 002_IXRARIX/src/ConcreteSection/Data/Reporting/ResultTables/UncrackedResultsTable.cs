@@ -39,7 +39,7 @@ namespace IXRARIX.ConcreteSection.Data.Reporting.ResultTables
             return new UncrackedResultsTable();
         }
 
-        public override System.Type DataType { get => typeof(IUncrackedCapacity); }
+        public override System.Type DataType { get => typeof(UncrackedResults); }
         public override bool IsAvailableForProject(IReadOnlyProject project)
         {
             // The null-conditional also returns false when the project itself is null.

@@ -39,7 +39,7 @@ namespace IXRARIX.ConcreteSection.Data.Reporting.ResultTables
             return new UnityCheckTable();
         }
 
-        public override System.Type DataType { get => typeof(IAnalysisCase); }
+        public override System.Type DataType { get => typeof(Unity); }
 
         public override bool IsAvailableForProject(IReadOnlyProject project)
         {
