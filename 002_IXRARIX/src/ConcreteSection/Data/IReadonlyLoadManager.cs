@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using IXRARIX.ConcreteSection.Data.Analysis;
 using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.Data.Load;
 
@@ -11,6 +12,11 @@ namespace IXRARIX.ConcreteSection.Data
     {
         IReadOnlyList<ServiceCase> ServiceCases { get; }
         IEnumerable<FactoredCombination> FactoredCombinations { get; }
+
+        /// <summary>
+        /// One section load per factored combination, as the analysis solves them.
+        /// </summary>
+        IReadOnlyList<SectionLoad> FactoredLoads { get; }
 
         /// <summary>
         /// What keeps the loads from being analysed.
