@@ -27,8 +27,6 @@ namespace IXRARIX.ConcreteSection.Data
 
         Concrete Concrete { get; }
         IEnumerable<Vertex> Vertices { get; }
-        ModelBoundary Boundary { get; }
-        Concrete Concrete { get; }
 
         /// <summary>
         /// The extent of the model in X and Y.
