@@ -3,6 +3,9 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Text;
+using IXRARIX.Core.Units;
+using IXRARIX.Core.Utility;
+using IXRARIX.Data.Preferences;
 
 namespace IXRARIX.Data.Report
 {
@@ -26,6 +29,30 @@ namespace IXRARIX.Data.Report
         }
 
         private const int cVersion = 20250701;
+
+        #region Preferences
+
+        public static readonly FontPreference PageTitleFont = new FontPreference("Report Page Title", new IXRARIXFont("Arial", 14, IXRARIXFontStyle.Bold), false);
+        public static readonly FontPreference TableTitleFont = new FontPreference("Report Table Title", new IXRARIXFont("Arial", 11, IXRARIXFontStyle.Bold), false);
+        public static readonly FontPreference TableTextFont = new FontPreference("Report Table Text", new IXRARIXFont("Arial", 9), false);
+        public static readonly FontPreference ExtremesFont = new FontPreference("Report Extremes", new IXRARIXFont("Arial", 9, IXRARIXFontStyle.Bold), false);
+        public static readonly FontPreference HeaderFont = new FontPreference("Report Header", new IXRARIXFont("Arial", 9), false);
+        public static readonly FontPreference FooterFont = new FontPreference("Report Footer", new IXRARIXFont("Arial", 8), false);
+
+        /// <summary>
+        /// An image (a company logo, say) printed in the page header; none when empty.
+        /// </summary>
+        public static readonly StringPreference CustomImageFilePath = new StringPreference("Header Image File", "");
+        public static readonly OptionPreference CustomImageAlignment = new OptionPreference("Header Image Alignment", 0, Enum.GetNames(typeof(Justification)));
+        public static readonly PhysicalPreference HeaderHeight = new PhysicalPreference("Header Height", 0.75, ETUnit.LENGTH_SMALL_UNIT, 0.25, 3.0);
+
+        /// <summary>
+        /// Where a new column puts its cells: text columns and physical (number) columns.
+        /// </summary>
+        public static readonly OptionPreference ColumnJustificationText = new OptionPreference("Text Column Justification", (int)Justification.Left, Enum.GetNames(typeof(Justification)));
+        public static readonly OptionPreference ColumnJustificationPhysical = new OptionPreference("Number Column Justification", (int)Justification.Right, Enum.GetNames(typeof(Justification)));
+
+        #endregion
 
         /// <summary>
         /// The object filters, one per filterable type; the program registers its types.

@@ -16,7 +16,7 @@ namespace IXRARIX.Data.Report
             UnitType = unitType;
             IsDefaultColumn = isDefaultColumn;
             AllowsExtremes = allowsExtremes;
-            Justification = columnType == ColumnType.Physical ? Justification.Right : Justification.Left;
+            Justification = (Justification)(columnType == ColumnType.Physical ? BaseTextReport.ColumnJustificationPhysical : BaseTextReport.ColumnJustificationText).CurrentOption;
         }
 
         public string Header { get; }
