@@ -1,0 +1,132 @@
+using System.Collections.Generic;
+using System.Linq;
+using System.Reflection;
+using IXRARIX.ConcreteSection.Data;
+using IXRARIX.ConcreteSection.Data.Analysis;
+using IXRARIX.ConcreteSection.Data.Reporting;
+using IXRARIX.ConcreteSection.Data.Reporting.ResultTables;
+using IXRARIX.ConcreteSection.Data.Results;
+using IXRARIX.Core.Geometry;
+using IXRARIX.Data.Load;
+using IXRARIX.Data.Report;
+using Xunit;
+
+namespace IXRARIX.ConcreteSection.Tests.Reports
+{
+    /// <summary>
+    /// The report table framework through the program's unity check table. The program's own
+    /// report (TextReport) needs the project classes, which are not in the build yet, so the
+    /// report and the project the table reads are given here as interfaces answering from a list
+    /// of values.
+    /// </summary>
+    public class ReportTests
+    {
+        /// <summary>
+        /// An interface whose properties answer from a dictionary by name.
+        /// </summary>
+        public class Given : DispatchProxy
+        {
+            public Dictionary<string, object> Values;
+
+            public static T Make<T>(Dictionary<string, object> values)
+            {
+                var proxy = DispatchProxy.Create<T, Given>();
+                ((Given)(object)proxy).Values = values;
+                return proxy;
+            }
+
+            protected override object Invoke(MethodInfo method, object[] args) => Values[method.Name.Replace("get_", "")];
+        }
+
+        private static FactoredCombination Combination(int id, string name)
+        {
+            var combination = new FactoredCombination(name, name, CombinationType.Strength, false, true);
+            combination.PrivateProjectSetID(id);
+            return combination;
+        }
+
+        /// <summary>
+        /// A report of a project with these unity checks and combinations.
+        /// </summary>
+        private static IProgramTextReport Report(IEnumerable<Unity> checks, IEnumerable<FactoredCombination> combinations)
+        {
+            var project = Given.Make<IReadOnlyProject>(new Dictionary<string, object> { { "UnityChecks", checks.ToList() } });
+            return Given.Make<IProgramTextReport>(new Dictionary<string, object>
+            {
+                { "Project", project },
+                { "FactoredCombinations", combinations.ToList() },
+            });
+        }
+
+        private static Unity Check(FactoredCombination combination, double unity, double mx) =>
+            new Unity(unity, new Point3D(2 * mx, 0), new SectionLoad(100, mx, 0, combination.ID, combination.Name, ""));
+
+        private static (UnityCheckTable table, IProgramTextReport report) ThreeChecks()
+        {
+            var c1 = Combination(1, "C1");
+            var c2 = Combination(2, "C2");
+            var c3 = Combination(3, "C3");
+            var report = Report(new[] { Check(c2, 1.2, 240), Check(c1, 0.5, 120), Check(c3, 0.8, 360) }, new[] { c1, c2, c3 });
+            return (new UnityCheckTable(), report);
+        }
+
+        private static string[] Column(IReportTable table, int col) =>
+            Enumerable.Range(0, table.GeneratedRowCount).Select(r => table.GeneratedCell(r, col).Text).ToArray();
+
+        // One row per checked combination, sorted on the first column; the largest unity is the
+        // column's high extreme, and the text has the title, the headers with units and the rows.
+        [Fact]
+        public void UnityTableListsTheChecksSortedWithTheirExtremeAndAsText()
+        {
+            var (table, report) = ThreeChecks();
+
+            Assert.True(table.Generate(report));
+
+            Assert.Equal(new[] { "C1", "C2", "C3" }, Column(table, 0));
+            Assert.Equal(new[] { "0.5", "1.2", "0.8" }, Column(table, 1));
+            Assert.Equal(new[] { ExtremeType.None, ExtremeType.High, ExtremeType.None },
+                         Enumerable.Range(0, 3).Select(r => table.GeneratedCell(r, 1).Extreme));
+            Assert.Same(report.FactoredCombinations.ElementAt(1), table.GeneratedRows[1].Source);
+
+            var lines = table.AsDelimitedText(report, '\t').Split('\n').Select(l => l.TrimEnd('\r')).ToArray();
+            Assert.Equal("Moment Unity Checks", lines[0]);
+            Assert.StartsWith("Factored Combination\tMoment Unity\tMoment Demand (", lines[1]);
+            Assert.StartsWith("C2\t1.2\t", lines[3]);
+            Assert.Equal(5, lines[3].Split('\t').Length);
+        }
+
+        // Descending order reverses the sort column; with extremes only, just the row holding the
+        // highest unity stays.
+        [Fact]
+        public void SortOrderAndExtremesOnlyChooseTheRows()
+        {
+            var (table, report) = ThreeChecks();
+
+            table.ToggleSortOrder();
+            table.Generate(report);
+            Assert.Equal(new[] { "C3", "C2", "C1" }, Column(table, 0));
+
+            table.ExtremeFilter = new ExtremeFilter(true);
+            table.Generate(report);
+            Assert.Equal(new[] { "C2" }, Column(table, 0));
+        }
+
+        // Checks of combinations the report leaves out add no row; with none left the table is its
+        // empty form: title and headers.
+        [Fact]
+        public void UnityTableWithoutReportedChecksIsItsEmptyForm()
+        {
+            var c1 = Combination(1, "C1");
+            var report = Report(new[] { Check(c1, 0.5, 120) }, new FactoredCombination[0]);
+            var table = new UnityCheckTable();
+
+            Assert.False(table.WouldGenerateRows(report));
+            Assert.False(table.Generate(report));
+
+            Assert.Equal(0, table.GeneratedRowCount);
+            var lines = table.AsDelimitedText(report, '\t').Split('\n').Select(l => l.TrimEnd('\r')).Where(l => l.Length > 0).ToArray();
+            Assert.Equal(2, lines.Length);
+            Assert.Equal("Moment Unity Checks", lines[0]);
+        }
+    }
+}
