@@ -2,6 +2,7 @@ using System.Collections.Generic;
 using System.Linq;
 using IXRARIX.Data;
 using IXRARIX.Data.Management;
+using IXRARIX.Data.Report;
 
 namespace IXRARIX.ConcreteSection.Data
 {
@@ -14,6 +15,7 @@ namespace IXRARIX.ConcreteSection.Data
         private readonly List<BaseData> mAdded = new List<BaseData>();
         private readonly List<BaseData> mModified = new List<BaseData>();
         private readonly List<BaseData> mRemoved = new List<BaseData>();
+        private List<IReportTable> mTables;
 
         public Change(ChangeType type)
         {
@@ -61,6 +63,14 @@ namespace IXRARIX.ConcreteSection.Data
 
         public void Remove(BaseData obj) => mRemoved.Add(obj);
         public void RemoveRange(IEnumerable<BaseData> objs) => mRemoved.AddRange(objs);
+
+        /// <summary>
+        /// The report tables a report command changed; null when it changed the report as a whole.
+        /// </summary>
+        public IReadOnlyList<IReportTable> Tables => mTables;
+
+        public void AddTable(IReportTable table) => (mTables ??= new List<IReportTable>()).Add(table);
+        public void AddTables(IEnumerable<IReportTable> tables) => (mTables ??= new List<IReportTable>()).AddRange(tables);
 
         /// <summary>
         /// Each object is listed once in each list, and a modification of an object that is also
