@@ -328,7 +328,8 @@ namespace IXRARIX.Data.Report
 
         /// <summary>
         /// The table as plain text: its title, the column headers with their units, one line per
-        /// row with the cells split by delim, and the footnote; sub-tables follow one another.
+        /// row with the cells split by delim, and the footnote to the rows; sub-tables follow one
+        /// another.
         /// The table is generated first if it has not been.
         /// </summary>
         public string AsDelimitedText(ITextReport report, char delim)
@@ -345,7 +346,7 @@ namespace IXRARIX.Data.Report
                 text.AppendLine(string.Join(delim, mIncludedColumns.Select(c => ((TableColumn)c).HeaderWithUnit)));
             for (int r = 0; r < mGeneratedRows.Count; r++)
                 text.AppendLine(string.Join(delim, Enumerable.Range(0, mIncludedColumns.Count).Select(c => GeneratedCell(r, c).Text)));
-            if (!string.IsNullOrEmpty(Footnote))
+            if (mGeneratedRows.Count > 0 && !string.IsNullOrEmpty(Footnote))
                 text.AppendLine(Footnote);
             text.AppendLine();
             return text.ToString();
