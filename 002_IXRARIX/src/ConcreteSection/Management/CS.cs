@@ -9,7 +9,6 @@ using IXRARIX.Core.Interfaces;
 using IXRARIX.Core.Units;
 using IXRARIX.Core.Utility;
 using IXRARIX.Data;
-using IXRARIX.Data.Empty;
 using IXRARIX.Data.Load;
 using IXRARIX.Data.Management;
 using IXRARIX.Data.Materials;
@@ -21,11 +20,8 @@ using UndoRedoLevel = IXRARIX.Data.Management.UndoRedoLevel;
 
 using System.Linq;
 
-using IXRARIX.Data.Structural.Shape;
-using IXRARIX.Data.Structural.Enums;
 using static IXRARIX.Core.Utility.FunctionalExtensions;
 
-using IXRARIX.ConcreteSection.Data.Interpretation;
 using System.Collections.Generic;
 
 namespace IXRARIX.ConcreteSection.Management
