@@ -64,6 +64,18 @@ namespace IXRARIX.Core.Utility
 
             Pair(text, 0, "SECTION");
             Pair(text, 2, "TABLES");
+            // The layers' line type is defined first, so strict readers find it.
+            Pair(text, 0, "TABLE");
+            Pair(text, 2, "LTYPE");
+            Pair(text, 70, "1");
+            Pair(text, 0, "LTYPE");
+            Pair(text, 2, "CONTINUOUS");
+            Pair(text, 70, "0");
+            Pair(text, 3, "Solid line");
+            Pair(text, 72, "65");
+            Pair(text, 73, "0");
+            Pair(text, 40, "0.0");
+            Pair(text, 0, "ENDTAB");
             Pair(text, 0, "TABLE");
             Pair(text, 2, "LAYER");
             Pair(text, 70, layers.Count.ToString(CultureInfo.InvariantCulture));
