@@ -2,7 +2,6 @@ using System;
 using System.ComponentModel;
 using System.Windows;
 using System.Windows.Controls;
-using IXRARIX.ConcreteSection.Controls.Model;
 
 namespace IXRARIX.ConcreteSection.Controls
 {

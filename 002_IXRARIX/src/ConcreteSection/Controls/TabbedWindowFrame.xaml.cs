@@ -7,13 +7,10 @@ using System.Windows.Input;
 using System.Windows.Media;
 using System.Windows.Media.Imaging;
 using System.Windows.Media.Media3D;
-using IXRARIX.ConcreteSection.Controls.DialogControls;
 using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.ConcreteSection.Data.Reporting;
 using IXRARIX.ConcreteSection.Data.Results;
-using ModelFilter = IXRARIX.ConcreteSection.Filters.ModelFilter.Filter;
-using ResultFilter = IXRARIX.ConcreteSection.Filters.ResultFilter.Filter;
 using Commands = IXRARIX.ConcreteSection;
 using IXRARIX.ConcreteSection.Graphics;
 using IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals;
@@ -31,6 +28,8 @@ namespace IXRARIX.ConcreteSection.Controls
     /// </summary>
     public partial class TabbedWindowFrame : UserControl
     {
+        private static Filters.ModelFilter ModelFilter => Filters.ModelFilter.Filter;
+        private static Filters.ResultFilter ResultFilter => Filters.ResultFilter.Filter;
 
         private GraphicsViewport mGraphicController;
         private Action<Change> mBroadCaster;
