@@ -24,7 +24,7 @@ using IXRARIX.UI.Utilities;
 
 using IXRARIX.Data;
 using IXRARIX.Data.Grids;
-using IXRARIX.Data.Loads;
+using IXRARIX.Data.Load;
 using IXRARIX.Data.Management;
 using IXRARIX.Data.Materials;
 using IXRARIX.Data.Preferences;
