@@ -5,18 +5,11 @@ using System.IO;
 
 using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Structure;
-using IXRARIX.ConcreteSection.Data.Structure.Loads;
-using IXRARIX.Core.Application.Preferences;
-using ElementFilter = IXRARIX.ConcreteSection.Data.Structure.ElementFilter;
 using IXRARIX.UI.Filters;
 using IXRARIX.Core.Interfaces;
-using IXRARIX.Core.Collections;
 using IXRARIX.Core.Utility.Reflection;
 using IXRARIX.Data;
 using IXRARIX.Core.Utility;
-using IXRARIX.Core.Utility.Graphing;
-using WW.Math;
-using IXRARIX.ConcreteSection.Data.AnalyticalModel;
 
 namespace IXRARIX.ConcreteSection.Filters
 {
