@@ -1,9 +1,7 @@
 using System;
 using System.IO;
 using IXRARIX.ConcreteSection.Data;
-using IXRARIX.ConcreteSection.Data.Mesh;
 using IXRARIX.Data;
-using IXRARIX.Data.Analysis;
 using IXRARIX.Data.Management;
 using IXRARIX.Core.Utility;
 using IXRARIX.Data.Preferences;

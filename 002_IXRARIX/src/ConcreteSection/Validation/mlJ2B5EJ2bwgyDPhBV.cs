@@ -7,18 +7,13 @@ using IXRARIX.ConcreteSection.Data;
 using System.Diagnostics;
 using System.Collections.Immutable;
 using IXRARIX.ConcreteSection.Data.Results;
-using IXRARIX.ConcreteSection.Data.Materials;
 using IXRARIX.ConcreteSection.Data.Structure;
-using IXRARIX.ConcreteSection.Meshing.Extensions;
 using System.IO;
 using IXRARIX.Core.Engineering;
 using IXRARIX.Core.Engineering.Results;
 using IXRARIX.Core.Utility;
 using IXRARIX.Data;
 using System.Linq;
-using Stimulsoft.Report;
-using Stimulsoft.Report.Prg;
-using Stimulsoft.Report.Export;
 
 namespace IXRARIX.ConcreteSection.Validation
 {
