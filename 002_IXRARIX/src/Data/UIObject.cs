@@ -16,6 +16,12 @@ namespace IXRARIX.Data
     /// </summary>
     public abstract class UIObject : INotifyPropertyChanged
     {
+        /// <summary>
+        /// Enter in an inspector row moves on to the next row, as Tab does.
+        /// </summary>
+        public static readonly Preferences.BoolPreference TreatEnterAsTab =
+            new Preferences.BoolPreference("Enter Moves to Next Field", true, Preferences.BoolPreference.Display.YesNo);
+
         #region Property rules
 
         /// <summary>
