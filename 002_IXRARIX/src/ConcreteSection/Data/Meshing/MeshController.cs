@@ -13,9 +13,10 @@ namespace IXRARIX.ConcreteSection.Data.Meshing
     /// <summary>
     /// Meshes a section into triangles: the concrete outline with its holes and with the bars cut
     /// out of it, and each bar on its own. Each region is triangulated by ear clipping, its holes
-    /// first joined to the outline by bridges; then every triangle larger than the size asked for
-    /// at its centroid is cut in two across its longest side, together with the triangle on the
-    /// other side of that side, so the mesh stays conforming.
+    /// first joined to the outline by bridges, and its diagonals flipped to a Delaunay
+    /// triangulation; then every triangle larger than the size asked for at its centroid is cut in
+    /// two across its longest side, together with the triangle on the other side of that side, so
+    /// the mesh stays conforming, and flipped again around each cut.
     /// </summary>
     public static class MeshController
     {
@@ -27,8 +28,9 @@ namespace IXRARIX.ConcreteSection.Data.Meshing
         #region Meshing
 
         /// <summary>
-        /// Meshes the model's concrete outline and its bars, elements at most the net concrete area
-        /// over the refinement. A model that cannot be meshed gives a result carrying the error.
+        /// Meshes the model's concrete outline and its bars, elements at most the outline's net area
+        /// (less its holes) over the refinement. A model that cannot be meshed gives a result
+        /// carrying the error.
         /// </summary>
         public static MeshingResult RunMesher(MeshingInput input, TaskProgress progress, Action checkForCancel)
         {
