@@ -1,6 +1,6 @@
 // Stand-in for Gigasoft ProEssentials' PeFunction group: the chart's actions. Resets restore the
 // property groups; a redraw invalidates the control; the image is the control as drawn; hot
-// spots find nothing, as no chart is drawn.
+// spots find nothing, as no chart is drawn; the customize dialog has no chart settings to show.
 using System.Windows;
 using System.Windows.Media;
 using System.Windows.Media.Imaging;
@@ -62,6 +62,11 @@ namespace Gigasoft.ProEssentials
 		public void ReinitializeResetImage()
 		{
 			mOwner.InvalidateVisual();
+		}
+
+		/// <summary>The chart's own settings dialog; with no chart here, nothing is shown.</summary>
+		public void ShowCustomizeDialog()
+		{
 		}
 
 		public void GetHotSpot()

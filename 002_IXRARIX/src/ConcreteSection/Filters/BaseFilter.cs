@@ -5,18 +5,11 @@ using System.IO;
 
 using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Structure;
-using IXRARIX.ConcreteSection.Data.Structure.Loads;
-using IXRARIX.Core.Application.Preferences;
-using ElementFilter = IXRARIX.ConcreteSection.Data.Structure.ElementFilter;
 using IXRARIX.UI.Filters;
 using IXRARIX.Core.Interfaces;
-using IXRARIX.Core.Collections;
 using IXRARIX.Core.Utility.Reflection;
 using IXRARIX.Data;
 using IXRARIX.Core.Utility;
-using IXRARIX.Core.Utility.Graphing;
-using WW.Math;
-using IXRARIX.ConcreteSection.Data.AnalyticalModel;
 
 namespace IXRARIX.ConcreteSection.Filters
 {
@@ -265,7 +258,7 @@ namespace IXRARIX.ConcreteSection.Filters
             broadCastChange.AssertObject("change delegate sent to WindowFilter");
             mBroadCaster = broadCastChange;
         }
-        protected void OnFilterPropertyChanged(String propertyName, Type objectType)
+        protected void OnFilterPropertyChanged(String propertyName, Type objectType = null)
         {
             // The grid is notified first, then the window gets a FilterChange. A null objectType
             // falls back to the runtime filter type.

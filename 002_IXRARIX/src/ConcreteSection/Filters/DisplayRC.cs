@@ -11,7 +11,10 @@ namespace IXRARIX.ConcreteSection.Filters
             Name = name;
         }
 
-        public T Case { get; }
+        /// <summary>
+        /// The case; cleared when the list of cases is rebuilt.
+        /// </summary>
+        public T Case { get; set; }
 
         public string Name { get; }
 

@@ -1,4 +1,5 @@
 using System;
+using System.IO;
 using System.Linq;
 using System.Text.RegularExpressions;
 
@@ -58,6 +59,19 @@ namespace IXRARIX.ConcreteSection.Filters
             if (mPrefixes.Length == 0) return true;
             bool listed = mPrefixes.Any(p => name.StartsWith(p, StringComparison.OrdinalIgnoreCase));
             return mExclude ? !listed : listed;
+        }
+
+        /// <summary>
+        /// The filter is stored as its text.
+        /// </summary>
+        public void Write(BinaryWriter stream)
+        {
+            stream.Write(FilterString);
+        }
+
+        public void Read(BinaryReader stream)
+        {
+            SetFilter(stream.ReadString());
         }
     }
 }

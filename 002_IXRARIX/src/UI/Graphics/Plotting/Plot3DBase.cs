@@ -108,6 +108,14 @@ namespace IXRARIX.UI.Graphics.Plotting
             }
         }
 
+        /// <summary>
+        /// Lets the user set up the chart in the control's own dialog.
+        /// </summary>
+        public void DoCustomizeDialog()
+        {
+            Pe3do1.PeFunction.ShowCustomizeDialog();
+        }
+
         #endregion
 
         #region Protected Methods

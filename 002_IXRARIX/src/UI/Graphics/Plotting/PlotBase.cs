@@ -172,6 +172,14 @@ namespace IXRARIX.UI.Graphics.Plotting
             }
         }
 
+        /// <summary>
+        /// Lets the user set up the chart in the control's own dialog.
+        /// </summary>
+        public void DoCustomizeDialog()
+        {
+            Pesgo1.PeFunction.ShowCustomizeDialog();
+        }
+
         public virtual void Pesgo1_MouseMove(object sender, MouseEventArgs e)
         {
         }
