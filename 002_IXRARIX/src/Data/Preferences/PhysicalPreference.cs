@@ -28,7 +28,10 @@ namespace IXRARIX.Data.Preferences
             mRange = range;
         }
 
-        public double DoubleValue { get; private set; }
+        /// <summary>
+        /// The value in base units; the program sets it directly (unchecked) for its own defaults.
+        /// </summary>
+        public double DoubleValue { get; set; }
 
         /// <summary>
         /// The unit the value is shown in.

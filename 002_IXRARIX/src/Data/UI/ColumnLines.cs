@@ -23,6 +23,11 @@ namespace IXRARIX.Data.UI
         private readonly List<ColumnLineXY> mLines = new List<ColumnLineXY>();
         private (double MinX, double MinY, double MaxX, double MaxY)? mExtents;
 
+        /// <summary>
+        /// Makes the visual of the column lines; set by the graphics.
+        /// </summary>
+        public static Action<ColumnLines> GraphicsFactory;
+
         public ColumnLines() :
             base("Column Lines")
         {
@@ -185,6 +190,11 @@ namespace IXRARIX.Data.UI
             for (int i = 0; i < count; i++)
                 mLines.Add(ColumnLineXY.Read(stream));
             ReadFile.DoubleCheckVersion(stream, version);
+        }
+
+        protected override void CreateVisual()
+        {
+            GraphicsFactory?.Invoke(this);
         }
     }
 }

@@ -4,6 +4,8 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Media;
 using System.Windows.Media.Media3D;
+using IXRARIX.Core.Engineering;
+using IXRARIX.Core.Units;
 using IXRARIX.Data;
 using IXRARIX.UI.Filters;
 
@@ -656,5 +658,266 @@ namespace IXRARIX.UI.Graphics
                 myLayer.Children.Remove(this);
             }
         }
+
+        #region Shape and Text Helpers
+
+        /// <summary>
+        /// A solid made by pushing flat outlines (with their holes) along Z: the sides of every
+        /// outline and hole and, when closeEnds, the two end faces. The solid runs from Z 0 to
+        /// depth, or, when topAligned, from top - depth up to top.
+        /// </summary>
+        protected static MeshGeometry3D CreateExtrudedMeshGeometry(List<List<Point>> outlines, List<List<Point>> holes, bool closeEnds,
+            double depth = 1.0, bool topAligned = false, double top = 0.0)
+        {
+            double z0 = topAligned ? top - depth : 0;
+            double z1 = topAligned ? top : depth;
+            if (z1 < z0)
+            {
+                double t = z0;
+                z0 = z1;
+                z1 = t;
+            }
+            var mesh = new MeshGeometry3D();
+            var outers = outlines.Where(o => o.Count >= 3).Select(o => Oriented(o, true)).ToList();
+            var inners = holes.Where(h => h.Count >= 3).Select(h => Oriented(h, false)).ToList();
+            foreach (var loop in outers.Concat(inners))
+            {
+                for (int i = 0; i < loop.Count; i++)
+                {
+                    Point a = loop[i], b = loop[(i + 1) % loop.Count];
+                    int first = mesh.Positions.Count;
+                    mesh.Positions.Add(new Point3D(a.X, a.Y, z0));
+                    mesh.Positions.Add(new Point3D(b.X, b.Y, z0));
+                    mesh.Positions.Add(new Point3D(b.X, b.Y, z1));
+                    mesh.Positions.Add(new Point3D(a.X, a.Y, z1));
+                    foreach (int k in new[] { 0, 1, 2, 0, 2, 3 })
+                    {
+                        mesh.TriangleIndices.Add(first + k);
+                    }
+                }
+            }
+            if (!closeEnds) return mesh;
+            foreach (var outline in outers)
+            {
+                var ring = outline;
+                foreach (var hole in inners.Where(h => IsInside(h[0], outline)))
+                {
+                    ring = Bridge(ring, hole);
+                }
+                EarClip(ring, (a, b, c) =>
+                {
+                    AddTriangle(mesh, new Point3D(a.X, a.Y, z1), new Point3D(b.X, b.Y, z1), new Point3D(c.X, c.Y, z1));
+                    AddTriangle(mesh, new Point3D(a.X, a.Y, z0), new Point3D(c.X, c.Y, z0), new Point3D(b.X, b.Y, z0));
+                });
+            }
+            return mesh;
+        }
+
+        /// <summary>
+        /// Draws the edges of a straight member of the given cross-section between start and end:
+        /// every outline at both ends and the lengthwise edges at its corners. An outline with
+        /// many corners (a round one, when fewCorners) gets only lengthwiseCount lengthwise edges,
+        /// spread evenly. The section's Y runs along localY and its X along localY x the member.
+        /// The edges go to the picture view's lines, and into the picture view when
+        /// refreshPicutreView.
+        /// </summary>
+        protected void AddWireFrame(List<List<Point>> outlines, Point3D start, Point3D end, Vector3D localY, bool fewCorners,
+            int lengthwiseCount, bool refreshPicutreView = false)
+        {
+            Vector3D along = end - start;
+            along.Normalize();
+            Vector3D y = localY;
+            y.Normalize();
+            Vector3D x = Vector3D.CrossProduct(y, along);
+            Point3D Place(Point p, Point3D at)
+            {
+                Vector3D r = at - new Point3D();
+                Point3D origin = at - x * Vector3D.DotProduct(r, x) - y * Vector3D.DotProduct(r, y);
+                return origin + x * p.X + y * p.Y;
+            }
+            double thickness = Math.Max(1, Preferences?.PixelSize ?? 1) * PixelSize;
+            MeshGeometry3D lines = null;
+            foreach (var loop in outlines.Where(o => o.Count > 1))
+            {
+                int step = fewCorners && lengthwiseCount > 0 ? Math.Max(1, loop.Count / lengthwiseCount) : 1;
+                for (int i = 0; i < loop.Count; i++)
+                {
+                    Point a = loop[i], b = loop[(i + 1) % loop.Count];
+                    MergeMeshGeometries(Line(Place(a, start), Place(b, start), thickness), ref lines);
+                    MergeMeshGeometries(Line(Place(a, end), Place(b, end), thickness), ref lines);
+                    if (i % step == 0)
+                    {
+                        MergeMeshGeometries(Line(Place(a, start), Place(a, end), thickness), ref lines);
+                    }
+                }
+            }
+            pictureViewLines = new GeometryModel3D(lines ?? new MeshGeometry3D(), new DiffuseMaterial(Preferences?.LineBrush ?? Brushes.Black));
+            if (refreshPicutreView)
+            {
+                pictureViewVisuals.Children.Add(pictureViewLines);
+            }
+        }
+
+        /// <summary>
+        /// The direction a load along or about a degree of freedom points: the axis, turned back
+        /// for a negative value.
+        /// </summary>
+        protected static Vector3D GetVector(GlobalDOF dof, double value)
+        {
+            Vector3D v;
+            switch (dof)
+            {
+                case GlobalDOF.DX:
+                case GlobalDOF.RX: v = new Vector3D(1, 0, 0); break;
+                case GlobalDOF.DY:
+                case GlobalDOF.RY: v = new Vector3D(0, 1, 0); break;
+                default: v = new Vector3D(0, 0, 1); break;
+            }
+            return value < 0 ? -v : v;
+        }
+
+        /// <summary>
+        /// The label of a load arrow drawn from location along dir, pixelLength pixels long: the
+        /// name and the value in its unit, at the arrow's tip.
+        /// </summary>
+        protected static GraphicText GetArrowText(Vector3D dir, Point3D location, double pixelLength, double value, string name, ETUnit unit)
+        {
+            dir.Normalize();
+            return new GraphicText
+            {
+                Paragraph = new[] { name + Unit.ShowWithUnit(value, unit) },
+                Location3D = location + dir * pixelLength * PixelSize
+            };
+        }
+
+        /// <summary>
+        /// The label of a moment arc about a degree of freedom's axis at location, of the given
+        /// radius in pixels: the name and the value in its unit, halfway along the arc.
+        /// </summary>
+        protected static GraphicText GetArcText(GlobalDOF dof, Point3D location, double pixelRadius, double value, string name, ETUnit unit)
+        {
+            Vector3D axis = GetVector(dof, 1);
+            Vector3D u = Vector3D.CrossProduct(axis, Math.Abs(axis.Z) < 0.9 ? new Vector3D(0, 0, 1) : new Vector3D(1, 0, 0));
+            u.Normalize();
+            Vector3D v = Vector3D.CrossProduct(axis, u);
+            Vector3D half = (u + v) / Math.Sqrt(2);
+            return new GraphicText
+            {
+                Paragraph = new[] { name + Unit.ShowWithUnit(value, unit) },
+                Location3D = location + half * pixelRadius * PixelSize
+            };
+        }
+
+        private static List<Point> Oriented(List<Point> loop, bool counterClockwise)
+        {
+            double area = 0;
+            for (int i = 0; i < loop.Count; i++)
+            {
+                Point a = loop[i], b = loop[(i + 1) % loop.Count];
+                area += a.X * b.Y - b.X * a.Y;
+            }
+            var result = new List<Point>(loop);
+            if ((area > 0) != counterClockwise) result.Reverse();
+            return result;
+        }
+
+        private static bool IsInside(Point p, List<Point> loop)
+        {
+            bool inside = false;
+            for (int i = 0, j = loop.Count - 1; i < loop.Count; j = i++)
+            {
+                if ((loop[i].Y > p.Y) != (loop[j].Y > p.Y) &&
+                    p.X < (loop[j].X - loop[i].X) * (p.Y - loop[i].Y) / (loop[j].Y - loop[i].Y) + loop[i].X)
+                {
+                    inside = !inside;
+                }
+            }
+            return inside;
+        }
+
+        /// <summary>
+        /// Joins a hole to the outline by a cut from the hole's right-most corner to the nearest
+        /// outline corner the cut can reach without crossing an edge, so one ring goes round both.
+        /// </summary>
+        private static List<Point> Bridge(List<Point> ring, List<Point> hole)
+        {
+            int h = Enumerable.Range(0, hole.Count).OrderByDescending(i => hole[i].X).First();
+            Point hp = hole[h];
+            int best = -1;
+            double bestDistance = double.MaxValue;
+            for (int r = 0; r < ring.Count; r++)
+            {
+                double d = (ring[r] - hp).LengthSquared;
+                if (d >= bestDistance || Crosses(hp, ring[r], ring) || Crosses(hp, ring[r], hole)) continue;
+                best = r;
+                bestDistance = d;
+            }
+            if (best < 0) return ring;
+            var joined = ring.Take(best + 1).ToList();
+            for (int i = 0; i <= hole.Count; i++)
+            {
+                joined.Add(hole[(h + i) % hole.Count]);
+            }
+            joined.Add(ring[best]);
+            joined.AddRange(ring.Skip(best + 1));
+            return joined;
+        }
+
+        private static bool Crosses(Point a, Point b, List<Point> loop)
+        {
+            for (int i = 0; i < loop.Count; i++)
+            {
+                Point c = loop[i], d = loop[(i + 1) % loop.Count];
+                if (c == a || c == b || d == a || d == b) continue;
+                if (Cross(a, b, c) * Cross(a, b, d) < 0 && Cross(c, d, a) * Cross(c, d, b) < 0) return true;
+            }
+            return false;
+        }
+
+        private static double Cross(Point a, Point b, Point c) => (b.X - a.X) * (c.Y - a.Y) - (b.Y - a.Y) * (c.X - a.X);
+
+        /// <summary>
+        /// Cuts a counter-clockwise ring into triangles by clipping one ear (a convex corner with
+        /// no other corner inside it) at a time.
+        /// </summary>
+        private static void EarClip(List<Point> ring, Action<Point, Point, Point> add)
+        {
+            var left = Enumerable.Range(0, ring.Count).ToList();
+            while (left.Count > 3)
+            {
+                int ear = -1;
+                for (int i = 0; i < left.Count && ear < 0; i++)
+                {
+                    Point a = ring[left[(i + left.Count - 1) % left.Count]], b = ring[left[i]], c = ring[left[(i + 1) % left.Count]];
+                    if (Cross(a, b, c) <= 0) continue;
+                    if (!left.Select(k => ring[k]).Any(p => p != a && p != b && p != c &&
+                        Cross(a, b, p) > 0 && Cross(b, c, p) > 0 && Cross(c, a, p) > 0))
+                    {
+                        ear = i;
+                        add(a, b, c);
+                    }
+                }
+                // A ring left with no ear (only flat corners) has nothing more to fill.
+                if (ear < 0) return;
+                left.RemoveAt(ear);
+            }
+            if (left.Count == 3 && Cross(ring[left[0]], ring[left[1]], ring[left[2]]) > 0)
+            {
+                add(ring[left[0]], ring[left[1]], ring[left[2]]);
+            }
+        }
+
+        private static void AddTriangle(MeshGeometry3D mesh, Point3D a, Point3D b, Point3D c)
+        {
+            int first = mesh.Positions.Count;
+            mesh.Positions.Add(a);
+            mesh.Positions.Add(b);
+            mesh.Positions.Add(c);
+            mesh.TriangleIndices.Add(first);
+            mesh.TriangleIndices.Add(first + 1);
+            mesh.TriangleIndices.Add(first + 2);
+        }
+
+        #endregion
     }
 }

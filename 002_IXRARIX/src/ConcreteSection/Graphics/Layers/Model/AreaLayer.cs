@@ -3,7 +3,6 @@ using IXRARIX.UI.Graphics;
 using IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Model;
 using System.ComponentModel;
 using System.Windows.Media.Media3D;
-using IXRARIX.ConcreteSection.Graphics.UserInteraction;
 
 namespace IXRARIX.ConcreteSection.Graphics.Layers.Model
 {

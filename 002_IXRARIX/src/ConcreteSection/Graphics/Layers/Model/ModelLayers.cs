@@ -87,6 +87,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Layers.Model
             mServiceCaseLayers = new List<ServiceCaseLayer>();
             Reinforcement.GraphicsFactory = AddReinforcement;
             Load.GraphicsFactory = AddLoad;
+            ColumnLines.GraphicsFactory = AddColumnLine;
             DrawColumnLines = DoDrawColumnLines;
         }
 

@@ -16,7 +16,7 @@ using IXRARIX.ConcreteSection.Graphics.Layers.Results;
 using IXRARIX.ConcreteSection.Filters;
 using IXRARIX.ConcreteSection.Management;
 using static IXRARIX.ConcreteSection.Management.CS;
-using Controller = IXRARIX.ConcreteSection.Management.CS.Controller;
+using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.ConcreteSection.Controls;
 using IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Model;
 
