@@ -291,6 +291,7 @@ namespace IXRARIX.ConcreteSection.Tests.Data
             public void GetPosition(out double x, out double y) { x = 0; y = 0; }
             public bool IsObjectVisible(BaseData dataItem) => true;
             public bool IsVisibleForDelete(BaseData dataItem) => true;
+            public void ShowPreferencesUI(IXRARIX.Data.Preferences.UserPreferences prefs, IXRARIX.Data.Preferences.UserPreferences settings) { }
         }
 
         #endregion

@@ -2,6 +2,7 @@ using System.Collections.Generic;
 using System.Linq;
 using IXRARIX.Data;
 using IXRARIX.Data.Management;
+using IXRARIX.Data.Report;
 
 namespace IXRARIX.ConcreteSection.Data
 {
@@ -14,6 +15,7 @@ namespace IXRARIX.ConcreteSection.Data
         private readonly List<BaseData> mAdded = new List<BaseData>();
         private readonly List<BaseData> mModified = new List<BaseData>();
         private readonly List<BaseData> mRemoved = new List<BaseData>();
+        private readonly List<IReportTable> mTables = new List<IReportTable>();
 
         public Change(ChangeType type)
         {
@@ -52,6 +54,13 @@ namespace IXRARIX.ConcreteSection.Data
         public IEnumerable<BaseData> AddedModifiedOrRemoved => mAdded.Concat(mModified).Concat(mRemoved);
 
         public bool IncludedDelete => mRemoved.Count > 0;
+
+        /// <summary>
+        /// The report tables the command touched; the active report redraws them.
+        /// </summary>
+        public IEnumerable<IReportTable> Tables => mTables;
+        public void AddTable(IReportTable table) => mTables.Add(table);
+        public void AddTables(IEnumerable<IReportTable> tables) => mTables.AddRange(tables);
 
         public void Add(BaseData obj) => mAdded.Add(obj);
         public void AddRange(IEnumerable<BaseData> objs) => mAdded.AddRange(objs);

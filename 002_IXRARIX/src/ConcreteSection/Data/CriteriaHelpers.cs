@@ -3,6 +3,7 @@ using System.Runtime.CompilerServices;
 using System.Collections.Generic;
 using IXRARIX.Design.Members.Concrete;
 using IXRARIX.Core.Utility;
+using IXRARIX.ConcreteSection.Data.Analysis;
 
 namespace IXRARIX.ConcreteSection.Data
 {

@@ -38,6 +38,22 @@ namespace IXRARIX.Core.Interfaces
         }
 
         /// <summary>
+        /// Within the given distance of the other point.
+        /// </summary>
+        public static bool IsClose(this IPoint3D pt, IPoint3D other, double tolerance)
+        {
+            return pt.DistanceSquaredTo(other) <= tolerance * tolerance;
+        }
+
+        /// <summary>
+        /// The first point within the given distance of a location, or null.
+        /// </summary>
+        public static T FirstAt<T>(this IEnumerable<T> points, IPoint3D location, double tolerance) where T : class, IPoint3D
+        {
+            return points.FirstOrDefault(p => p.IsClose(location, tolerance));
+        }
+
+        /// <summary>
         /// Each coordinate equal within DoubleUtility's tolerance.
         /// </summary>
         public static bool IsSameLocation(this IPoint3D pt, IPoint3D other)

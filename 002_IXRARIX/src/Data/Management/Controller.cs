@@ -27,6 +27,11 @@ namespace IXRARIX.Data.Management
         protected TProject mCurrentProject;
         protected IMessageBroadcaster<TChange> mUI;
 
+        /// <summary>
+        /// Null until start-up; the session report it sends at exit.
+        /// </summary>
+        protected UserMetrics mUserMetrics;
+
         private ProjectFile mFile;
         private readonly Stack<UndoLevel> mUndo = new Stack<UndoLevel>();
         private readonly Stack<UndoLevel> mRedo = new Stack<UndoLevel>();
@@ -82,6 +87,7 @@ namespace IXRARIX.Data.Management
         /// </summary>
         public LaunchAction Startup(string[] args)
         {
+            mUserMetrics = new UserMetrics(ProductName);
             if (!InitializeData())
                 return LaunchAction.Exit;
 
@@ -92,6 +98,11 @@ namespace IXRARIX.Data.Management
         /// Runs one step of the initialization; false when it failed.
         /// </summary>
         protected bool Initialize(Func<bool> initialize) => initialize();
+
+        /// <summary>
+        /// Builds the shape library on a worker thread, so start-up need not wait for it.
+        /// </summary>
+        protected void LoadShapesAsync() => System.Threading.Tasks.Task.Run(() => IXRARIX.Data.Shapes.Database.ShapeDatabase.DB.Shapes.Count);
 
         /// <summary>
         /// Runs one step of the initialization that reports the problems it met; false when there

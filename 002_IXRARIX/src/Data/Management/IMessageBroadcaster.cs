@@ -15,5 +15,10 @@ namespace IXRARIX.Data.Management
 
         bool IsControlKeyDown { get; }
         bool IsShiftKeyDown { get; }
+
+        /// <summary>
+        /// Lets the user edit the preferences and the settings.
+        /// </summary>
+        void ShowPreferencesUI(IXRARIX.Data.Preferences.UserPreferences prefs, IXRARIX.Data.Preferences.UserPreferences settings);
     }
 }

@@ -1,3 +1,4 @@
+using System.Collections.Generic;
 using System.Linq;
 using IXRARIX.Core.Geometry;
 using IXRARIX.Core.Interfaces;
@@ -9,6 +10,14 @@ namespace IXRARIX.Data.Shapes
     /// </summary>
     public static class ShapeGeometryExtensions
     {
+        /// <summary>
+        /// The corners of every outline of the shape.
+        /// </summary>
+        public static IEnumerable<IPoint3D> AllBoundaryPoints(this IShapeGeometry shape)
+        {
+            return Enumerable.Range(0, shape.Outlines).SelectMany(i => shape.OutlinePolygon(i).CornerPoints);
+        }
+
         public static Point3D MaxBoundary(this IShapeGeometry shape)
         {
             var corners = Enumerable.Range(0, shape.Outlines).SelectMany(i => shape.OutlinePolygon(i).CornerPoints).ToList();
