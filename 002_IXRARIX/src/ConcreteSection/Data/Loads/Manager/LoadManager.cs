@@ -5,6 +5,7 @@ namespace IXRARIX.ConcreteSection.Data.Loads.Manager {
   using System.Linq;
   using IXRARIX.Data;
   using IXRARIX.Data.Load;
+  using IXRARIX.Data.Management;
   using IXRARIX.ConcreteSection.Data.Analysis;
   using IXRARIX.Core.Utility;
   /// <remarks>This class interfaces between the gui classes and the data classes.  It maintains the lifecycle of the load objects.
@@ -51,7 +52,7 @@ namespace IXRARIX.ConcreteSection.Data.Loads.Manager {
     /// <summary>Use this rather than copy ctor for LoadManager</summary>
     /// <remarks>The copy ctor doesn't deal with sym references very well becauase the objects aren't yet indexed yet,
     /// and you can't reindex without undo reference being the same</remarks>
-    public LoadManager DeepClone(IXRARIX.Core.Interfaces.IReadReference project, Criteria criteria, IXRARIX.ConcreteSection.Data.Structure.Model.IReadonlyModel model) {
+    public LoadManager DeepClone(IXRARIX.Core.Interfaces.IReadReference project, Criteria criteria, IReadonlyModel model) {
       // borrow the file IO stuff to do it.   33% sure this is faster than using reflection
       LoadManager clone = null;
       using (MemoryStream stream = new MemoryStream()) {
