@@ -282,6 +282,7 @@ namespace IXRARIX.ConcreteSection.Tests.Data
             public void BroadcastMessage(string format, params object[] args) { }
             public void BroadcastBusy(bool expectLong) { }
             public void BroadcastReady() { }
+            public void ShowPreferencesUI(IXRARIX.Data.Preferences.UserPreferences prefs, IXRARIX.Data.Preferences.UserPreferences settings) { }
             public bool IsControlKeyDown => false;
             public bool IsShiftKeyDown => false;
             public void ReadUI(BinaryReader stream) { }

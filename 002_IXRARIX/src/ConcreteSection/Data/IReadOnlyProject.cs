@@ -17,6 +17,7 @@ namespace IXRARIX.ConcreteSection.Data
     {
         IReadonlyModel Model { get; }
         IReadonlyLoadManager LoadManager { get; }
+        Criteria Criteria { get; }
 
         IReadOnlyList<Area> Areas { get; }
         IEnumerable<Vertex> Vertices { get; }

@@ -106,5 +106,21 @@ namespace IXRARIX.Core.Interfaces
             }
             return kept;
         }
+
+        /// <summary>
+        /// True when the points lie within tolerance of each other.
+        /// </summary>
+        public static bool IsClose(this IPoint3D pt, IPoint3D other, double tolerance)
+        {
+            return pt.DistanceSquaredTo(other) <= tolerance * tolerance;
+        }
+
+        /// <summary>
+        /// The first point within tolerance of pt, or the default (null) when there is none.
+        /// </summary>
+        public static T FirstAt<T>(this IEnumerable<T> points, IPoint3D pt, double tolerance) where T : IPoint3D
+        {
+            return points.FirstOrDefault(p => p.IsClose(pt, tolerance));
+        }
     }
 }

@@ -31,7 +31,11 @@ namespace IXRARIX.Data.Management
         private readonly Stack<UndoLevel> mUndo = new Stack<UndoLevel>();
         private readonly Stack<UndoLevel> mRedo = new Stack<UndoLevel>();
         private readonly List<string> mRecentFiles = new List<string>();
-        private const int cRecentFileCount = 10;
+
+        /// <summary>
+        /// The session's usage report, sent on exit; made at start-up.
+        /// </summary>
+        protected UserMetrics mUserMetrics;
 
         public static string ProductName => Product.Information.Name;
 
@@ -82,10 +86,19 @@ namespace IXRARIX.Data.Management
         /// </summary>
         public LaunchAction Startup(string[] args)
         {
+            mUserMetrics = new UserMetrics(Product.Information?.Name);
             if (!InitializeData())
                 return LaunchAction.Exit;
 
             return ProcessCommandLine(args);
+        }
+
+        /// <summary>
+        /// Builds the shape library on a worker thread, so the first shape dialog need not wait.
+        /// </summary>
+        protected void LoadShapesAsync()
+        {
+            System.Threading.Tasks.Task.Run(() => Shapes.Database.ShapeDatabase.DB.Shapes.Count);
         }
 
         /// <summary>
@@ -273,8 +286,9 @@ namespace IXRARIX.Data.Management
         {
             mRecentFiles.RemoveAll(p => string.Equals(p, path, StringComparison.OrdinalIgnoreCase));
             mRecentFiles.Insert(0, path);
-            if (mRecentFiles.Count > cRecentFileCount)
-                mRecentFiles.RemoveRange(cRecentFileCount, mRecentFiles.Count - cRecentFileCount);
+            int count = HistoryFiles.HistoryFileCount.IntValue;
+            if (mRecentFiles.Count > count)
+                mRecentFiles.RemoveRange(count, mRecentFiles.Count - count);
         }
 
         /// <summary>

@@ -13,6 +13,11 @@ namespace IXRARIX.Data.Management
         void BroadcastBusy(bool expectLong);
         void BroadcastReady();
 
+        /// <summary>
+        /// Shows the preferences dialog over the user's preferences and the program's settings.
+        /// </summary>
+        void ShowPreferencesUI(Preferences.UserPreferences prefs, Preferences.UserPreferences settings);
+
         bool IsControlKeyDown { get; }
         bool IsShiftKeyDown { get; }
     }

@@ -1,3 +1,4 @@
+using System.Collections.Generic;
 using System.Linq;
 using IXRARIX.Core.Geometry;
 using IXRARIX.Core.Interfaces;
@@ -19,6 +20,14 @@ namespace IXRARIX.Data.Shapes
         {
             var corners = Enumerable.Range(0, shape.Outlines).SelectMany(i => shape.OutlinePolygon(i).CornerPoints).ToList();
             return new Point3D(corners.Min(p => p.X), corners.Min(p => p.Y));
+        }
+
+        /// <summary>
+        /// The corners of all the shape's outlines.
+        /// </summary>
+        public static IEnumerable<IPoint3D> AllBoundaryPoints(this IShapeGeometry shape)
+        {
+            return Enumerable.Range(0, shape.Outlines).SelectMany(i => shape.OutlinePolygon(i).CornerPoints);
         }
     }
 }
