@@ -282,7 +282,6 @@ namespace IXRARIX.ConcreteSection.Tests.Data
             public void BroadcastMessage(string format, params object[] args) { }
             public void BroadcastBusy(bool expectLong) { }
             public void BroadcastReady() { }
-            public void ShowPreferencesUI(IXRARIX.Data.Preferences.UserPreferences prefs, IXRARIX.Data.Preferences.UserPreferences settings) { }
             public bool IsControlKeyDown => false;
             public bool IsShiftKeyDown => false;
             public void ReadUI(BinaryReader stream) { }
@@ -292,6 +291,7 @@ namespace IXRARIX.ConcreteSection.Tests.Data
             public void GetPosition(out double x, out double y) { x = 0; y = 0; }
             public bool IsObjectVisible(BaseData dataItem) => true;
             public bool IsVisibleForDelete(BaseData dataItem) => true;
+            public void ShowPreferencesUI(IXRARIX.Data.Preferences.UserPreferences prefs, IXRARIX.Data.Preferences.UserPreferences settings) { }
         }
 
         #endregion

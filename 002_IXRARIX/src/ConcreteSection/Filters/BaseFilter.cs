@@ -258,7 +258,7 @@ namespace IXRARIX.ConcreteSection.Filters
             broadCastChange.AssertObject("change delegate sent to WindowFilter");
             mBroadCaster = broadCastChange;
         }
-        protected void OnFilterPropertyChanged(String propertyName, Type objectType)
+        protected void OnFilterPropertyChanged(String propertyName, Type objectType = null)
         {
             // The grid is notified first, then the window gets a FilterChange. A null objectType
             // falls back to the runtime filter type.

@@ -15,7 +15,7 @@ namespace IXRARIX.Core.Utility
             yield return item;
         }
 
-        public static IEnumerable<T> Enumerate<T>(params T[] items) => items.AsEnumerable();
+        public static IEnumerable<T> Enumerate<T>(this T[] items) => items.AsEnumerable();
 
         /// <summary>
         /// The items as a plain sequence; the extension form of Enumerate, for an array in hand.

@@ -1,48 +1,45 @@
 using System;
 using System.Collections.Generic;
-using System.Globalization;
-using System.Linq;
 
 namespace IXRARIX.Core.Utility
 {
     /// <summary>
-    /// Makes names that are not taken yet.
+    /// Makes a name that no other object has yet by adding a number to a base name.
     /// </summary>
     public static class NameGenerator
     {
         /// <summary>
-        /// The name itself when it is free, else the format (with {0} for a number) filled with the
-        /// first number from start on that gives a free name.
+        /// The base name while it is free, else the format filled with the first number from
+        /// first on whose result is free.
         /// </summary>
-        public static string Generate(string name, string format, Func<string, bool> isFree, int start)
+        public static string Generate(string baseName, string format, Func<string, bool> isFree, int first)
         {
-            if (isFree(name))
-                return name;
-            for (int i = start; ; i++)
+            if (isFree(baseName))
             {
-                string candidate = string.Format(CultureInfo.InvariantCulture, format, i);
-                if (isFree(candidate))
-                    return candidate;
+                return baseName;
+            }
+            for (int i = first; ; i++)
+            {
+                string name = string.Format(format, i);
+                if (isFree(name))
+                {
+                    return name;
+                }
             }
         }
 
         /// <summary>
-        /// The base name followed by the number one past the highest one the existing names give
-        /// it; the base name alone when it is free and a number is not asked for.
+        /// The base name while no existing name matches it (unless a number is always wanted),
+        /// else the base name, a space and the first number from 1 on that makes it unique.
         /// </summary>
         public static string Generate(string baseName, IEnumerable<string> existingNames, bool ignoreCase, bool alwaysAddNumber)
         {
-            StringComparison comparison = ignoreCase ? StringComparison.OrdinalIgnoreCase : StringComparison.Ordinal;
-            var names = existingNames.Where(n => n != null).ToList();
-            if (!alwaysAddNumber && !names.Any(n => string.Equals(n, baseName, comparison)))
-                return baseName;
-            int highest = 0;
-            foreach (string name in names.Where(n => n.StartsWith(baseName, comparison)))
+            var names = new HashSet<string>(existingNames, ignoreCase ? StringComparer.OrdinalIgnoreCase : StringComparer.Ordinal);
+            if (!alwaysAddNumber && !names.Contains(baseName))
             {
-                if (int.TryParse(name.Substring(baseName.Length).Trim(), NumberStyles.None, CultureInfo.InvariantCulture, out int number))
-                    highest = Math.Max(highest, number);
+                return baseName;
             }
-            return baseName + (highest + 1).ToString(CultureInfo.InvariantCulture);
+            return Generate(baseName + " 1", baseName + " {0}", s => !names.Contains(s), 2);
         }
     }
 }

@@ -27,15 +27,15 @@ namespace IXRARIX.Data.Management
         protected TProject mCurrentProject;
         protected IMessageBroadcaster<TChange> mUI;
 
+        /// <summary>
+        /// Null until start-up; the session report it sends at exit.
+        /// </summary>
+        protected UserMetrics mUserMetrics;
+
         private ProjectFile mFile;
         private readonly Stack<UndoLevel> mUndo = new Stack<UndoLevel>();
         private readonly Stack<UndoLevel> mRedo = new Stack<UndoLevel>();
         private readonly List<string> mRecentFiles = new List<string>();
-
-        /// <summary>
-        /// The session's usage report, sent on exit; made at start-up.
-        /// </summary>
-        protected UserMetrics mUserMetrics;
 
         public static string ProductName => Product.Information.Name;
 
@@ -86,7 +86,7 @@ namespace IXRARIX.Data.Management
         /// </summary>
         public LaunchAction Startup(string[] args)
         {
-            mUserMetrics = new UserMetrics(Product.Information?.Name);
+            mUserMetrics = new UserMetrics(ProductName);
             if (!InitializeData())
                 return LaunchAction.Exit;
 
@@ -94,17 +94,14 @@ namespace IXRARIX.Data.Management
         }
 
         /// <summary>
-        /// Builds the shape library on a worker thread, so the first shape dialog need not wait.
-        /// </summary>
-        protected void LoadShapesAsync()
-        {
-            System.Threading.Tasks.Task.Run(() => Shapes.Database.ShapeDatabase.DB.Shapes.Count);
-        }
-
-        /// <summary>
         /// Runs one step of the initialization; false when it failed.
         /// </summary>
         protected bool Initialize(Func<bool> initialize) => initialize();
+
+        /// <summary>
+        /// Builds the shape library on a worker thread, so start-up need not wait for it.
+        /// </summary>
+        protected void LoadShapesAsync() => System.Threading.Tasks.Task.Run(() => IXRARIX.Data.Shapes.Database.ShapeDatabase.DB.Shapes.Count);
 
         /// <summary>
         /// Runs one step of the initialization that reports the problems it met; false when there

@@ -13,12 +13,12 @@ namespace IXRARIX.Data.Management
         void BroadcastBusy(bool expectLong);
         void BroadcastReady();
 
-        /// <summary>
-        /// Shows the preferences dialog over the user's preferences and the program's settings.
-        /// </summary>
-        void ShowPreferencesUI(Preferences.UserPreferences prefs, Preferences.UserPreferences settings);
-
         bool IsControlKeyDown { get; }
         bool IsShiftKeyDown { get; }
+
+        /// <summary>
+        /// Lets the user edit the preferences and the settings.
+        /// </summary>
+        void ShowPreferencesUI(IXRARIX.Data.Preferences.UserPreferences prefs, IXRARIX.Data.Preferences.UserPreferences settings);
     }
 }

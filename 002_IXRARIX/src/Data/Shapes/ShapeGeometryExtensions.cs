@@ -10,6 +10,14 @@ namespace IXRARIX.Data.Shapes
     /// </summary>
     public static class ShapeGeometryExtensions
     {
+        /// <summary>
+        /// The corners of every outline of the shape.
+        /// </summary>
+        public static IEnumerable<IPoint3D> AllBoundaryPoints(this IShapeGeometry shape)
+        {
+            return Enumerable.Range(0, shape.Outlines).SelectMany(i => shape.OutlinePolygon(i).CornerPoints);
+        }
+
         public static Point3D MaxBoundary(this IShapeGeometry shape)
         {
             var corners = Enumerable.Range(0, shape.Outlines).SelectMany(i => shape.OutlinePolygon(i).CornerPoints).ToList();
@@ -20,14 +28,6 @@ namespace IXRARIX.Data.Shapes
         {
             var corners = Enumerable.Range(0, shape.Outlines).SelectMany(i => shape.OutlinePolygon(i).CornerPoints).ToList();
             return new Point3D(corners.Min(p => p.X), corners.Min(p => p.Y));
-        }
-
-        /// <summary>
-        /// The corners of all the shape's outlines.
-        /// </summary>
-        public static IEnumerable<IPoint3D> AllBoundaryPoints(this IShapeGeometry shape)
-        {
-            return Enumerable.Range(0, shape.Outlines).SelectMany(i => shape.OutlinePolygon(i).CornerPoints);
         }
     }
 }

@@ -52,7 +52,7 @@ namespace IXRARIX.ConcreteSection.Data.Loads.Manager {
     /// <summary>Use this rather than copy ctor for LoadManager</summary>
     /// <remarks>The copy ctor doesn't deal with sym references very well becauase the objects aren't yet indexed yet,
     /// and you can't reindex without undo reference being the same</remarks>
-    public LoadManager DeepClone(IXRARIX.Core.Interfaces.IReadReference project, Criteria criteria, IReadonlyModel model) {
+    public LoadManager DeepClone(IXRARIX.Core.Interfaces.IReadReference project, Criteria criteria, IXRARIX.ConcreteSection.Data.IReadonlyModel model) {
       // borrow the file IO stuff to do it.   33% sure this is faster than using reflection
       LoadManager clone = null;
       using (MemoryStream stream = new MemoryStream()) {
