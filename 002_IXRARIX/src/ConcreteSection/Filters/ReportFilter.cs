@@ -3,31 +3,19 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Windows;
 using IXRARIX.ConcreteSection.Data;
-using IXRARIX.ConcreteSection.Data.Loading;
 using IXRARIX.ConcreteSection.Management;
 using IXRARIX.ConcreteSection.Data.Reporting;
 
 using IXRARIX.Core.Utility.Reflection;
-using IXRARIX.Core.Application.Preferences;
-using IXRARIX.Core.Licensing.Implementation;
 using System.ComponentModel;
 using System.Printing;
-using WW.Math;
 using IXRARIX.ConcreteSection.Data.Reporting.ProjectTables;
 using IXRARIX.ConcreteSection.Data.Reporting.ResultTables;
 using IXRARIX.ConcreteSection.Dialogs;
 using IXRARIX.Data;
-using IXRARIX.Core.Collections;
 using IXRARIX.Data.Report;
 using IXRARIX.ConcreteSection.Data.Reporting.LoadTables;
-using IXRARIX.ConcreteSection.Data.Reporting.UserTables;
-using IXRARIX.Data.GraphDisplay;
 
-using ElementFilter = IXRARIX.ConcreteSection.Data.Structure.ElementFilter;
-using IXRARIX.ConcreteSection.Data.Structure.Loads;
-using IXRARIX.ConcreteSection.Data.Report;
-using IXRARIX.ConcreteSection.Data.Reporting.SDTables;
-using IXRARIX.ConcreteSection.Data.Reporting.MATables;
 
 namespace IXRARIX.ConcreteSection.Filters
 {

@@ -1,4 +1,5 @@
 using System.ComponentModel;
+using System.Linq;
 using IXRARIX.ConcreteSection.Data.Results;
 using IXRARIX.Core.Engineering.Results;
 using IXRARIX.Core.Units;
@@ -31,7 +32,7 @@ namespace IXRARIX.ConcreteSection.Management.ViewModels.Results
             mConcreteResult = new UIConcreteResult( WrappedCase.Extremes.ConcreteStress, WrappedCase.Extremes.ConcreteStrain );
             // Envelope over every bar result of the case. Its name row is hidden because the
             // summary does not point to a selection.
-            mReinforcementResult = new UIReinforcementResult(WrappedCase.ReinforcementResults, true);
+            mReinforcementResult = new UIReinforcementResult(WrappedCase.ReinforcementResults.Select(r => new UIReinforcementResult(r)).ToList(), true);
         }
 
         // ~ Properties (Public) ----------------------------------------------
