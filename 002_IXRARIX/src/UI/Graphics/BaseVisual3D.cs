@@ -8,6 +8,7 @@ using IXRARIX.Core.Engineering;
 using IXRARIX.Core.Units;
 using IXRARIX.Data;
 using IXRARIX.UI.Filters;
+using IXRARIX.UI.Utilities;
 
 namespace IXRARIX.UI.Graphics
 {
@@ -46,7 +47,7 @@ namespace IXRARIX.UI.Graphics
         /// </summary>
         public class PreferenceData
         {
-            public PreferenceData(double pixelSize, Brush normalBrush, Brush lineBrush, double opacity = 1.0)
+            public PreferenceData(double pixelSize, SolidColorBrush normalBrush, SolidColorBrush lineBrush, double opacity = 1.0)
             {
                 PixelSize = pixelSize;
                 Opacity = opacity;
@@ -58,23 +59,26 @@ namespace IXRARIX.UI.Graphics
 
             public double Opacity { get; }
 
-            public Brush NormalBrush { get; }
+            /// <summary>
+            /// Replaced by a visual kind whose colour preference changed.
+            /// </summary>
+            public SolidColorBrush NormalBrush { get; set; }
 
-            public Brush LineBrush { get; }
+            public SolidColorBrush LineBrush { get; set; }
 
             /// <summary>
             /// The brush of the object's material, when the filter colours by material.
             /// </summary>
             public Brush MaterialBrush { get; set; }
 
-            public Brush SelectedBrush => new SolidColorBrush(selectedMaterialColor);
+            public SolidColorBrush SelectedBrush => new SolidColorBrush(selectedMaterialColor);
 
-            public Brush HighlightedBrush => new SolidColorBrush(highlightedColor);
+            public SolidColorBrush HighlightedBrush => new SolidColorBrush(highlightedColor);
 
-            private static Brush WithOpacity(Brush brush, double opacity)
+            private static SolidColorBrush WithOpacity(SolidColorBrush brush, double opacity)
             {
                 if (brush == null || opacity >= 1.0) return brush;
-                Brush clone = brush.Clone();
+                SolidColorBrush clone = brush.Clone();
                 clone.Opacity = opacity;
                 return clone;
             }
@@ -348,6 +352,32 @@ namespace IXRARIX.UI.Graphics
         {
             var mesh = new MeshGeometry3D();
             AddBox(mesh, start, end, thickness);
+            return mesh;
+        }
+
+        /// <summary>
+        /// A bar from start to end with the given number of sides round it, thickness across, and
+        /// its two ends closed when closeEnds.
+        /// </summary>
+        protected static MeshGeometry3D Line(Point3D start, Point3D end, double thickness, int sides, bool closeEnds)
+        {
+            var mesh = new MeshGeometry3D();
+            Vector3D along = end - start;
+            if (along.Length <= 0 || sides < 3) return mesh;
+            Square(along, out Vector3D a, out Vector3D b);
+            var ring = Enumerable.Range(0, sides).Select(i => 2 * Math.PI * i / sides)
+                                 .Select(t => (a * Math.Cos(t) + b * Math.Sin(t)) * thickness / 2).ToList();
+            for (int i = 0; i < sides; i++)
+            {
+                Vector3D p = ring[i], q = ring[(i + 1) % sides];
+                AddTriangle(mesh, start + p, start + q, end + q);
+                AddTriangle(mesh, start + p, end + q, end + p);
+                if (closeEnds)
+                {
+                    AddTriangle(mesh, start, start + q, start + p);
+                    AddTriangle(mesh, end, end + p, end + q);
+                }
+            }
             return mesh;
         }
 
@@ -721,12 +751,12 @@ namespace IXRARIX.UI.Graphics
         /// The edges go to the picture view's lines, and into the picture view when
         /// refreshPicutreView.
         /// </summary>
-        protected void AddWireFrame(List<List<Point>> outlines, Point3D start, Point3D end, Vector3D localY, bool fewCorners,
+        protected void AddWireFrame(List<List<Point>> outlines, Point3D start, Point3D end, Core.Geometry.Vector3D localY, bool fewCorners,
             int lengthwiseCount, bool refreshPicutreView = false)
         {
             Vector3D along = end - start;
             along.Normalize();
-            Vector3D y = localY;
+            Vector3D y = localY.ToMediaVector3D();
             y.Normalize();
             Vector3D x = Vector3D.CrossProduct(y, along);
             Point3D Place(Point p, Point3D at)

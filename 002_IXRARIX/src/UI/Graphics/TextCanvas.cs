@@ -105,6 +105,45 @@ namespace IXRARIX.UI.Graphics
             return result;
         }
 
+        /// <summary>
+        /// The model point on the section plane (Z 0) that shows at a point of this canvas, or
+        /// null with no viewport or camera yet, or a camera looking along the plane.
+        /// </summary>
+        public Point3D? ToModel(Point point)
+        {
+            if (!(mViewport?.Camera is ProjectionCamera camera)) return null;
+            Rect view = mViewport.Viewport;
+            if (view.Width <= 0 || view.Height <= 0) return null;
+            Vector3D look = camera.LookDirection;
+            look.Normalize();
+            Vector3D right = Vector3D.CrossProduct(look, camera.UpDirection);
+            right.Normalize();
+            Vector3D up = Vector3D.CrossProduct(right, look);
+            // Both offsets are in widths of the view, as the camera's width or field of view
+            // spans the view's width.
+            double sx = (point.X - view.Width / 2) / view.Width;
+            double sy = (view.Height / 2 - point.Y) / view.Width;
+            Point3D origin;
+            Vector3D ray;
+            if (camera is OrthographicCamera ortho)
+            {
+                origin = camera.Position + right * (sx * ortho.Width) + up * (sy * ortho.Width);
+                ray = look;
+            }
+            else if (camera is PerspectiveCamera perspective)
+            {
+                double width = 2 * System.Math.Tan(perspective.FieldOfView * System.Math.PI / 360);
+                origin = camera.Position;
+                ray = look + right * (sx * width) + up * (sy * width);
+            }
+            else
+            {
+                return null;
+            }
+            if (System.Math.Abs(ray.Z) < 1e-12) return null;
+            return origin + ray * (-origin.Z / ray.Z);
+        }
+
         #endregion
     }
 }

@@ -1,6 +1,8 @@
 using System;
 using System.Windows.Media.Media3D;
 
+using IXRARIX.UI.Utilities;
+
 namespace IXRARIX.UI.Graphics
 {
     /// <summary>
@@ -102,8 +104,9 @@ namespace IXRARIX.UI.Graphics
         /// Lays the geometry's Z axis from start to end with its Y axis along localY (made square
         /// to the line). A line of no length leaves the placement as it was.
         /// </summary>
-        public void UpdateLineLocation(Point3D start, Point3D end, Vector3D localY)
+        public void UpdateLineLocation(Point3D start, Point3D end, Core.Geometry.Vector3D sectionY)
         {
+            Vector3D localY = sectionY.ToMediaVector3D();
             Vector3D z = end - start;
             double length = z.Length;
             if (length <= 0) return;

@@ -8,10 +8,5 @@ namespace IXRARIX.ConcreteSection.Graphics.Views
     public interface ICSPlot : IPlotBase
     {
         bool PlotDemands { get; set; }
-
-        /// <summary>
-        /// Shows the dialog in which the user sets up the plot.
-        /// </summary>
-        void DoCustomizeDialog();
     }
 }

@@ -1,15 +1,12 @@
 using Gigasoft.ProEssentials;
 
-using IXRARIX.Core.SwissArmy;
 using IXRARIX.Core.Units;
 using IXRARIX.Core.Utility;
 
 using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Analysis;
 using IXRARIX.ConcreteSection.Data.Results;
-using IXRARIX.ConcreteSection.Graphics.ViewModels;
 using static IXRARIX.ConcreteSection.Management.CS;
-using IXRARIX.ConcreteSection.Reports;
 
 using IXRARIX.Data.Preferences;
 

@@ -12,5 +12,12 @@ namespace IXRARIX.UI.Graphics.Plotting
         GridStyle GridLines { get; set; }
 
         DataShadows Shadows { get; set; }
+
+        bool Annotations { get; set; }
+
+        /// <summary>
+        /// Shows the dialog in which the user sets up the plot.
+        /// </summary>
+        void DoCustomizeDialog();
     }
 }

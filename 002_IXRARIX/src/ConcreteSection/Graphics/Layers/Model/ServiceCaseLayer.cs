@@ -3,6 +3,7 @@ using IXRARIX.UI.Graphics;
 using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.ConcreteSection.Controls;
 using IXRARIX.ConcreteSection.Filters;
+using IXRARIX.ConcreteSection.Management;
 using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.Core.Engineering;
 using IXRARIX.Core.Utility;

@@ -4,6 +4,7 @@ using IXRARIX.ConcreteSection.Data.Results;
 using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.ConcreteSection.Filters;
 using IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Results;
+using IXRARIX.ConcreteSection.Management;
 using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.UI.Controls;
 using IXRARIX.UI.Graphics;

@@ -1,4 +1,3 @@
-using ConcreteSection.Data.Enums;
 using IXRARIX.Core.Geometry;
 using IXRARIX.Core.Interfaces;
 using IXRARIX.Core.Units;

@@ -2,21 +2,18 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Media;
 using IXRARIX.Core.Utility;
-using IXRARIX.Data.Models;
 using IXRARIX.UI.Graphics;
 using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.ConcreteSection.Filters;
 using IXRARIX.ConcreteSection.Management;
 using IXRARIX.UI.Utilities;
-using ConcreteSection.Data.Enums;
 using IXRARIX.Core.Units;
 using IXRARIX.Core.Engineering;
 using System.Windows.Media.Media3D;
 using System.Linq;
 using IXRARIX.UI.Framework;
 using IXRARIX.ConcreteSection.Data.Structure;
-using IXRARIX.ConcreteSection.Data.Structure.Lines;
 
 namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Model
 {

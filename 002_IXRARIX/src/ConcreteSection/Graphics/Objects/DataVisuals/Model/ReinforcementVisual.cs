@@ -6,9 +6,7 @@ using System.Linq;
 using IXRARIX.UI.Graphics;
 using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Structure;
-using IXRARIX.ConcreteSection.Drawings;
 using IXRARIX.ConcreteSection.Filters;
-using IXRARIX.UI.ModelPalettes;
 using IXRARIX.UI.Utilities;
 using IXRARIX.Core.Interfaces;
 

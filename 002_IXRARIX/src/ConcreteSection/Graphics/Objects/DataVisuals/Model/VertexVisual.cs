@@ -9,14 +9,10 @@ using IXRARIX.Core.Interfaces;
 using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Structure;
 using static IXRARIX.ConcreteSection.Filters.ModelFilter;
-using IXRARIX.ConcreteSection.Graphics.Objects.DataObjects;
 using IXRARIX.ConcreteSection.Management;
 using static IXRARIX.ConcreteSection.Management.CS;
-using IXRARIX.ConcreteSection.Management.Operations;
-using IXRARIX.ConcreteSection.UI.Bars.Inquiries;
 using IXRARIX.UI;
 using IXRARIX.UI.Graphics;
-using IXRARIX.UI.Graphics.MouseInput;
 using IXRARIX.UI.Utilities;
 using Ab3d.Meshes;
 

@@ -15,7 +15,7 @@ using System.Windows.Media;
 using IXRARIX.ConcreteSection.Data.Results;
 using IXRARIX.Core.Units;
 using static IXRARIX.ConcreteSection.Filters.ResultFilter;
-using IXRARIX.UI.Graphics.BaseVisual3D;
+using static IXRARIX.UI.Graphics.BaseVisual3D;
 using IXRARIX.Core.Geometry;
 using IXRARIX.ConcreteSection.Management;
 
