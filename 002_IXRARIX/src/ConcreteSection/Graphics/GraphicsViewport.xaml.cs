@@ -515,7 +515,7 @@ namespace IXRARIX.ConcreteSection.Graphics
 						{
 							BaseVisual3D.CreateVisualGeometry(BaseVisual3D.VisualObjectType.MODEL_OBJECT);
 						}
-						if (fc.ObjectType == typeof(ResultObject))
+						if (fc.ObjectType == typeof(Result))
 						{
 							BaseVisual3D.CreateVisualGeometry(BaseVisual3D.VisualObjectType.RESULT_OBJECT);
 						}

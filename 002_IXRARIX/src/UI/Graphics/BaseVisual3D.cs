@@ -160,6 +160,11 @@ namespace IXRARIX.UI.Graphics
         public Material Material => myMaterial;
 
         /// <summary>
+        /// The box round what the visual draws, in the model's axes.
+        /// </summary>
+        public Rect3D Bounds => VisualTreeHelper.GetDescendantBounds(this);
+
+        /// <summary>
         /// The size of a screen pixel in model units.
         /// </summary>
         public static double PixelSize => BaseGraphics.PixelSize;

@@ -1,8 +1,11 @@
+using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Linq;
 using System.Reflection;
+using System.Windows;
 using System.Windows.Media.Media3D;
+using IXRARIX.Data;
 
 namespace IXRARIX.UI.Graphics
 {
@@ -135,6 +138,53 @@ namespace IXRARIX.UI.Graphics
                 }
             }
             return list;
+        }
+
+        /// <summary>
+        /// The box, in the axes changeOfBasis turns the model into, round the shown visuals whose
+        /// objects pass visible. False when there is none.
+        /// </summary>
+        public bool GetVisibleExtents(Transform3D changeOfBasis, Func<IBaseData, bool> visible, out Point3D start, out Point3D end)
+        {
+            Rect3D all = Rect3D.Empty;
+            foreach (var visual in VisibleVisualObjects().Where(v => v.DataObject == null || visible(v.DataObject)))
+            {
+                Rect3D bounds = visual.Bounds;
+                if (!bounds.IsEmpty)
+                {
+                    all.Union(changeOfBasis.TransformBounds(bounds));
+                }
+            }
+            start = all.IsEmpty ? new Point3D() : all.Location;
+            end = all.IsEmpty ? new Point3D() : new Point3D(all.X + all.SizeX, all.Y + all.SizeY, all.Z + all.SizeZ);
+            return !all.IsEmpty;
+        }
+
+        /// <summary>
+        /// The objects of the shown visuals a box on the screen takes: those wholly inside it, or,
+        /// when touching (a box dragged from right to left), those it touches. worldToScreen
+        /// takes model points to the screen.
+        /// </summary>
+        public void GetInsideObjects(Matrix3D worldToScreen, bool touching, Rect box, out List<BaseData> list)
+        {
+            list = new List<BaseData>();
+            foreach (var visual in VisibleVisualObjects().Where(v => v.DataObject != null))
+            {
+                Rect3D bounds = visual.Bounds;
+                if (bounds.IsEmpty) continue;
+                Rect rect = Rect.Empty;
+                foreach (double x in new[] { bounds.X, bounds.X + bounds.SizeX })
+                    foreach (double y in new[] { bounds.Y, bounds.Y + bounds.SizeY })
+                        foreach (double z in new[] { bounds.Z, bounds.Z + bounds.SizeZ })
+                        {
+                            Point3D p = worldToScreen.Transform(new Point3D(x, y, z));
+                            rect.Union(new Point(p.X, p.Y));
+                        }
+                if (touching ? box.IntersectsWith(rect) : box.Contains(rect))
+                {
+                    list.Add(visual.DataObject);
+                }
+            }
         }
 
         /// <summary>
