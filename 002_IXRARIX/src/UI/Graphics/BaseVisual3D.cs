@@ -129,6 +129,8 @@ namespace IXRARIX.UI.Graphics
         private bool mNoPixelScale;
         protected VisualTransform pictureViewTransform;
         protected VisualTransform lineViewTransform;
+        private readonly List<Point3D> mSnapPoints = new List<Point3D>();
+        private readonly Model3DGroup mSnapMarkers = new Model3DGroup();
 
         #endregion
 
@@ -496,6 +498,11 @@ namespace IXRARIX.UI.Graphics
         }
 
         /// <summary>
+        /// The points of the visual a click snaps to.
+        /// </summary>
+        public IReadOnlyList<Point3D> SnapPoints => mSnapPoints;
+
+        /// <summary>
         /// Enters the visual in its layer when it is to be drawn and takes it out when not.
         /// </summary>
         public virtual void UpdateFilterVisibility()
@@ -695,6 +702,61 @@ namespace IXRARIX.UI.Graphics
         }
 
         #region Shape and Text Helpers
+
+        /// <summary>
+        /// Takes away the visual's snap points and their marks.
+        /// </summary>
+        protected void CreateSnapPoints()
+        {
+            mSnapPoints.Clear();
+            mSnapMarkers.Children.Clear();
+            pictureViewVisuals.Children.Remove(mSnapMarkers);
+            lineViewVisuals.Children.Remove(mSnapMarkers);
+        }
+
+        /// <summary>
+        /// Adds as snap points the corners of a closed outline and perEdge points splitting each
+        /// of its edges evenly, and marks them in both views.
+        /// </summary>
+        protected void CreateSnapPoints(List<Point3D> corners, double perEdge)
+        {
+            int count = (int)perEdge;
+            for (int i = 0; i < corners.Count; i++)
+            {
+                Point3D a = corners[i], b = corners[(i + 1) % corners.Count];
+                mSnapPoints.Add(a);
+                for (int k = 1; k <= count; k++)
+                {
+                    mSnapPoints.Add(a + (b - a) * k / (count + 1));
+                }
+            }
+            double size = AdornerPixelSize * PixelSize;
+            var marker = new DiffuseMaterial(new SolidColorBrush(adornerColor));
+            foreach (Point3D p in mSnapPoints)
+            {
+                mSnapMarkers.Children.Add(new GeometryModel3D(Line(p - new Vector3D(0, 0, size / 2), p + new Vector3D(0, 0, size / 2), size), marker));
+            }
+            if (!pictureViewVisuals.Children.Contains(mSnapMarkers)) pictureViewVisuals.Children.Add(mSnapMarkers);
+            if (!lineViewVisuals.Children.Contains(mSnapMarkers)) lineViewVisuals.Children.Add(mSnapMarkers);
+        }
+
+        /// <summary>
+        /// Adds a line of label text to the first buffer while it holds no more than max
+        /// characters, and to the second after that.
+        /// </summary>
+        protected static void addToBuffers(ref string buf1, ref string buf2, int max, ref int lines, string text)
+        {
+            if (string.IsNullOrEmpty(text)) return;
+            if (buf2.Length == 0 && buf1.Length + text.Length + 1 <= max)
+            {
+                buf1 = buf1.Length == 0 ? text : buf1 + "\n" + text;
+            }
+            else if (buf2.Length + text.Length + 1 <= max)
+            {
+                buf2 = buf2.Length == 0 ? text : buf2 + "\n" + text;
+            }
+            lines++;
+        }
 
         /// <summary>
         /// A solid made by pushing flat outlines (with their holes) along Z: the sides of every

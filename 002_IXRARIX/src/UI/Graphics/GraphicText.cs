@@ -1,3 +1,4 @@
+using System.Linq;
 using System.Windows.Media.Media3D;
 
 namespace IXRARIX.UI.Graphics
@@ -16,5 +17,10 @@ namespace IXRARIX.UI.Graphics
         public double LineSpacing;
 
         public IXRARIX.Core.Geometry.Vector3D Vector;
+
+        /// <summary>
+        /// Whether there is a line to show.
+        /// </summary>
+        public bool HasText => Paragraph != null && Paragraph.Any(l => !string.IsNullOrEmpty(l));
     }
 }

@@ -314,7 +314,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Model
         {
             // Highlighting is only done in the model view; it returns true only when the view
             // reports a grid line under the cursor and the geometry was rebuilt with it.
-            if (GraphicsViewport.ActiveViewType == GraphicsViewport.ViewType.Model)
+            if (GraphicsViewport.ActiveViewType == Controls.CSGraphicMode.Model)
             {
                 MainWindow mw = Application.Current.MainWindow as MainWindow;
                 ModelView mv = mw.TabbedWindowFrame.ModelView;

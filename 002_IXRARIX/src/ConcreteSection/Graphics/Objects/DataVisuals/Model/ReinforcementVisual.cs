@@ -260,7 +260,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Model
  
                 // Picture-view spacing scales with the section's longest side so labels clear the
                 // solid; line-view spacing is two screen pixels' worth of the preference size.
-                if (Filter.DrawingQuality == GraphicObjectLayer.DrawingQualityType.PICTURE_VIEW_QUALITY)
+                if (DrawingQuality == GraphicObjectLayer.DrawingQualityType.PICTURE_VIEW_QUALITY)
                     sText.LineSpacing = maxMemberDimension * 1.5;
                 else
                     sText.LineSpacing = (Preferences.PixelSize * BaseGraphics.PixelSize) * 2;
