@@ -1726,7 +1726,7 @@ namespace IXRARIX.ConcreteSection.Graphics
         /// <summary>
         /// MoveTitleBlockForPrinting moves the title block for printing
         /// </summary>
-        public void MoveTitleBlockForPrinting(string title, double fontSize)
+        public void MoveTitleBlockForPrinting(string title, double fontSize = 12)
         {
             // The original state is saved only on the first call, so repeated print moves still
             // restore to the pre-print layout.
