@@ -1,5 +1,6 @@
 using System.Collections.Generic;
 using IXRARIX.ConcreteSection.Data.Analysis;
+using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.Data.Load;
 
 namespace IXRARIX.ConcreteSection.Data
@@ -9,6 +10,7 @@ namespace IXRARIX.ConcreteSection.Data
     /// </summary>
     public interface IReadonlyLoadManager
     {
+        IReadOnlyList<ServiceCase> ServiceCases { get; }
         IEnumerable<FactoredCombination> FactoredCombinations { get; }
 
         /// <summary>
