@@ -118,6 +118,11 @@ namespace IXRARIX.UI.Graphics
         protected Material myMaterial;
 
         /// <summary>
+        /// The brush a result colouring replaced the visual's own with, or null.
+        /// </summary>
+        protected Brush mGradientBrush;
+
+        /// <summary>
         /// The models of each view; a visual may use one group for both.
         /// </summary>
         protected Model3DGroup pictureViewVisuals = new Model3DGroup();
@@ -541,6 +546,7 @@ namespace IXRARIX.UI.Graphics
         /// </summary>
         public void ReplaceNormalBrush(Brush brush)
         {
+            mGradientBrush = brush;
             if (brush == null)
             {
                 SetMaterial(false);
@@ -761,7 +767,9 @@ namespace IXRARIX.UI.Graphics
         /// <summary>
         /// A solid made by pushing flat outlines (with their holes) along Z: the sides of every
         /// outline and hole and, when closeEnds, the two end faces. The solid runs from Z 0 to
-        /// depth, or, when topAligned, from top - depth up to top.
+        /// depth, or, when topAligned, from top - depth up to top. Every loop of n corners gives
+        /// 4n positions, four rings of its corners in order (top face, bottom face, top and bottom
+        /// of the sides), so a colour per corner can be laid on as texture coordinates.
         /// </summary>
         protected static MeshGeometry3D CreateExtrudedMeshGeometry(List<List<Point>> outlines, List<List<Point>> holes, bool closeEnds,
             double depth = 1.0, bool topAligned = false, double top = 0.0)
@@ -775,36 +783,39 @@ namespace IXRARIX.UI.Graphics
                 z1 = t;
             }
             var mesh = new MeshGeometry3D();
-            var outers = outlines.Where(o => o.Count >= 3).Select(o => Oriented(o, true)).ToList();
             var inners = holes.Where(h => h.Count >= 3).Select(h => Oriented(h, false)).ToList();
-            foreach (var loop in outers.Concat(inners))
+            foreach (var outline in outlines.Where(o => o.Count >= 3).Select(o => Oriented(o, true)))
             {
-                for (int i = 0; i < loop.Count; i++)
+                var ownHoles = inners.Where(h => IsInside(h[0], outline)).ToList();
+                List<Corner> ring = null;
+                foreach (var loop in new[] { outline }.Concat(ownHoles))
                 {
-                    Point a = loop[i], b = loop[(i + 1) % loop.Count];
-                    int first = mesh.Positions.Count;
-                    mesh.Positions.Add(new Point3D(a.X, a.Y, z0));
-                    mesh.Positions.Add(new Point3D(b.X, b.Y, z0));
-                    mesh.Positions.Add(new Point3D(b.X, b.Y, z1));
-                    mesh.Positions.Add(new Point3D(a.X, a.Y, z1));
-                    foreach (int k in new[] { 0, 1, 2, 0, 2, 3 })
+                    int n = loop.Count, first = mesh.Positions.Count;
+                    foreach (double z in new[] { z1, z0, z1, z0 })
                     {
-                        mesh.TriangleIndices.Add(first + k);
+                        foreach (Point p in loop)
+                        {
+                            mesh.Positions.Add(new Point3D(p.X, p.Y, z));
+                        }
                     }
+                    for (int i = 0; i < n; i++)
+                    {
+                        int j = (i + 1) % n;
+                        foreach (int k in new[] { 3 * n + i, 3 * n + j, 2 * n + j, 3 * n + i, 2 * n + j, 2 * n + i })
+                        {
+                            mesh.TriangleIndices.Add(first + k);
+                        }
+                    }
+                    var corners = loop.Select((p, i) => new Corner { Point = p, Top = first + i, Bottom = first + n + i }).ToList();
+                    ring = ring == null ? corners : Bridge(ring, corners);
                 }
-            }
-            if (!closeEnds) return mesh;
-            foreach (var outline in outers)
-            {
-                var ring = outline;
-                foreach (var hole in inners.Where(h => IsInside(h[0], outline)))
-                {
-                    ring = Bridge(ring, hole);
-                }
+                if (!closeEnds) continue;
                 EarClip(ring, (a, b, c) =>
                 {
-                    AddTriangle(mesh, new Point3D(a.X, a.Y, z1), new Point3D(b.X, b.Y, z1), new Point3D(c.X, c.Y, z1));
-                    AddTriangle(mesh, new Point3D(a.X, a.Y, z0), new Point3D(c.X, c.Y, z0), new Point3D(b.X, b.Y, z0));
+                    foreach (int k in new[] { a.Top, b.Top, c.Top, a.Bottom, c.Bottom, b.Bottom })
+                    {
+                        mesh.TriangleIndices.Add(k);
+                    }
                 });
             }
             return mesh;
@@ -933,19 +944,29 @@ namespace IXRARIX.UI.Graphics
         }
 
         /// <summary>
+        /// A corner of a flat loop and its positions in the top and bottom faces.
+        /// </summary>
+        private class Corner
+        {
+            public Point Point;
+            public int Top;
+            public int Bottom;
+        }
+
+        /// <summary>
         /// Joins a hole to the outline by a cut from the hole's right-most corner to the nearest
         /// outline corner the cut can reach without crossing an edge, so one ring goes round both.
         /// </summary>
-        private static List<Point> Bridge(List<Point> ring, List<Point> hole)
+        private static List<Corner> Bridge(List<Corner> ring, List<Corner> hole)
         {
-            int h = Enumerable.Range(0, hole.Count).OrderByDescending(i => hole[i].X).First();
-            Point hp = hole[h];
+            int h = Enumerable.Range(0, hole.Count).OrderByDescending(i => hole[i].Point.X).First();
+            Point hp = hole[h].Point;
             int best = -1;
             double bestDistance = double.MaxValue;
             for (int r = 0; r < ring.Count; r++)
             {
-                double d = (ring[r] - hp).LengthSquared;
-                if (d >= bestDistance || Crosses(hp, ring[r], ring) || Crosses(hp, ring[r], hole)) continue;
+                double d = (ring[r].Point - hp).LengthSquared;
+                if (d >= bestDistance || Crosses(hp, ring[r].Point, ring) || Crosses(hp, ring[r].Point, hole)) continue;
                 best = r;
                 bestDistance = d;
             }
@@ -960,11 +981,11 @@ namespace IXRARIX.UI.Graphics
             return joined;
         }
 
-        private static bool Crosses(Point a, Point b, List<Point> loop)
+        private static bool Crosses(Point a, Point b, List<Corner> loop)
         {
             for (int i = 0; i < loop.Count; i++)
             {
-                Point c = loop[i], d = loop[(i + 1) % loop.Count];
+                Point c = loop[i].Point, d = loop[(i + 1) % loop.Count].Point;
                 if (c == a || c == b || d == a || d == b) continue;
                 if (Cross(a, b, c) * Cross(a, b, d) < 0 && Cross(c, d, a) * Cross(c, d, b) < 0) return true;
             }
@@ -977,18 +998,18 @@ namespace IXRARIX.UI.Graphics
         /// Cuts a counter-clockwise ring into triangles by clipping one ear (a convex corner with
         /// no other corner inside it) at a time.
         /// </summary>
-        private static void EarClip(List<Point> ring, Action<Point, Point, Point> add)
+        private static void EarClip(List<Corner> ring, Action<Corner, Corner, Corner> add)
         {
-            var left = Enumerable.Range(0, ring.Count).ToList();
+            var left = new List<Corner>(ring);
             while (left.Count > 3)
             {
                 int ear = -1;
                 for (int i = 0; i < left.Count && ear < 0; i++)
                 {
-                    Point a = ring[left[(i + left.Count - 1) % left.Count]], b = ring[left[i]], c = ring[left[(i + 1) % left.Count]];
-                    if (Cross(a, b, c) <= 0) continue;
-                    if (!left.Select(k => ring[k]).Any(p => p != a && p != b && p != c &&
-                        Cross(a, b, p) > 0 && Cross(b, c, p) > 0 && Cross(c, a, p) > 0))
+                    Corner a = left[(i + left.Count - 1) % left.Count], b = left[i], c = left[(i + 1) % left.Count];
+                    if (Cross(a.Point, b.Point, c.Point) <= 0) continue;
+                    if (!left.Select(k => k.Point).Any(p => p != a.Point && p != b.Point && p != c.Point &&
+                        Cross(a.Point, b.Point, p) > 0 && Cross(b.Point, c.Point, p) > 0 && Cross(c.Point, a.Point, p) > 0))
                     {
                         ear = i;
                         add(a, b, c);
@@ -998,9 +1019,9 @@ namespace IXRARIX.UI.Graphics
                 if (ear < 0) return;
                 left.RemoveAt(ear);
             }
-            if (left.Count == 3 && Cross(ring[left[0]], ring[left[1]], ring[left[2]]) > 0)
+            if (left.Count == 3 && Cross(left[0].Point, left[1].Point, left[2].Point) > 0)
             {
-                add(ring[left[0]], ring[left[1]], ring[left[2]]);
+                add(left[0], left[1], left[2]);
             }
         }
 

@@ -1,3 +1,5 @@
+using System.Collections.Generic;
+using System.Linq;
 using System.Windows.Media.Media3D;
 using IXRARIX.Core.Interfaces;
 
@@ -21,6 +23,14 @@ namespace IXRARIX.UI.Utilities
         public static Vector3D ToMediaVector3D(this Core.Geometry.Vector3D vector)
         {
             return new Vector3D(vector.X, vector.Y, vector.Z);
+        }
+
+        /// <summary>
+        /// The point nearest to, or the first of the nearest; null for none.
+        /// </summary>
+        public static T Closest<T>(this IEnumerable<T> points, IPoint3D to) where T : IPoint3D
+        {
+            return points.OrderBy(p => (p.X - to.X) * (p.X - to.X) + (p.Y - to.Y) * (p.Y - to.Y) + (p.Z - to.Z) * (p.Z - to.Z)).FirstOrDefault();
         }
     }
 }

@@ -65,6 +65,15 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Results
             #endregion
         }
 
+        public ReinforcementResultVisual(ReinforcementResult rr, GraphicObjectLayer layer)
+            : base(rr, VisualObjectType.RESULT_OBJECT, layer)
+        {
+            mResult = rr;
+            mReinforcement = rr.Reinforcement;
+            lineViewTransform = new VisualTransform(VisualTransform.ETTransformType.LINE_TRANSFORM | VisualTransform.ETTransformType.OFFSET_TRANSFORM);
+            pictureViewTransform = new VisualTransform(VisualTransform.ETTransformType.OFFSET_TRANSFORM);
+        }
+
         public static void UpdateStaticObjects()
         {
             reactionColor = ProgramColors.ReinforecementColorPreference.ColorValue.ToMediaColor();
@@ -278,7 +287,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Results
                     case ETGraphicChangeType.Shape:
                         // The extruded cross section is only built in high quality; otherwise only
                         // the cloned thin line is shown.
-                        if (DrawingQuality == ETDrawingQuality.HIGH && refreshing==false)
+                        if (DrawingQuality == GraphicObjectLayer.DrawingQualityType.PICTURE_VIEW_QUALITY && refreshing==false)
                         {
                             SetupCrossSection();
                         }
@@ -324,7 +333,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Results
                     mTextures[i] = values[i];
                 }
             }
-            if (this.DrawingQuality == ETDrawingQuality.HIGH) //boxy
+            if (this.DrawingQuality == GraphicObjectLayer.DrawingQualityType.PICTURE_VIEW_QUALITY) //boxy
             {
                 MeshGeometry3D plateMesh = pictureViewObject.Geometry as MeshGeometry3D;
                 if (values.Length == mResult.PlateResults.Count && plateMesh != null)
@@ -426,7 +435,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Results
                 btm.Z -= ReinforcementLength;  //this is actually the top 
                 var center = new Point3D((barlocation.X + btm.X) / 2, (barlocation.Y + btm.Y) / 2, (barlocation.Z + btm.Z) / 2);
                 
-                if (Filter.DrawingQuality == ETDrawingQuality.HIGH)
+                if (DrawingQuality == GraphicObjectLayer.DrawingQualityType.PICTURE_VIEW_QUALITY)
                 {
                     text.LineSpacing = maxMemberDimension * 1.5;
                 }
@@ -436,9 +445,9 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Results
                 }
                 text.Location3D = center;
 
-                if (Filter.ReinforcementResultLabels )
+                if (Filters.ResultFilter.Filter.ReinforcementResultLabels )
                 {
-                    var type = Filter.ReinforcementResult;
+                    var type = Filters.ResultFilter.Filter.ReinforcementResult;
                     if (type != ReinforcementResultType.None)
                     {
                         (double[] values, ETUnit unit) = GetResultRange(type);
@@ -470,8 +479,8 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Results
                     }
                     // Finds the display key for each type through the filter's converter; a type
                     // missing from the converter gives index -1 and throws.
-                    int index = Filter.mReinforcementResultConverter.Values.ToList().IndexOf(rt);
-                    String typeKey = Filter.mReinforcementResultConverter.Keys.ToList()[index];
+                    int index = mReinforcementResultConverter.Values.ToList().IndexOf(rt);
+                    String typeKey = mReinforcementResultConverter.Keys.ToList()[index];
                     (double[] values, ETUnit unit) = GetResultRange(rt);
                     // Types whose min and max are both zero are left out of the tooltip.
                     if (!(DoubleUtility.IsZero(values[0]) && DoubleUtility.IsZero(values[1])))
@@ -673,7 +682,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Results
                 }
             }
 
-            if (this.DrawingQuality == ETDrawingQuality.HIGH) //boxy
+            if (this.DrawingQuality == GraphicObjectLayer.DrawingQualityType.PICTURE_VIEW_QUALITY) //boxy
             {
                 if (pictureViewVisuals.Children.Count < 1)
                 {
@@ -752,8 +761,8 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Results
                     {
                         continue;
                     }
-                    int index = Filter.mConcreteResultConverter.Values.ToList().IndexOf(rt);
-                    String typeKey = Filter.mConcreteResultConverter.Keys.ToList()[index];
+                    int index = mConcreteResultConverter.Values.ToList().IndexOf(rt);
+                    String typeKey = mConcreteResultConverter.Keys.ToList()[index];
 
 
                     (double value, ETUnit unit) = GetResult(rt,pt);
