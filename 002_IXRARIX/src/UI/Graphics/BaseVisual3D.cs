@@ -368,6 +368,19 @@ namespace IXRARIX.UI.Graphics
         }
 
         /// <summary>
+        /// The edges of a closed polygon through the points, as bars of the given width.
+        /// </summary>
+        protected static MeshGeometry3D Polygon(List<Point3D> points, double width)
+        {
+            MeshGeometry3D mesh = new MeshGeometry3D();
+            for (int i = 0; i < points.Count && points.Count > 1; i++)
+            {
+                MergeMeshGeometries(Line(points[i], points[(i + 1) % points.Count], width), ref mesh);
+            }
+            return mesh;
+        }
+
+        /// <summary>
         /// A bar from start to end with the given number of sides round it, thickness across, and
         /// its two ends closed when closeEnds.
         /// </summary>
