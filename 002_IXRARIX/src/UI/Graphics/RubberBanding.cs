@@ -20,6 +20,7 @@ namespace IXRARIX.UI.Graphics
         private readonly Rectangle mBox;
         private readonly Polyline mLine;
         private Point mStart;
+        private bool mIsBox;
 
         #endregion
 
@@ -34,8 +35,6 @@ namespace IXRARIX.UI.Graphics
         #region Accessors
 
         public bool IsActive { get; private set; }
-
-        public bool IsBox { get; private set; }
 
         /// <summary>
         /// Where the band started, in screen units of the canvas.
@@ -53,7 +52,7 @@ namespace IXRARIX.UI.Graphics
         {
             Stop();
             IsActive = true;
-            IsBox = box;
+            mIsBox = box;
             mStart = point;
             if (box)
             {
@@ -73,7 +72,7 @@ namespace IXRARIX.UI.Graphics
         /// </summary>
         public void AddPoint(Point point)
         {
-            if (!IsActive || IsBox) return;
+            if (!IsActive || mIsBox) return;
             mLine.Points[mLine.Points.Count - 1] = point;
             mLine.Points.Add(point);
         }
@@ -84,7 +83,7 @@ namespace IXRARIX.UI.Graphics
         public void MoveTo(Point point)
         {
             if (!IsActive) return;
-            if (IsBox)
+            if (mIsBox)
             {
                 Canvas.SetLeft(mBox, System.Math.Min(mStart.X, point.X));
                 Canvas.SetTop(mBox, System.Math.Min(mStart.Y, point.Y));

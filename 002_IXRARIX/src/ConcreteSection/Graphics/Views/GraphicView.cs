@@ -23,6 +23,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Views
         protected const double CLICK_PIXELS = 3;
 
         private bool mZoomBoxNext;
+        private bool mBoxing;
 
         #endregion
 
@@ -69,6 +70,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Views
         public override void Escape()
         {
             mZoomBoxNext = false;
+            mBoxing = false;
             Graphics?.RubberBanding.Stop();
             if (IsMouseCaptured) ReleaseMouseCapture();
         }
@@ -93,6 +95,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Views
             base.OnMouseLeftButtonDown(e);
             if (e.Handled || Graphics == null) return;
             Graphics.RubberBanding.Start(ScreenPoint(e), true);
+            mBoxing = true;
             CaptureMouse();
             e.Handled = true;
         }
@@ -110,7 +113,9 @@ namespace IXRARIX.ConcreteSection.Graphics.Views
         {
             base.OnMouseLeftButtonUp(e);
             var band = Graphics?.RubberBanding;
-            if (band == null || !band.IsActive || !band.IsBox) return;
+            // A band a drawing view started (a rectangle being drawn) is left to it.
+            if (band == null || !mBoxing) return;
+            mBoxing = false;
             Point start = band.StartPoint, end = ScreenPoint(e);
             band.Stop();
             if (IsMouseCaptured) ReleaseMouseCapture();
