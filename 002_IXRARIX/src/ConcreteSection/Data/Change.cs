@@ -15,7 +15,7 @@ namespace IXRARIX.ConcreteSection.Data
         private readonly List<BaseData> mAdded = new List<BaseData>();
         private readonly List<BaseData> mModified = new List<BaseData>();
         private readonly List<BaseData> mRemoved = new List<BaseData>();
-        private List<IReportTable> mTables;
+        private readonly List<IReportTable> mTables = new List<IReportTable>();
 
         public Change(ChangeType type)
         {
@@ -55,6 +55,13 @@ namespace IXRARIX.ConcreteSection.Data
 
         public bool IncludedDelete => mRemoved.Count > 0;
 
+        /// <summary>
+        /// The report tables the command touched; the active report redraws them.
+        /// </summary>
+        public IEnumerable<IReportTable> Tables => mTables;
+        public void AddTable(IReportTable table) => mTables.Add(table);
+        public void AddTables(IEnumerable<IReportTable> tables) => mTables.AddRange(tables);
+
         public void Add(BaseData obj) => mAdded.Add(obj);
         public void AddRange(IEnumerable<BaseData> objs) => mAdded.AddRange(objs);
 
@@ -63,14 +70,6 @@ namespace IXRARIX.ConcreteSection.Data
 
         public void Remove(BaseData obj) => mRemoved.Add(obj);
         public void RemoveRange(IEnumerable<BaseData> objs) => mRemoved.AddRange(objs);
-
-        /// <summary>
-        /// The report tables a report command changed; null when it changed the report as a whole.
-        /// </summary>
-        public IReadOnlyList<IReportTable> Tables => mTables;
-
-        public void AddTable(IReportTable table) => (mTables ??= new List<IReportTable>()).Add(table);
-        public void AddTables(IEnumerable<IReportTable> tables) => (mTables ??= new List<IReportTable>()).AddRange(tables);
 
         /// <summary>
         /// Each object is listed once in each list, and a modification of an object that is also
