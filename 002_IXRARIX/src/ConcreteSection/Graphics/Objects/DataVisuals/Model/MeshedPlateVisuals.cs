@@ -217,7 +217,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Model
                 // IMPORTANT: get all the necessary info out of the data objects here on the main thread because it will probably change as soon as we open the next page
 
                 var elements = mesh.Mesh.Elements;
-                var visibleAreas = Controller.Project.Areas.Where(a => Filters.ModelFilter.Filter.Visible(a)).Select(a => new Polygon3D(a.OutsideBoundary)).ToList();
+                var visibleAreas = Controller.Project.Areas.Where(a => Filters.ModelFilter.Filter.Visible(a)).Select(a => new Polygon3D(a.OutsideBoundary.CornerPoints)).ToList();
 
                 // throw it at the thread pool
                 Task<DrawingResults> gridTask = Task.Run(() => DoDrawingWork(ref cancelToken, elements, visibleAreas, currentPixelSize, lineWeight), cancelToken);
