@@ -8,6 +8,7 @@ using IXRARIX.Core.Engineering;
 using IXRARIX.Core.Units;
 using IXRARIX.Data;
 using IXRARIX.UI.Filters;
+using IXRARIX.UI.Utilities;
 
 namespace IXRARIX.UI.Graphics
 {
@@ -46,7 +47,7 @@ namespace IXRARIX.UI.Graphics
         /// </summary>
         public class PreferenceData
         {
-            public PreferenceData(double pixelSize, Brush normalBrush, Brush lineBrush, double opacity = 1.0)
+            public PreferenceData(double pixelSize, SolidColorBrush normalBrush, SolidColorBrush lineBrush, double opacity = 1.0)
             {
                 PixelSize = pixelSize;
                 Opacity = opacity;
@@ -58,23 +59,26 @@ namespace IXRARIX.UI.Graphics
 
             public double Opacity { get; }
 
-            public Brush NormalBrush { get; }
+            /// <summary>
+            /// Replaced by a visual kind whose colour preference changed.
+            /// </summary>
+            public SolidColorBrush NormalBrush { get; set; }
 
-            public Brush LineBrush { get; }
+            public SolidColorBrush LineBrush { get; set; }
 
             /// <summary>
             /// The brush of the object's material, when the filter colours by material.
             /// </summary>
             public Brush MaterialBrush { get; set; }
 
-            public Brush SelectedBrush => new SolidColorBrush(selectedMaterialColor);
+            public SolidColorBrush SelectedBrush => new SolidColorBrush(selectedMaterialColor);
 
-            public Brush HighlightedBrush => new SolidColorBrush(highlightedColor);
+            public SolidColorBrush HighlightedBrush => new SolidColorBrush(highlightedColor);
 
-            private static Brush WithOpacity(Brush brush, double opacity)
+            private static SolidColorBrush WithOpacity(SolidColorBrush brush, double opacity)
             {
                 if (brush == null || opacity >= 1.0) return brush;
-                Brush clone = brush.Clone();
+                SolidColorBrush clone = brush.Clone();
                 clone.Opacity = opacity;
                 return clone;
             }
@@ -114,6 +118,11 @@ namespace IXRARIX.UI.Graphics
         protected Material myMaterial;
 
         /// <summary>
+        /// The brush a result colouring replaced the visual's own with, or null.
+        /// </summary>
+        protected Brush mGradientBrush;
+
+        /// <summary>
         /// The models of each view; a visual may use one group for both.
         /// </summary>
         protected Model3DGroup pictureViewVisuals = new Model3DGroup();
@@ -125,6 +134,8 @@ namespace IXRARIX.UI.Graphics
         private bool mNoPixelScale;
         protected VisualTransform pictureViewTransform;
         protected VisualTransform lineViewTransform;
+        private readonly List<Point3D> mSnapPoints = new List<Point3D>();
+        private readonly Model3DGroup mSnapMarkers = new Model3DGroup();
 
         #endregion
 
@@ -154,6 +165,11 @@ namespace IXRARIX.UI.Graphics
         public bool IsSelected => dataObject != null && dataObject.IsSelected;
 
         public Material Material => myMaterial;
+
+        /// <summary>
+        /// The box round what the visual draws, in the model's axes.
+        /// </summary>
+        public Rect3D Bounds => VisualTreeHelper.GetDescendantBounds(this);
 
         /// <summary>
         /// The size of a screen pixel in model units.
@@ -351,6 +367,45 @@ namespace IXRARIX.UI.Graphics
             return mesh;
         }
 
+        /// <summary>
+        /// The edges of a closed polygon through the points, as bars of the given width.
+        /// </summary>
+        protected static MeshGeometry3D Polygon(List<Point3D> points, double width)
+        {
+            MeshGeometry3D mesh = new MeshGeometry3D();
+            for (int i = 0; i < points.Count && points.Count > 1; i++)
+            {
+                MergeMeshGeometries(Line(points[i], points[(i + 1) % points.Count], width), ref mesh);
+            }
+            return mesh;
+        }
+
+        /// <summary>
+        /// A bar from start to end with the given number of sides round it, thickness across, and
+        /// its two ends closed when closeEnds.
+        /// </summary>
+        protected static MeshGeometry3D Line(Point3D start, Point3D end, double thickness, int sides, bool closeEnds)
+        {
+            var mesh = new MeshGeometry3D();
+            Vector3D along = end - start;
+            if (along.Length <= 0 || sides < 3) return mesh;
+            Square(along, out Vector3D a, out Vector3D b);
+            var ring = Enumerable.Range(0, sides).Select(i => 2 * Math.PI * i / sides)
+                                 .Select(t => (a * Math.Cos(t) + b * Math.Sin(t)) * thickness / 2).ToList();
+            for (int i = 0; i < sides; i++)
+            {
+                Vector3D p = ring[i], q = ring[(i + 1) % sides];
+                AddTriangle(mesh, start + p, start + q, end + q);
+                AddTriangle(mesh, start + p, end + q, end + p);
+                if (closeEnds)
+                {
+                    AddTriangle(mesh, start, start + q, start + p);
+                    AddTriangle(mesh, end, end + p, end + q);
+                }
+            }
+            return mesh;
+        }
+
         private static List<BaseVisual3D> AllVisuals()
         {
             lock (sAllVisuals)
@@ -461,6 +516,11 @@ namespace IXRARIX.UI.Graphics
         }
 
         /// <summary>
+        /// The points of the visual a click snaps to.
+        /// </summary>
+        public IReadOnlyList<Point3D> SnapPoints => mSnapPoints;
+
+        /// <summary>
         /// Enters the visual in its layer when it is to be drawn and takes it out when not.
         /// </summary>
         public virtual void UpdateFilterVisibility()
@@ -499,6 +559,7 @@ namespace IXRARIX.UI.Graphics
         /// </summary>
         public void ReplaceNormalBrush(Brush brush)
         {
+            mGradientBrush = brush;
             if (brush == null)
             {
                 SetMaterial(false);
@@ -662,9 +723,66 @@ namespace IXRARIX.UI.Graphics
         #region Shape and Text Helpers
 
         /// <summary>
+        /// Takes away the visual's snap points and their marks.
+        /// </summary>
+        protected void CreateSnapPoints()
+        {
+            mSnapPoints.Clear();
+            mSnapMarkers.Children.Clear();
+            pictureViewVisuals.Children.Remove(mSnapMarkers);
+            lineViewVisuals.Children.Remove(mSnapMarkers);
+        }
+
+        /// <summary>
+        /// Adds as snap points the corners of a closed outline and perEdge points splitting each
+        /// of its edges evenly, and marks them in both views.
+        /// </summary>
+        protected void CreateSnapPoints(List<Point3D> corners, double perEdge)
+        {
+            int count = (int)perEdge;
+            for (int i = 0; i < corners.Count; i++)
+            {
+                Point3D a = corners[i], b = corners[(i + 1) % corners.Count];
+                mSnapPoints.Add(a);
+                for (int k = 1; k <= count; k++)
+                {
+                    mSnapPoints.Add(a + (b - a) * k / (count + 1));
+                }
+            }
+            double size = AdornerPixelSize * PixelSize;
+            var marker = new DiffuseMaterial(new SolidColorBrush(adornerColor));
+            foreach (Point3D p in mSnapPoints)
+            {
+                mSnapMarkers.Children.Add(new GeometryModel3D(Line(p - new Vector3D(0, 0, size / 2), p + new Vector3D(0, 0, size / 2), size), marker));
+            }
+            if (!pictureViewVisuals.Children.Contains(mSnapMarkers)) pictureViewVisuals.Children.Add(mSnapMarkers);
+            if (!lineViewVisuals.Children.Contains(mSnapMarkers)) lineViewVisuals.Children.Add(mSnapMarkers);
+        }
+
+        /// <summary>
+        /// Adds a line of label text to the first buffer while it holds no more than max
+        /// characters, and to the second after that.
+        /// </summary>
+        protected static void addToBuffers(ref string buf1, ref string buf2, int max, ref int lines, string text)
+        {
+            if (string.IsNullOrEmpty(text)) return;
+            if (buf2.Length == 0 && buf1.Length + text.Length + 1 <= max)
+            {
+                buf1 = buf1.Length == 0 ? text : buf1 + "\n" + text;
+            }
+            else if (buf2.Length + text.Length + 1 <= max)
+            {
+                buf2 = buf2.Length == 0 ? text : buf2 + "\n" + text;
+            }
+            lines++;
+        }
+
+        /// <summary>
         /// A solid made by pushing flat outlines (with their holes) along Z: the sides of every
         /// outline and hole and, when closeEnds, the two end faces. The solid runs from Z 0 to
-        /// depth, or, when topAligned, from top - depth up to top.
+        /// depth, or, when topAligned, from top - depth up to top. Every loop of n corners gives
+        /// 4n positions, four rings of its corners in order (top face, bottom face, top and bottom
+        /// of the sides), so a colour per corner can be laid on as texture coordinates.
         /// </summary>
         protected static MeshGeometry3D CreateExtrudedMeshGeometry(List<List<Point>> outlines, List<List<Point>> holes, bool closeEnds,
             double depth = 1.0, bool topAligned = false, double top = 0.0)
@@ -678,36 +796,39 @@ namespace IXRARIX.UI.Graphics
                 z1 = t;
             }
             var mesh = new MeshGeometry3D();
-            var outers = outlines.Where(o => o.Count >= 3).Select(o => Oriented(o, true)).ToList();
             var inners = holes.Where(h => h.Count >= 3).Select(h => Oriented(h, false)).ToList();
-            foreach (var loop in outers.Concat(inners))
+            foreach (var outline in outlines.Where(o => o.Count >= 3).Select(o => Oriented(o, true)))
             {
-                for (int i = 0; i < loop.Count; i++)
+                var ownHoles = inners.Where(h => IsInside(h[0], outline)).ToList();
+                List<Corner> ring = null;
+                foreach (var loop in new[] { outline }.Concat(ownHoles))
                 {
-                    Point a = loop[i], b = loop[(i + 1) % loop.Count];
-                    int first = mesh.Positions.Count;
-                    mesh.Positions.Add(new Point3D(a.X, a.Y, z0));
-                    mesh.Positions.Add(new Point3D(b.X, b.Y, z0));
-                    mesh.Positions.Add(new Point3D(b.X, b.Y, z1));
-                    mesh.Positions.Add(new Point3D(a.X, a.Y, z1));
-                    foreach (int k in new[] { 0, 1, 2, 0, 2, 3 })
+                    int n = loop.Count, first = mesh.Positions.Count;
+                    foreach (double z in new[] { z1, z0, z1, z0 })
                     {
-                        mesh.TriangleIndices.Add(first + k);
+                        foreach (Point p in loop)
+                        {
+                            mesh.Positions.Add(new Point3D(p.X, p.Y, z));
+                        }
                     }
+                    for (int i = 0; i < n; i++)
+                    {
+                        int j = (i + 1) % n;
+                        foreach (int k in new[] { 3 * n + i, 3 * n + j, 2 * n + j, 3 * n + i, 2 * n + j, 2 * n + i })
+                        {
+                            mesh.TriangleIndices.Add(first + k);
+                        }
+                    }
+                    var corners = loop.Select((p, i) => new Corner { Point = p, Top = first + i, Bottom = first + n + i }).ToList();
+                    ring = ring == null ? corners : Bridge(ring, corners);
                 }
-            }
-            if (!closeEnds) return mesh;
-            foreach (var outline in outers)
-            {
-                var ring = outline;
-                foreach (var hole in inners.Where(h => IsInside(h[0], outline)))
-                {
-                    ring = Bridge(ring, hole);
-                }
+                if (!closeEnds) continue;
                 EarClip(ring, (a, b, c) =>
                 {
-                    AddTriangle(mesh, new Point3D(a.X, a.Y, z1), new Point3D(b.X, b.Y, z1), new Point3D(c.X, c.Y, z1));
-                    AddTriangle(mesh, new Point3D(a.X, a.Y, z0), new Point3D(c.X, c.Y, z0), new Point3D(b.X, b.Y, z0));
+                    foreach (int k in new[] { a.Top, b.Top, c.Top, a.Bottom, c.Bottom, b.Bottom })
+                    {
+                        mesh.TriangleIndices.Add(k);
+                    }
                 });
             }
             return mesh;
@@ -721,12 +842,12 @@ namespace IXRARIX.UI.Graphics
         /// The edges go to the picture view's lines, and into the picture view when
         /// refreshPicutreView.
         /// </summary>
-        protected void AddWireFrame(List<List<Point>> outlines, Point3D start, Point3D end, Vector3D localY, bool fewCorners,
+        protected void AddWireFrame(List<List<Point>> outlines, Point3D start, Point3D end, Core.Geometry.Vector3D localY, bool fewCorners,
             int lengthwiseCount, bool refreshPicutreView = false)
         {
             Vector3D along = end - start;
             along.Normalize();
-            Vector3D y = localY;
+            Vector3D y = localY.ToMediaVector3D();
             y.Normalize();
             Vector3D x = Vector3D.CrossProduct(y, along);
             Point3D Place(Point p, Point3D at)
@@ -836,19 +957,29 @@ namespace IXRARIX.UI.Graphics
         }
 
         /// <summary>
+        /// A corner of a flat loop and its positions in the top and bottom faces.
+        /// </summary>
+        private class Corner
+        {
+            public Point Point;
+            public int Top;
+            public int Bottom;
+        }
+
+        /// <summary>
         /// Joins a hole to the outline by a cut from the hole's right-most corner to the nearest
         /// outline corner the cut can reach without crossing an edge, so one ring goes round both.
         /// </summary>
-        private static List<Point> Bridge(List<Point> ring, List<Point> hole)
+        private static List<Corner> Bridge(List<Corner> ring, List<Corner> hole)
         {
-            int h = Enumerable.Range(0, hole.Count).OrderByDescending(i => hole[i].X).First();
-            Point hp = hole[h];
+            int h = Enumerable.Range(0, hole.Count).OrderByDescending(i => hole[i].Point.X).First();
+            Point hp = hole[h].Point;
             int best = -1;
             double bestDistance = double.MaxValue;
             for (int r = 0; r < ring.Count; r++)
             {
-                double d = (ring[r] - hp).LengthSquared;
-                if (d >= bestDistance || Crosses(hp, ring[r], ring) || Crosses(hp, ring[r], hole)) continue;
+                double d = (ring[r].Point - hp).LengthSquared;
+                if (d >= bestDistance || Crosses(hp, ring[r].Point, ring) || Crosses(hp, ring[r].Point, hole)) continue;
                 best = r;
                 bestDistance = d;
             }
@@ -863,11 +994,11 @@ namespace IXRARIX.UI.Graphics
             return joined;
         }
 
-        private static bool Crosses(Point a, Point b, List<Point> loop)
+        private static bool Crosses(Point a, Point b, List<Corner> loop)
         {
             for (int i = 0; i < loop.Count; i++)
             {
-                Point c = loop[i], d = loop[(i + 1) % loop.Count];
+                Point c = loop[i].Point, d = loop[(i + 1) % loop.Count].Point;
                 if (c == a || c == b || d == a || d == b) continue;
                 if (Cross(a, b, c) * Cross(a, b, d) < 0 && Cross(c, d, a) * Cross(c, d, b) < 0) return true;
             }
@@ -880,18 +1011,18 @@ namespace IXRARIX.UI.Graphics
         /// Cuts a counter-clockwise ring into triangles by clipping one ear (a convex corner with
         /// no other corner inside it) at a time.
         /// </summary>
-        private static void EarClip(List<Point> ring, Action<Point, Point, Point> add)
+        private static void EarClip(List<Corner> ring, Action<Corner, Corner, Corner> add)
         {
-            var left = Enumerable.Range(0, ring.Count).ToList();
+            var left = new List<Corner>(ring);
             while (left.Count > 3)
             {
                 int ear = -1;
                 for (int i = 0; i < left.Count && ear < 0; i++)
                 {
-                    Point a = ring[left[(i + left.Count - 1) % left.Count]], b = ring[left[i]], c = ring[left[(i + 1) % left.Count]];
-                    if (Cross(a, b, c) <= 0) continue;
-                    if (!left.Select(k => ring[k]).Any(p => p != a && p != b && p != c &&
-                        Cross(a, b, p) > 0 && Cross(b, c, p) > 0 && Cross(c, a, p) > 0))
+                    Corner a = left[(i + left.Count - 1) % left.Count], b = left[i], c = left[(i + 1) % left.Count];
+                    if (Cross(a.Point, b.Point, c.Point) <= 0) continue;
+                    if (!left.Select(k => k.Point).Any(p => p != a.Point && p != b.Point && p != c.Point &&
+                        Cross(a.Point, b.Point, p) > 0 && Cross(b.Point, c.Point, p) > 0 && Cross(c.Point, a.Point, p) > 0))
                     {
                         ear = i;
                         add(a, b, c);
@@ -901,9 +1032,9 @@ namespace IXRARIX.UI.Graphics
                 if (ear < 0) return;
                 left.RemoveAt(ear);
             }
-            if (left.Count == 3 && Cross(ring[left[0]], ring[left[1]], ring[left[2]]) > 0)
+            if (left.Count == 3 && Cross(left[0].Point, left[1].Point, left[2].Point) > 0)
             {
-                add(ring[left[0]], ring[left[1]], ring[left[2]]);
+                add(left[0], left[1], left[2]);
             }
         }
 

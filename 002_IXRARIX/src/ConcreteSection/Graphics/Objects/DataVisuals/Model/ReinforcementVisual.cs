@@ -6,9 +6,7 @@ using System.Linq;
 using IXRARIX.UI.Graphics;
 using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Structure;
-using IXRARIX.ConcreteSection.Drawings;
 using IXRARIX.ConcreteSection.Filters;
-using IXRARIX.UI.ModelPalettes;
 using IXRARIX.UI.Utilities;
 using IXRARIX.Core.Interfaces;
 
@@ -262,7 +260,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Model
  
                 // Picture-view spacing scales with the section's longest side so labels clear the
                 // solid; line-view spacing is two screen pixels' worth of the preference size.
-                if (Filter.DrawingQuality == GraphicObjectLayer.DrawingQualityType.PICTURE_VIEW_QUALITY)
+                if (DrawingQuality == GraphicObjectLayer.DrawingQualityType.PICTURE_VIEW_QUALITY)
                     sText.LineSpacing = maxMemberDimension * 1.5;
                 else
                     sText.LineSpacing = (Preferences.PixelSize * BaseGraphics.PixelSize) * 2;
