@@ -8,7 +8,6 @@ using IXRARIX.Core.Utility;
 using IXRARIX.Core.Interfaces;
 using IXRARIX.UI.Graphics.Plotting;
 using Gigasoft.ProEssentials.Structs;
-using IXRARIX.Core.Composition;
 
 namespace IXRARIX.ConcreteSection.Controls
 {
