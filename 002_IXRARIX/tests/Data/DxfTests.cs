@@ -2,15 +2,95 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using IXRARIX.ConcreteSection.Data;
+using IXRARIX.ConcreteSection.Data.Structure;
+using IXRARIX.ConcreteSection.Management;
+using IXRARIX.ConcreteSection.Validation;
 using IXRARIX.Core.Geometry;
 using IXRARIX.Core.Interfaces;
+using IXRARIX.Core.Licensing;
+using IXRARIX.Core.Units;
 using IXRARIX.Core.Utility;
+using IXRARIX.Data.Load;
+using IXRARIX.Data.Management;
+using IXRARIX.Data.Materials;
+using IXRARIX.Data.Shapes.Parametric;
+using IXRARIX.Design.Members.Concrete;
 using Xunit;
 
 namespace IXRARIX.ConcreteSection.Tests.Data
 {
+    [Collection("Controller")]
     public class DxfTests
     {
+        /// <summary>
+        /// Export DXF of a project (a quick-add 12 x 20 rectangle with four #8 bars) through the
+        /// controller, as the Export DXF command runs it, and read the file back as Model.ImportDxf
+        /// asks the reader: the same outline and the same number of bars.
+        /// </summary>
+        [Fact]
+        public void ProjectExportReadsBackWithTheSameOutlineAndBars()
+        {
+            Product.Construct(IXRARIXProduct.CS, "ConcreteSection", 4, "4.00.0003", new DateTime(2025, 7, 1), "0E6D");
+            var cs = CS.Controller;
+            cs.SetUI(ValidationUI.Instance);
+            if (cs.Startup(null) == LaunchAction.Exit)
+            {
+                // Start-up stops where no printer is installed; the data it loads after that check
+                // is loaded here.
+                Unit.InitializeUnitsStystem();
+                MaterialDatabase.LoadDatabase();
+                BuildingCodes.LoadDatabase();
+            }
+            cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
+            Assert.True(cs.NewProject());
+            var bars = BeamReinforcement.Empty.With(BeamBarLocation.TopContinuous, 2, RebarSize.REBAR_8)
+                                              .With(BeamBarLocation.BottomContinuous, 2, RebarSize.REBAR_8);
+            Assert.True(cs.QuickAdd(new QuickAngularShape(new RectangleShape(20, 12), bars, new ConcreteBeamCover(1.5, 1.5, 1.5), 0)));
+            var project = (Project)cs.Project;
+            Area area = Assert.Single(project.Areas);
+
+            string path = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".dxf");
+            try
+            {
+                Assert.True(cs.ExportDxf(path, new ExportAll()));
+
+                DXFSupport.Instance.GetCadObjects(path,
+                    false, out _, true, out var barPoints, false, out _,
+                    false, out _, false, out _, false, out _, false, out _,
+                    true, out var circles, true, out var ellipses, true, out var polylines, true, out var solids,
+                    new List<string>(), 24);
+
+                Assert.Equal(project.Reinforcement.Count(), barPoints.Count);
+                var outline = Assert.Single(polylines).Item1;
+                Assert.Equal(area.Vertices.Select(v => (v.X, v.Y)), outline.CornerPoints.Select(p => (p.X, p.Y)));
+            }
+            finally
+            {
+                File.Delete(path);
+            }
+        }
+
+        /// <summary>
+        /// The export dialog's answers when the user takes everything, in model units, on layer "0"
+        /// for bars and "Boundaries" for areas.
+        /// </summary>
+        private class ExportAll : IDXFExportControl
+        {
+            public void SetInitialCounts(int loadPoints, int rebars, int vertices, int beams, int linrSupports, int areas,
+                                         int selLoadPoints, int selRebars, int selVertices, int selBeams, int seLineSupports, int selAreas) { }
+            public bool CollectInput() => true;
+            public bool UseSelectedItems => false;
+            public bool ExportReinforcement => true;
+            public bool ExportVertices => false;
+            public bool ExportAreas => true;
+            public string PointSupporsLayer => "0";
+            public string VertexLayer => "0";
+            public string AreaLayer => "Boundaries";
+            public double UnitFactor => 1.0;
+            public bool SwapYandZ => false;
+        }
+
         /// <summary>
         /// Export DXF as Model.ExportDxf calls it (bars as points on the point-support layer, the
         /// outlines as polygons and circle areas as circles on the area layer), read back as
