@@ -6,6 +6,7 @@ using Xunit;
 
 namespace IXRARIX.ConcreteSection.Tests.Validation
 {
+    [Collection("Controller")]
     public class ValidatorTests
     {
         // Waits like an analysis does, then passes.

@@ -1,0 +1,130 @@
+using System;
+using System.Linq;
+using System.Threading.Tasks;
+using IXRARIX.ConcreteSection.Data;
+using IXRARIX.ConcreteSection.Data.Loads;
+using IXRARIX.ConcreteSection.Data.Results;
+using IXRARIX.ConcreteSection.Data.Structure;
+using IXRARIX.ConcreteSection.Management;
+using IXRARIX.ConcreteSection.Validation;
+using IXRARIX.Core.Licensing;
+using IXRARIX.Core.Units;
+using IXRARIX.Data.Load;
+using IXRARIX.Data.Management;
+using IXRARIX.Data.Materials;
+using IXRARIX.UI.Utilities;
+using IXRARIX.Data;
+using IXRARIX.Data.Shapes.Parametric;
+using IXRARIX.Design.Members.Concrete;
+using Xunit;
+
+namespace IXRARIX.ConcreteSection.Tests.Analysis
+{
+    [Collection("Controller")]
+    public class ProjectAnalysisTests
+    {
+        private const double Mm = 1 / 25.4;
+
+        /// <summary>
+        /// What App does in validation mode before the scripts run (past the licence gate).
+        /// </summary>
+        internal static void Start()
+        {
+            Product.Construct(IXRARIXProduct.CS, "ConcreteSection", 4, "4.00.0003", new DateTime(2025, 7, 1), "0E6D");
+            CS.Controller.SetUI(ValidationUI.Instance);
+            if (CS.Controller.Startup(null) == LaunchAction.Exit)
+            {
+                // Start-up stops where no printer is installed, as on the build machine; the data
+                // it would load after that check is loaded here.
+                Assert.False(Printers.HavePrinters);
+                Unit.InitializeUnitsStystem();
+                Assert.Empty(MaterialDatabase.LoadDatabase());
+                Assert.Empty(BuildingCodes.LoadDatabase());
+            }
+        }
+
+        /// <summary>
+        /// The program's headless start (validation UI), then a new project with the quick-add
+        /// rectangle of 400 x 600 mm and two 25M bars top and bottom (cover 47.4 mm, no stirrup, so
+        /// the bars sit 60 mm in from each face).
+        /// </summary>
+        internal static Project NewColumn()
+        {
+            Start();
+            var cs = CS.Controller;
+            cs.CloseProject(IXRARIX.Core.Utility.ProjectFile.CloseOption.SilentForceClose);
+            Assert.True(cs.NewProject());
+            var bars = BeamReinforcement.Empty.With(BeamBarLocation.TopContinuous, 2, RebarSize.REBAR_25M)
+                                              .With(BeamBarLocation.BottomContinuous, 2, RebarSize.REBAR_25M);
+            double cover = 47.4 * Mm;
+            var quick = new QuickAngularShape(new RectangleShape(600 * Mm, 400 * Mm), bars, new ConcreteBeamCover(cover, cover, cover), 0);
+            Assert.Null(quick.Error);
+            Assert.True(cs.QuickAdd(quick));
+            return (Project)cs.Project;
+        }
+
+        /// <summary>
+        /// Runs the pipeline from the model and waits for its analysis-done message.
+        /// </summary>
+        internal static Change Analyze()
+        {
+            var done = new TaskCompletionSource<Change>();
+            EventHandler<Change> handler = (s, c) => { if (c.Type == ChangeType.AnalysisDone) done.TrySetResult(c); };
+            ValidationUI.Instance.MessageEvent += handler;
+            try
+            {
+                CS.Controller.RunAnalysis();
+                Assert.True(done.Task.Wait(TimeSpan.FromMinutes(2)), "analysis did not finish");
+                return done.Task.Result;
+            }
+            finally
+            {
+                ValidationUI.Instance.MessageEvent -= handler;
+            }
+        }
+
+        // Hand values as in ColumnAnalysisTests: Ag = 372.0 in², As = 4 × 25M; A = Ag + (n - 1) As,
+        // centroid at the centre, Ix = b h³/12 + (n - 1) As y²; P0 = 0.85 f'c (Ag - As) + fy As,
+        // which the diagram's points, divided by their φ, reach as the tied-column cap 0.80 P0;
+        // pure bending about X within 2 % of the stress-block φMn (both layers, 25M bars of 400W
+        // steel, fy 58 ksi, tension-controlled) of 0.9 × 1837.5 = 1653.7 kip-in. Dead load
+        // (100 kip, 300 kip-in) alone lies inside; with the live case's 3000 kip-in it lies outside.
+        [Fact]
+        public void ServiceCaseIsAnalysedThroughTheProject()
+        {
+            var project = NewColumn();
+            var dead = project.ServiceCases.First();
+            var live = project.ServiceCases.First(s => s != dead);
+            foreach (var (sc, p, mx) in new[] { (dead, 100.0, 300.0), (live, 100.0, 3000.0) })
+            {
+                Assert.True(CS.Controller.AddLoad(sc));
+                var set = new ModificationSet<Load> { new ModificationPair<Load>(sc.Load, new Load(sc.Load) { Axial = p, Mx = mx, My = 50 }) };
+                Assert.True(CS.Controller.ModifyLoads(set));
+            }
+            var change = Analyze();
+            Assert.Null(change.ErrorMsg);
+
+            double b = 400 * Mm, h = 600 * Mm;
+            var bars = project.Reinforcement.ToList();
+            Assert.Equal(4, bars.Count);
+            double As = bars.Sum(r => r.Section.Area);
+            var uncracked = project.UncrackedResults;
+            double n = uncracked.n;
+            Assert.InRange(uncracked.Area / (b * h + (n - 1) * As), 0.9999, 1.0001);
+            Assert.Equal(0, uncracked.Xcg, 6);
+            Assert.Equal(0, uncracked.Ycg, 6);
+            Assert.InRange(uncracked.Ix / (b * h * h * h / 12 + (n - 1) * bars.Sum(r => r.Section.Area * r.Y * r.Y)), 0.999, 1.001);
+
+            double fc = project.Model.Concrete.Fc, fy = bars[0].Steel.Fy;
+            double p0 = 0.85 * fc * (b * h - As) + fy * As;
+            var surface = project.Surface;
+            double nominalMax = surface.P.Select((p, i) => p / surface.Phi[i]).Max();
+            Assert.InRange(nominalMax / (0.80 * p0), 0.999, 1.001);
+            Assert.InRange(project.CrackedResults.Mox / 1653.7, 0.98, 1.02);
+
+            var unities = project.UnityChecks.ToList();
+            Assert.Contains(unities, u => u.MomentUnity < 1 && u.Demand.MX < 1000);
+            Assert.Contains(unities, u => u.MomentUnity > 1 && u.Demand.MX > 1000);
+        }
+    }
+}
