@@ -180,6 +180,11 @@ namespace IXRARIX.Data
         }
 
         /// <summary>
+        /// Drops the graphic, so the next read of Visual builds a new one.
+        /// </summary>
+        public void ResetVisual() => mVisual = null;
+
+        /// <summary>
         /// Set by the visual as it is shown or hidden.
         /// </summary>
         public bool IsGraphicsVisible { get; set; }

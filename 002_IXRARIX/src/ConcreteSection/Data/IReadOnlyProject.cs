@@ -1,6 +1,7 @@
 using System.Collections.Generic;
 using IXRARIX.ConcreteSection.Data.Analysis;
 using IXRARIX.ConcreteSection.Data.Loads;
+using IXRARIX.ConcreteSection.Data.Meshing;
 using IXRARIX.ConcreteSection.Data.Results;
 using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.Core.Pipeline;
@@ -43,6 +44,10 @@ namespace IXRARIX.ConcreteSection.Data
         IReadOnlyList<ServiceCase> ServiceCases { get; }
         IEnumerable<Load> Loads { get; }
         IReadOnlyList<ResultCase> Results { get; }
+        ResultCase FindCase(Result result);
+        MeshData Mesh { get; }
+        InteractionSurface Surface { get; }
+        InteractionDiagram Diagram(ResultCase rc);
         IReadOnlyList<IDiagram> InteractionDiagrams { get; }
         IEnumerable<Unity> UnityChecks { get; }
         InitialStiffness InitialStiffness { get; }

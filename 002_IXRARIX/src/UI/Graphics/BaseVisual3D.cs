@@ -47,12 +47,15 @@ namespace IXRARIX.UI.Graphics
         /// </summary>
         public class PreferenceData
         {
-            public PreferenceData(double pixelSize, SolidColorBrush normalBrush, SolidColorBrush lineBrush, double opacity = 1.0)
+            public PreferenceData(double pixelSize, SolidColorBrush normalBrush, SolidColorBrush lineBrush, double opacity = 1.0,
+                SolidColorBrush outlineBrush = null, double outlineSize = 0)
             {
                 PixelSize = pixelSize;
                 Opacity = opacity;
                 NormalBrush = WithOpacity(normalBrush, opacity);
                 LineBrush = lineBrush;
+                OutlineBrush = outlineBrush;
+                OutlineSize = outlineSize;
             }
 
             public double PixelSize { get; }
@@ -65,6 +68,13 @@ namespace IXRARIX.UI.Graphics
             public SolidColorBrush NormalBrush { get; set; }
 
             public SolidColorBrush LineBrush { get; set; }
+
+            /// <summary>
+            /// The edge drawn round the visual, OutlineSize pixels wide; none at zero.
+            /// </summary>
+            public SolidColorBrush OutlineBrush { get; }
+
+            public double OutlineSize { get; }
 
             /// <summary>
             /// The brush of the object's material, when the filter colours by material.
@@ -382,15 +392,16 @@ namespace IXRARIX.UI.Graphics
 
         /// <summary>
         /// A bar from start to end with the given number of sides round it, thickness across, and
-        /// its two ends closed when closeEnds.
+        /// its two ends closed when closeEnds. The corners lie on the two cross axes, or, when
+        /// flatOnAxes, are turned half a side so the faces do.
         /// </summary>
-        protected static MeshGeometry3D Line(Point3D start, Point3D end, double thickness, int sides, bool closeEnds)
+        protected static MeshGeometry3D Line(Point3D start, Point3D end, double thickness, int sides, bool closeEnds, bool flatOnAxes = false)
         {
             var mesh = new MeshGeometry3D();
             Vector3D along = end - start;
             if (along.Length <= 0 || sides < 3) return mesh;
             Square(along, out Vector3D a, out Vector3D b);
-            var ring = Enumerable.Range(0, sides).Select(i => 2 * Math.PI * i / sides)
+            var ring = Enumerable.Range(0, sides).Select(i => 2 * Math.PI * (flatOnAxes ? i + 0.5 : i) / sides)
                                  .Select(t => (a * Math.Cos(t) + b * Math.Sin(t)) * thickness / 2).ToList();
             for (int i = 0; i < sides; i++)
             {

@@ -190,6 +190,16 @@ namespace IXRARIX.ConcreteSection.Data.Structure
         public IPoint3D Centroid => mOutline.Centroid;
 
         /// <summary>
+        /// The section lies in the XY plane, so every area faces along Z.
+        /// </summary>
+        public IVector3D NormalDirection => new Vector3D(0, 0, 1);
+
+        /// <summary>
+        /// A solid area's concrete is meshed into plates by the mesher; a hole is not.
+        /// </summary>
+        public bool AutoMeshPlates => !mIsHole;
+
+        /// <summary>
         /// The area of the outline; a hole counts as negative, so the sum over a boundary and its
         /// holes is the net concrete area.
         /// </summary>

@@ -218,7 +218,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Model
                                     IXRARIX.Core.Geometry.Point3D midpt = new IXRARIX.Core.Geometry.Point3D((s.X + e.X) / 2, (s.Y + e.Y) / 2, 0);
                                     midpt.X += direction.X;
                                     midpt.Y += direction.Y;
-                                    if (outlinedarea.HitTest(midpt) != Area.ETHitTest.NONE)
+                                    if (outlinedarea.HitTest(midpt) != ETAreaHit.NO_HIT)
                                     {
                                         direction.X = -direction.X;
                                         direction.Y = -direction.Y;
