@@ -27,13 +27,11 @@ using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.Core.Interfaces;
 using IXRARIX.Core.Licensing;
 using IXRARIX.Core.Utility;
-using IXRARIX.Core.Interfaces.Items;
 using IXRARIX.UI.Controls;
 using IXRARIX.UI.Graphics;
 using IXRARIX.UI.Graphics.Grids;
 using IXRARIX.UI.Graphics.Objects;
 using IXRARIX.UI.Utilities;
-using IXRARIX.UI.Template;
 using Colors = System.Windows.Media.Colors;
 using Point = System.Windows.Point;
 using Point3D = System.Windows.Media.Media3D.Point3D;
@@ -517,7 +515,7 @@ namespace IXRARIX.ConcreteSection.Graphics
 						{
 							BaseVisual3D.CreateVisualGeometry(BaseVisual3D.VisualObjectType.MODEL_OBJECT);
 						}
-						if (fc.ObjectType == typeof(ResultObject))
+						if (fc.ObjectType == typeof(Result))
 						{
 							BaseVisual3D.CreateVisualGeometry(BaseVisual3D.VisualObjectType.RESULT_OBJECT);
 						}
@@ -1728,7 +1726,7 @@ namespace IXRARIX.ConcreteSection.Graphics
         /// <summary>
         /// MoveTitleBlockForPrinting moves the title block for printing
         /// </summary>
-        public void MoveTitleBlockForPrinting(string title, double fontSize)
+        public void MoveTitleBlockForPrinting(string title, double fontSize = 12)
         {
             // The original state is saved only on the first call, so repeated print moves still
             // restore to the pre-print layout.

@@ -36,7 +36,6 @@ namespace IXRARIX.Data.Management
         private readonly Stack<UndoLevel> mUndo = new Stack<UndoLevel>();
         private readonly Stack<UndoLevel> mRedo = new Stack<UndoLevel>();
         private readonly List<string> mRecentFiles = new List<string>();
-        private const int cRecentFileCount = 10;
 
         public static string ProductName => Product.Information.Name;
 
@@ -284,8 +283,9 @@ namespace IXRARIX.Data.Management
         {
             mRecentFiles.RemoveAll(p => string.Equals(p, path, StringComparison.OrdinalIgnoreCase));
             mRecentFiles.Insert(0, path);
-            if (mRecentFiles.Count > cRecentFileCount)
-                mRecentFiles.RemoveRange(cRecentFileCount, mRecentFiles.Count - cRecentFileCount);
+            int count = HistoryFiles.HistoryFileCount.IntValue;
+            if (mRecentFiles.Count > count)
+                mRecentFiles.RemoveRange(count, mRecentFiles.Count - count);
         }
 
         /// <summary>

@@ -16,10 +16,8 @@ using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Meshing;
 using IXRARIX.ConcreteSection.Data.Structure;
 using static IXRARIX.ConcreteSection.Filters.ModelFilter;
-using IXRARIX.ConcreteSection.Graphics.Objects.DataObjects;
 using IXRARIX.ConcreteSection.Management;
 using static IXRARIX.ConcreteSection.Management.CS;
-using IXRARIX.ConcreteSection.Management.Operations;
 using IXRARIX.UI;
 using IXRARIX.UI.Graphics;
 using IXRARIX.UI.Utilities;
@@ -219,7 +217,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Model
                 // IMPORTANT: get all the necessary info out of the data objects here on the main thread because it will probably change as soon as we open the next page
 
                 var elements = mesh.Mesh.Elements;
-                var visibleAreas = Controller.Project.Areas.Where(a => Filters.ModelFilter.Filter.Visible(a)).Select(a => new Polygon3D(a.OutsideBoundary)).ToList();
+                var visibleAreas = Controller.Project.Areas.Where(a => Filters.ModelFilter.Filter.Visible(a)).Select(a => new Polygon3D(a.OutsideBoundary.CornerPoints)).ToList();
 
                 // throw it at the thread pool
                 Task<DrawingResults> gridTask = Task.Run(() => DoDrawingWork(ref cancelToken, elements, visibleAreas, currentPixelSize, lineWeight), cancelToken);
