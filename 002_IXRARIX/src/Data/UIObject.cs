@@ -100,6 +100,13 @@ namespace IXRARIX.Data
             return null;
         }
 
+        /// <summary>
+        /// An EnumConverter map built on first use: each value under the name given for it.
+        /// </summary>
+        public static Lazy<IReadOnlyDictionary<string, System.Enum>> MakeLazyMap<T>(IEnumerable<T> values, Func<T, string> name) where T : System.Enum
+        {
+            return new Lazy<IReadOnlyDictionary<string, System.Enum>>(() => values.ToDictionary(name, v => (System.Enum)v));
+        }
         #endregion
 
         #region Values

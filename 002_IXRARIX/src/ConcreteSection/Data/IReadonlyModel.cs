@@ -38,6 +38,11 @@ namespace IXRARIX.ConcreteSection.Data
         Box3D BoundingBox(bool selectedItems);
 
         /// <summary>
+        /// Null when the bar fits in the concrete at location, otherwise why not.
+        /// </summary>
+        string CheckBarFit(IXRARIX.Core.Interfaces.IPoint3D location, ReinforcementSection bar);
+
+        /// <summary>
         /// What keeps the model from being analysed.
         /// </summary>
         IEnumerable<string> Problems();

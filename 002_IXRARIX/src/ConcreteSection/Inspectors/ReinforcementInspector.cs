@@ -17,6 +17,8 @@ using System.Linq;
 
 namespace IXRARIX.ConcreteSection.Inspectors
 {
+    using global::Inspectors;
+
     public class ReinforcementInspector : BaseInspector<UIReinforcement>
     {
         #region Factory

@@ -3,7 +3,7 @@ using IXRARIX.UI.Controls;
 using System;
 using System.Linq;
 using System.Collections.Generic;
-using IXRARIX.ConcreteSection.Criteria;
+using IXRARIX.ConcreteSection.Data;
 using IXRARIX.UI.Inspector;
 using IXRARIX.Data.Materials;
 using IXRARIX.UI.Dialogs.Materials;

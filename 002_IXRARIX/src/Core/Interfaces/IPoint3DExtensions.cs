@@ -106,6 +106,15 @@ namespace IXRARIX.Core.Interfaces
         }
 
         /// <summary>
+        /// A new point: pt moved distance along direction (only its direction counts, not its length).
+        /// </summary>
+        public static Point3D WithOffset(this IPoint3D pt, double distance, IVector3D direction)
+        {
+            Vector3D unit = new Vector3D(direction.X, direction.Y, direction.Z, true);
+            return new Point3D(pt.X + unit.X * distance, pt.Y + unit.Y * distance, pt.Z + unit.Z * distance);
+        }
+
+        /// <summary>
         /// Keeps the first of every group of points that lie within tolerance of each other, in the
         /// original order.
         /// </summary>

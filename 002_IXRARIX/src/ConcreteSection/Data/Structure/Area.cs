@@ -47,6 +47,11 @@ namespace IXRARIX.ConcreteSection.Data.Structure
         private double mTheta;
         private Polygon3D mOutline;
 
+        /// <summary>
+        /// The area's own mesh settings; replaced, never changed in place.
+        /// </summary>
+        public MeshSettings Mesh { get; set; } = new MeshSettings();
+
         #region Creation
 
         public Area() :
@@ -124,6 +129,7 @@ namespace IXRARIX.ConcreteSection.Data.Structure
             mRadius = a.mRadius;
             mSideCount = a.mSideCount;
             mTheta = a.mTheta;
+            Mesh = a.Mesh;
             SetBoundary(a.mCenter, a.mVertices);
         }
 

@@ -1,7 +1,6 @@
 using System.Collections.Generic;
 using System.Linq;
 using IXRARIX.ConcreteSection.Data.Structure;
-using IXRARIX.ConcreteSection.Inspectors.Model.Properties;
 using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.ConcreteSection.Management.ViewModels.Model;
 using IXRARIX.Data;
@@ -9,6 +8,8 @@ using IXRARIX.UI.Inspector;
 
 namespace IXRARIX.ConcreteSection.Inspectors.Model
 {
+    using global::Inspectors;
+
     /// <summary>
     /// Inspector over the selected areas; edits go back through Controller and the selection is
     /// rebuilt from the touched area IDs afterwards.

@@ -3,13 +3,14 @@ using System.Linq;
 using IXRARIX.Data;
 using IXRARIX.Core.Interfaces;
 using IXRARIX.ConcreteSection.Data.Structure;
-using IXRARIX.ConcreteSection.Inspectors.Model.Properties;
 using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.ConcreteSection.Management.ViewModels.Model;
 using IXRARIX.UI.Inspector;
 
 namespace IXRARIX.ConcreteSection.Inspectors.Model
 {
+    using global::Inspectors;
+
     /// <summary>
     /// Inspector over the selected vertices; it always adds a coordinate-system row and adds a
     /// distance row when exactly two are selected.

@@ -29,6 +29,15 @@ namespace IXRARIX.Design.Members.Concrete
         /// </summary>
         public static string RebarSizeName(RebarSize size) => size.GetNiceName();
 
+        /// <summary>
+        /// The sizes of one system by name ("25M", "#8"), for the size drop-downs.
+        /// </summary>
+        public static readonly IReadOnlyDictionary<string, Enum> MetricSizeMap = SizeMap(IsMetric);
+        public static readonly IReadOnlyDictionary<string, Enum> ImperialSizeMap = SizeMap(s => !IsMetric(s));
+
+        private static IReadOnlyDictionary<string, Enum> SizeMap(Func<RebarSize, bool> inSystem) =>
+            sDiameters.Keys.Where(inSystem).ToDictionary(RebarSizeName, s => (Enum)s);
+
         private static bool IsMetric(RebarSize size) => size >= RebarSize.REBAR_10M;
 
         /// <summary>

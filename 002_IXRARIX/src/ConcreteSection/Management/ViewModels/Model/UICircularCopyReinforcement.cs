@@ -80,7 +80,7 @@ namespace IXRARIX.ConcreteSection.Management.ViewModels.Model {
         private double TotalRotationAngle() {
             // The total sweep is either given directly as the Bounded angle, or is the increment
             // angle times the number of copies.
-            return Info.TypeOfAngle == RangeStyle.Bounded
+            return Info.TypeOfAngle == CircularPattern.AngleType.TotalAngleOfRotation
                 ? Info.Angle
                 : Info.IncrementAngle * Info.Copies;
         }

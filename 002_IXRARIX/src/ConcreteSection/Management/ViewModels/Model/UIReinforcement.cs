@@ -4,13 +4,11 @@ using System.ComponentModel;
 using System.Linq;
 using System.Windows;
 using IXRARIX.ConcreteSection.Data.Structure;
+using IXRARIX.ConcreteSection.Management.ViewModels.View;
 using IXRARIX.Core.Utility;
-using IXRARIX.Core.Utility.Arbitrary;
 using IXRARIX.Core.Utility.Reflection;
 using IXRARIX.Data;
-using IXRARIX.Data.Input;
 using IXRARIX.Data.Shapes;
-using Rectangle = IXRARIX.Data.Shapes.Rectangle;
 
 namespace IXRARIX.ConcreteSection.Management.ViewModels.Model {
 
