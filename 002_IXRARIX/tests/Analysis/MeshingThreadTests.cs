@@ -29,6 +29,7 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
             public Point3D Size => null;
             public Point3D GeometricCentroid => null;
             public Box3D BoundingBox(bool selectedItems) => null;
+            public string CheckBarFit(IXRARIX.Core.Interfaces.IPoint3D location, ReinforcementSection bar) => null;
             public IEnumerable<string> Problems() => Enumerable.Empty<string>();
             public IEnumerable<string> Warnings() => Enumerable.Empty<string>();
         }
