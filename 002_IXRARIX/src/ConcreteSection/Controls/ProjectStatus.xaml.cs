@@ -150,7 +150,7 @@ namespace IXRARIX.ConcreteSection.Controls
             if (analysisInfo.HasError)
             {
                 return new AnalysisItem(StatusType.Failure, "Analysis Failed", null,
-                    analysisInfo.Error.Print().WordWrap(50),
+                    new[] { analysisInfo.Error.Print() }.WordWrap(50),
                     GetTables(t => t.Title == "Analysis Log"));
             }
             var hasResults = Controller.Project.Results.Any();

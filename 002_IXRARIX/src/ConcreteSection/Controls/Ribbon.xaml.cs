@@ -97,7 +97,7 @@ namespace IXRARIX.ConcreteSection.Controls {
             OnPropertyChanged("DesignCaseVisibility");
             // Radio buttons are resynced only for model or window changes, so the checked mode
             // follows a draw mode set elsewhere. mInsertVertex is not set here.
-            if (change.Type == ChangeType.ModelChange || change.Type == ChangeType.Window) {
+            if (change.Type == ChangeType.Data || change.Type == ChangeType.Window) {
                 mDrawNothing.IsChecked = (ModelFilter.Filter.DrawMode == DrawMode.DRAW_NOTHING);
                 mDrawAreas.IsChecked = (ModelFilter.Filter.DrawMode == DrawMode.DRAW_AREAS);
                 mDrawCircularBoundary.IsChecked = (ModelFilter.Filter.DrawMode == DrawMode.DRAW_CIRCLE_BOUNDARY);

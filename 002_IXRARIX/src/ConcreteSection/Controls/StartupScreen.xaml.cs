@@ -130,7 +130,7 @@ namespace IXRARIX.ConcreteSection.Controls
          // unchanged.
          var boundary = Management.CS.Controller.Project.AllSelectableModelObjects.OfType<Data.Structure.Area>().FirstOrDefault();
          if (boundary != null)
-            Management.CS.Controller.ChangeSelection(boundary);
+            Management.CS.Controller.ChangeSelection((IXRARIX.Data.BaseData)boundary);
 
          ((MainWindow)Application.Current.MainWindow).TabbedWindowFrame.ZoomWindowToAll();
          Mouse.UpdateCursor();

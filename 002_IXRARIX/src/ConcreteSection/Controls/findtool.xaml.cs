@@ -222,7 +222,7 @@ namespace IXRARIX.ConcreteSection.Controls
                 // last tab for the new view is restored if it can still be shown. Otherwise the
                 // first visible tab is used, or none.
                 LastSelectedTab[mCurrentViewType] = mCurrentTab;
-                var lastTab = LastSelectedTab.TryGetExpression(GraphicsViewport.ActiveViewType);
+                var lastTab = LastSelectedTab.GetValueOrDefault(GraphicsViewport.ActiveViewType);
                 if (!(lastTab is null) && mTabItems.Contains(lastTab) && lastTab.Visibility == Visibility.Visible && lastTab.Table.WouldGenerateRows(mTextReport)) 
                     mCurrentTab = lastTab;
                 else

@@ -31,6 +31,7 @@ namespace IXRARIX.ConcreteSection.Data
         IEnumerable<StructureObject> AllSelectableModelObjects { get; }
         IEnumerable<BaseData> SelectedItems { get; }
         IEnumerable<StructureObject> SelectedModelObjects { get; }
+        IEnumerable<Load> SelectedLoads { get; }
         bool HaveSelection { get; }
 
         bool CanAnalyze { get; }

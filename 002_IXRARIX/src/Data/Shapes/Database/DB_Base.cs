@@ -29,6 +29,12 @@ namespace IXRARIX.Data.Shapes.Database
         public string Path => mPath;
         public string DefaultMaterial => mDefaultMaterial;
 
+        /// <summary>
+        /// The kind of material the shape usually comes in (Steel, ...), or null if it names none
+        /// the material library knows.
+        /// </summary>
+        public System.Type PrimaryMaterial => Materials.MaterialDatabase.DB.MaterialFromShortName(mDefaultMaterial)?.GetType();
+
         #region ISection
         public ShapeSource Source => ShapeSource.DatabaseShape;
         public IShapeGeometry DrawingGeometry => mGeometry;

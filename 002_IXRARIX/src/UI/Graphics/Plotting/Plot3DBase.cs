@@ -32,6 +32,7 @@ namespace IXRARIX.UI.Graphics.Plotting
         {
             Pe3do1 = new Pe3doWpf();
             Content = Pe3do1;
+            sPlots.Add(new WeakReference<Plot3DBase>(this));
         }
 
         #endregion
@@ -177,6 +178,29 @@ namespace IXRARIX.UI.Graphics.Plotting
             }
             ApplyDisplaySettings();
             Pe3do1.PeFunction.ReinitializeResetImage();
+        }
+
+        #endregion
+
+        #region Static Methods
+
+        private static readonly System.Collections.Generic.List<WeakReference<Plot3DBase>> sPlots = new System.Collections.Generic.List<WeakReference<Plot3DBase>>();
+
+        /// <summary>
+        /// Drops the display choices made on the open plots, which go back to the defaults and are
+        /// drawn again.
+        /// </summary>
+        public static void ClearSettingsFiles()
+        {
+            sPlots.RemoveAll(r => !r.TryGetTarget(out _));
+            foreach (var reference in sPlots)
+            {
+                reference.TryGetTarget(out Plot3DBase plot);
+                plot.mDataPoints = true;
+                plot.mGridLines = GridStyle.Thin;
+                plot.mShadows = DataShadows.None;
+                plot.ApplyDisplaySettings();
+            }
         }
 
         #endregion

@@ -197,6 +197,7 @@ namespace IXRARIX.UI.Graphics.Plotting
             Pesgo1 = new PesgoWpf();
             Pesgo1.MouseMove += Pesgo1_MouseMove;
             Content = Pesgo1;
+            sPlots.Add(new WeakReference<PlotBase>(this));
         }
 
         /// <summary>
@@ -322,6 +323,29 @@ namespace IXRARIX.UI.Graphics.Plotting
         {
             m_PointAnnotations = annotations?.ToArray() ?? new Tuple<double, double, string>[0];
             mPointAnnotationColor = color;
+        }
+
+        #endregion
+
+        #region Static Methods
+
+        private static readonly List<WeakReference<PlotBase>> sPlots = new List<WeakReference<PlotBase>>();
+
+        /// <summary>
+        /// Drops the display choices made on the open plots, which go back to the defaults and are
+        /// drawn again with the current preferences.
+        /// </summary>
+        public static void ClearSettingsFiles()
+        {
+            sPlots.RemoveAll(r => !r.TryGetTarget(out _));
+            foreach (var reference in sPlots)
+            {
+                reference.TryGetTarget(out PlotBase plot);
+                plot.mDataPoints = true;
+                plot.mGridLines = GridStyle.Thin;
+                plot.mShadows = DataShadows.None;
+                plot.LoadCurrentSettings();
+            }
         }
 
         #endregion
