@@ -1,3 +1,4 @@
+using System.ComponentModel;
 using IXRARIX.Data;
 using IXRARIX.Data.Grids;
 
@@ -7,6 +8,7 @@ namespace IXRARIX.UI.Graphics.Grids
     /// The inspector rows of a drawing grid. The grid itself can't change, so each edit puts a
     /// changed copy in its place in the GridManager.
     /// </summary>
+    [DisplayName("Grid")]
     public class UIRectangularGrid : UIObject
     {
         private RectangularGrid mGrid;
