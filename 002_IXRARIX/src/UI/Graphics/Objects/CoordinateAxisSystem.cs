@@ -67,7 +67,7 @@ namespace IXRARIX.UI.Graphics.Objects
             for (int i = 0; i < 3; i++)
             {
                 var mesh = new MeshGeometry3D();
-                AddBar(mesh, new Point3D(), new Point3D() + sAxes[i] * mLength * pixelSize, mThickness * pixelSize);
+                ViewCube.AddBar(mesh, new Point3D(), new Point3D() + sAxes[i] * mLength * pixelSize, mThickness * pixelSize);
                 group.Children.Add(new GeometryModel3D(mesh, new DiffuseMaterial(new SolidColorBrush(mColors[i]))));
             }
             Content = group;
@@ -123,35 +123,5 @@ namespace IXRARIX.UI.Graphics.Objects
 
         #endregion
 
-        #region Private Methods
-
-        private static void AddBar(MeshGeometry3D mesh, Point3D start, Point3D end, double thickness)
-        {
-            Vector3D along = end - start;
-            Vector3D a = Vector3D.CrossProduct(along, Math.Abs(along.Z) < 1e-9 ? new Vector3D(0, 0, 1) : new Vector3D(1, 0, 0));
-            a.Normalize();
-            Vector3D b = Vector3D.CrossProduct(along, a);
-            b.Normalize();
-            a *= thickness / 2;
-            b *= thickness / 2;
-            int first = mesh.Positions.Count;
-            foreach (Point3D p in new[] { start, end })
-            {
-                mesh.Positions.Add(p - a - b);
-                mesh.Positions.Add(p + a - b);
-                mesh.Positions.Add(p + a + b);
-                mesh.Positions.Add(p - a + b);
-            }
-            for (int i = 0; i < 4; i++)
-            {
-                int j = (i + 1) % 4;
-                foreach (int k in new[] { first + i, first + j, first + 4 + j, first + i, first + 4 + j, first + 4 + i })
-                {
-                    mesh.TriangleIndices.Add(k);
-                }
-            }
-        }
-
-        #endregion
     }
 }

@@ -193,7 +193,10 @@ namespace IXRARIX.UI.Graphics.Objects
             return new GeometryModel3D(mesh, new DiffuseMaterial(new SolidColorBrush(color)));
         }
 
-        private static void AddBar(MeshGeometry3D mesh, Point3D start, Point3D end, double thickness)
+        /// <summary>
+        /// Adds a square bar of the given thickness from start to end (also the axis arrows' shafts).
+        /// </summary>
+        internal static void AddBar(MeshGeometry3D mesh, Point3D start, Point3D end, double thickness)
         {
             Vector3D along = end - start;
             Vector3D a = Vector3D.CrossProduct(along, Math.Abs(along.Z) < 1e-9 ? new Vector3D(0, 0, 1) : new Vector3D(1, 0, 0));
