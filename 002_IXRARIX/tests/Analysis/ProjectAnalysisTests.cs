@@ -2,6 +2,7 @@ using System;
 using System.Linq;
 using System.Threading.Tasks;
 using IXRARIX.ConcreteSection.Data;
+using IXRARIX.ConcreteSection.Data.Analysis;
 using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.ConcreteSection.Data.Results;
 using IXRARIX.ConcreteSection.Data.Structure;
@@ -125,6 +126,20 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
             var unities = project.UnityChecks.ToList();
             Assert.Contains(unities, u => u.MomentUnity < 1 && u.Demand.MX < 1000);
             Assert.Contains(unities, u => u.MomentUnity > 1 && u.Demand.MX > 1000);
+
+            // Concrete stress at two strains of the case that solved (1.4 D, the whole section in
+            // compression): its least and most strained corners, both below εo, on the parabola
+            // fppc (2 ε/εo - (ε/εo)²), fppc = K f'c × 1 (ACI leaves f'c unreduced).
+            var criteria = project.Criteria;
+            Assert.Equal(StrengthReduction.ACI, criteria.StrengthReduction);
+            double e0 = criteria.Epso, fppc = criteria.MaximumStressFactor * fc;
+            var points = project.Results.SelectMany(rc => rc.ConcreteResult.StressStrain).SelectMany(m => m.Points).OrderBy(q => q.Strain).ToList();
+            foreach (var q in new[] { points.First(), points.Last() })
+            {
+                Assert.InRange(q.Strain, 0, e0);
+                double a = q.Strain / e0;
+                Assert.Equal(fppc * (2 * a - a * a), q.Stress, 9);
+            }
         }
     }
 }
