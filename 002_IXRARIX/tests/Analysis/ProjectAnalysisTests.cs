@@ -3,6 +3,7 @@ using System.Linq;
 using System.Threading.Tasks;
 using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Loads;
+using IXRARIX.ConcreteSection.Data.Reporting;
 using IXRARIX.ConcreteSection.Data.Results;
 using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.ConcreteSection.Management;
@@ -12,6 +13,7 @@ using IXRARIX.Core.Units;
 using IXRARIX.Data.Load;
 using IXRARIX.Data.Management;
 using IXRARIX.Data.Materials;
+using IXRARIX.Data.Report;
 using IXRARIX.UI.Utilities;
 using IXRARIX.Data;
 using IXRARIX.Data.Shapes.Parametric;
@@ -125,6 +127,50 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
             var unities = project.UnityChecks.ToList();
             Assert.Contains(unities, u => u.MomentUnity < 1 && u.Demand.MX < 1000);
             Assert.Contains(unities, u => u.MomentUnity > 1 && u.Demand.MX > 1000);
+
+            // The report lists the text tables and carries the project's values into them.
+            var report = ReportOf(project);
+            Assert.Equal(TextTables, report.AvailableTables.Select(t => t.GetType()));
+            var text = report.AsDelimitedText('\t').Replace("\r", "");
+            Assert.Contains("Concrete Boundary Net Area: 240,000 mm²\n     4 Steel Reinforcing 'Bars'(s)\n     2 Service Case(s) With Loads: D, L\n", text);
+            Assert.Contains("Centroid\tD\t444.82\t33.9\t5.65\nCentroid\tL\t444.82\t338.95\t5.65\n", text);
+            Assert.Contains("Area = 253,980 mm²\nXc = 0 mm\nYc = 0 mm\nIx = 8,005,793,461 mm⁴\n", text);
+            Assert.Contains("LRFD 1\t0.1444\t", text);
+            Assert.Contains("LRFD 2\t1.2763\t", text);
+        }
+
+        private static readonly Type[] TextTables = ReportTypeDefinitions.TableTypes.Where(t => !typeof(GraphicTable).IsAssignableFrom(t)).ToArray();
+
+        /// <summary>
+        /// A report of the project with every table it offers. Only the text tables are registered:
+        /// the graphic tables hold System.Drawing bitmaps, which cannot be made in the test host.
+        /// The texts checked are in metric units (another test leaves the style imperial).
+        /// </summary>
+        private static TextReport ReportOf(IReadOnlyProject project)
+        {
+            Unit.UnitStyle = "Metric";
+            TableFactory.InitializeTableFactory(TextTables);
+            var report = new TextReport(project);
+            foreach (var table in report.AvailableTables)
+                report.AddTable(table);
+            return report;
+        }
+
+        // A new project with no areas and no loads: the report is written without an exception,
+        // the model summary counts nothing and every table after the settings, warnings and summary
+        // is its empty form (title and headers).
+        [Fact]
+        public void EmptyProjectReportGivesTheTablesEmptyForms()
+        {
+            Start();
+            CS.Controller.CloseProject(IXRARIX.Core.Utility.ProjectFile.CloseOption.SilentForceClose);
+            Assert.True(CS.Controller.NewProject());
+            var report = ReportOf(CS.Controller.Project);
+            var text = report.AsDelimitedText('\t').Replace("\r", "");
+
+            Assert.Contains("Concrete Boundary Net Area: 0 mm²\n     0 Service Case(s) With Loads\n", text);
+            Assert.All(report.IncludedTables.Skip(3), t => Assert.Equal(0, t.GeneratedRowCount));
+            Assert.Contains("Loads\nLocation\tService Case\tAxial (kN)\tMoment X (kN-m)\tMoment Y (kN-m)\n", text);
         }
     }
 }

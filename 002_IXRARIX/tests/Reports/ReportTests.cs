@@ -14,10 +14,9 @@ using Xunit;
 namespace IXRARIX.ConcreteSection.Tests.Reports
 {
     /// <summary>
-    /// The report table framework through the program's unity check table. The program's own
-    /// report (TextReport) needs the project classes, which are not in the build yet, so the
-    /// report and the project the table reads are given here as interfaces answering from a list
-    /// of values.
+    /// The report table framework through the program's unity check table. The report and the
+    /// project the table reads are given here as interfaces answering from a list of values; the
+    /// program's TextReport of a real project is tested in ProjectAnalysisTests.
     /// </summary>
     public class ReportTests
     {
