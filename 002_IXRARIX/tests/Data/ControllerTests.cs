@@ -274,7 +274,7 @@ namespace IXRARIX.ConcreteSection.Tests.Data
             public string FirstWarning => null;
         }
 
-        private class TestUI : IMessageBroadcaster<Change>
+        internal class TestUI : IMessageBroadcaster<Change>
         {
             public List<string> Failures { get; } = new List<string>();
             public void BroadcastChangeMessage(Change change) { }

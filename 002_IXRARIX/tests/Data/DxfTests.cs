@@ -2,9 +2,11 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.ConcreteSection.Management;
+using IXRARIX.ConcreteSection.Tests.Analysis;
 using IXRARIX.ConcreteSection.Validation;
 using IXRARIX.Core.Geometry;
 using IXRARIX.Core.Interfaces;
@@ -26,7 +28,7 @@ namespace IXRARIX.ConcreteSection.Tests.Data
         /// <summary>
         /// Export DXF of a project (a quick-add 12 x 20 rectangle with four #8 bars) through the
         /// controller, as the Export DXF command runs it, and read the file back as Model.ImportDxf
-        /// asks the reader: the same outline and the same number of bars.
+        /// asks the reader: the same outline and the same number of bars, on the typed bar layer.
         /// </summary>
         [Fact]
         public void ProjectExportReadsBackWithTheSameOutlineAndBars()
@@ -62,6 +64,7 @@ namespace IXRARIX.ConcreteSection.Tests.Data
                     new List<string>(), 24);
 
                 Assert.Equal(project.Reinforcement.Count(), barPoints.Count);
+                Assert.All(barPoints, p => Assert.Equal("Bars", p.Item2));
                 var outline = Assert.Single(polylines).Item1;
                 Assert.Equal(area.Vertices.Select(v => (v.X, v.Y)), outline.CornerPoints.Select(p => (p.X, p.Y)));
             }
@@ -72,11 +75,43 @@ namespace IXRARIX.ConcreteSection.Tests.Data
         }
 
         /// <summary>
-        /// The export dialog's answers when the user takes everything, in model units, on layer "0"
-        /// for bars and "Boundaries" for areas.
+        /// A quick 600 mm circle exported in mm (a model inch is 1/25.4 of the drawing's unit) reads
+        /// back as a circle of radius 300 about the origin.
+        /// </summary>
+        [Fact]
+        public void CircleExportedInMillimetresKeepsItsRadius()
+        {
+            ProjectAnalysisTests.Start();
+            var cs = CS.Controller;
+            cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
+            Assert.True(cs.NewProject());
+            Assert.True(cs.QuickAdd(new QuickRoundShape(new CircleShape(600 / 25.4), RebarSize.REBAR_30M, 8, 1.5, 0)));
+            string path = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".dxf");
+            try
+            {
+                Assert.True(cs.ExportDxf(path, new ExportAll(1 / 25.4)));
+                DXFSupport.Instance.GetCadObjects(path,
+                    false, out _, false, out _, false, out _, false, out _, false, out _, false, out _, false, out _,
+                    true, out var circles, false, out _, false, out _, false, out _, null, 72);
+
+                var circle = Assert.Single(circles).Item1;
+                Assert.Equal(0.0, circle.Centroid.DistanceTo(Point3D.Origin), 6);
+                Assert.All(circle.CornerPoints, p => Assert.Equal(300.0, p.DistanceTo(Point3D.Origin), 6));
+            }
+            finally
+            {
+                File.Delete(path);
+                cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
+            }
+        }
+
+        /// <summary>
+        /// The export dialog's answers when the user takes everything, on layer "Bars" for bars and
+        /// "Boundaries" for areas.
         /// </summary>
         private class ExportAll : IDXFExportControl
         {
+            public ExportAll(double unitFactor = 1.0) => UnitFactor = unitFactor;
             public void SetInitialCounts(int loadPoints, int rebars, int vertices, int beams, int linrSupports, int areas,
                                          int selLoadPoints, int selRebars, int selVertices, int selBeams, int seLineSupports, int selAreas) { }
             public bool CollectInput() => true;
@@ -84,10 +119,10 @@ namespace IXRARIX.ConcreteSection.Tests.Data
             public bool ExportReinforcement => true;
             public bool ExportVertices => false;
             public bool ExportAreas => true;
-            public string PointSupporsLayer => "0";
+            public string LoadPointLayer => "Bars";
             public string VertexLayer => "0";
             public string AreaLayer => "Boundaries";
-            public double UnitFactor => 1.0;
+            public double UnitFactor { get; }
             public bool SwapYandZ => false;
         }
 
@@ -174,21 +209,42 @@ namespace IXRARIX.ConcreteSection.Tests.Data
             }
         }
 
+        /// <summary>
+        /// Choosing a DWG drawing in Import DXF/DWG fails the command with the reader's message and
+        /// leaves the project, and its undo levels, as they were.
+        /// </summary>
         [Fact]
-        public void DwgIsRefused()
+        public void DwgImportFailsWithItsMessageAndChangesNothing()
         {
+            ProjectAnalysisTests.NewColumn();
+            var cs = CS.Controller;
+            var ui = new ControllerTests.TestUI();
+            cs.SetUI(ui);
             string path = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".dwg");
             try
             {
                 File.WriteAllText(path, "AC1015\0\0\0\0\0");
-                var error = Assert.Throws<IXRARIXException>(() =>
-                    DXFSupport.Instance.GetCadFileCounts(path, out _, out _, out _));
-                Assert.Contains("DWG", error.Message);
+                Assert.True(cs.Undo());
+                Assert.False(cs.ImportDxf(path, DispatchProxy.Create<IDXFImportControl, ImportDefaults>()));
+                Assert.Contains("DWG", Assert.Single(ui.Failures));
+                Assert.Empty(cs.Project.Areas);
+                Assert.False(cs.CanUndo);
             }
             finally
             {
                 File.Delete(path);
+                cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
+                cs.SetUI(ValidationUI.Instance);
             }
+        }
+
+        /// <summary>
+        /// An import dialog that answers every question with its type's default.
+        /// </summary>
+        public class ImportDefaults : DispatchProxy
+        {
+            protected override object Invoke(MethodInfo method, object[] args)
+                => method.ReturnType.IsValueType && method.ReturnType != typeof(void) ? Activator.CreateInstance(method.ReturnType) : null;
         }
     }
 }

@@ -1,9 +1,13 @@
+using System;
 using System.IO;
 using System.Linq;
+using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.ConcreteSection.Management;
 using IXRARIX.ConcreteSection.Tests.Analysis;
 using IXRARIX.Core.Geometry;
 using IXRARIX.Core.Utility;
+using IXRARIX.Data.Shapes.Parametric;
+using IXRARIX.Design.Members.Concrete;
 using Xunit;
 
 namespace IXRARIX.ConcreteSection.Tests.Data
@@ -37,6 +41,33 @@ namespace IXRARIX.ConcreteSection.Tests.Data
             Assert.Equal(4, cs.Project.Reinforcement.Count());
             Assert.True(cs.Redo());
             Assert.Contains(cs.Project.Reinforcement, r => r.X == 0 && r.Y == 0);
+            cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
+        }
+
+        /// <summary>
+        /// A 600 mm circle's concrete is its 72-sided outline, 36 r² sin 5° = 437.697 in² (r = 11.811
+        /// in), drawn, quick-added with 8 × 30M, and quick-added around an encased 8 × 8 in section.
+        /// </summary>
+        [Fact]
+        public void DrawnAndQuickCirclesMakeTheirConcrete()
+        {
+            ProjectAnalysisTests.Start();
+            var cs = CS.Controller;
+            double r = 300 / 25.4;
+            var round = new QuickRoundShape(new CircleShape(2 * r), RebarSize.REBAR_30M, 8, 1.5, 0);
+            foreach (var (add, bars) in new (Func<bool>, int)[]
+            {
+                (() => cs.AddCircleBoundary(Point3D.Origin, r), 0),
+                (() => cs.QuickAdd(round), 8),
+                (() => cs.QuickAdd(new QuickEncasedCircleShape(round, new ReinforcementSection(new RectangleShape(8, 8)))), 9),
+            })
+            {
+                cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
+                Assert.True(cs.NewProject());
+                Assert.True(add());
+                Assert.Equal(437.697, Assert.Single(cs.Project.Areas).NetArea, 3);
+                Assert.Equal(bars, cs.Project.Reinforcement.Count());
+            }
             cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
         }
     }

@@ -566,7 +566,15 @@ namespace IXRARIX.ConcreteSection.Data
         public Change ImportDxf(string filePath, IDXFImportControl control)
         {
             var change = StartModelChange();
-            mModel.ImportDxf(filePath, control, change);
+            try
+            {
+                mModel.ImportDxf(filePath, control, change);
+            }
+            catch (IXRARIXException e)
+            {
+                // A drawing that can't be read (a DWG, a binary or broken DXF) fails the command.
+                change.ErrorMsg = e.Message;
+            }
             FinishModelChange(change);
             return change;
         }

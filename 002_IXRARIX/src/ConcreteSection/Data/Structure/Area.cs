@@ -91,7 +91,9 @@ namespace IXRARIX.ConcreteSection.Data.Structure
             mType = type;
             mSideCount = vertices.Count;
             SetBoundary(center, vertices);
+            // A circle's outline is drawn from its radius, which is read from the vertices.
             ReadShapeFromVertices();
+            SetupBoundary();
         }
 
         /// <summary>

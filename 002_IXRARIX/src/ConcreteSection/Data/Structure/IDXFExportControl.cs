@@ -23,7 +23,10 @@ namespace IXRARIX.ConcreteSection.Data.Structure
 
         bool ExportAreas { get; }
 
-        string PointSupporsLayer { get; }
+        /// <summary>
+        /// The layer the bars are written on.
+        /// </summary>
+        string LoadPointLayer { get; }
 
         string VertexLayer { get; }
 

@@ -1814,7 +1814,7 @@ namespace IXRARIX.ConcreteSection.Data.Structure.Model
 
                     if (area.Type == Area.AreaType.Circle)
                     {
-                        polyCirclesExportable.Add(new Tuple<double, IPoint3D>(area.Radius, area.Centroid));
+                        polyCirclesExportable.Add(new Tuple<double, IPoint3D>(area.Radius / unitFactor, Point3DTodxf(area.Centroid, unitFactor, swapYandZ)));
                     }
                     else
                     {
@@ -1829,7 +1829,7 @@ namespace IXRARIX.ConcreteSection.Data.Structure.Model
             }
 
             // Call the actual DXF export code
-            DXFSupport.Instance.WriteCADFile(filePath, pointExports, control.PointSupporsLayer, 
+            DXFSupport.Instance.WriteCADFile(filePath, pointExports, control.LoadPointLayer, 
                 vertexExports, control.VertexLayer, 
                 new List<IPoint3D>(), "0",
                 new List<ILine3D>(), "0",
