@@ -130,12 +130,41 @@ namespace IXRARIX.ConcreteSection.Tests.Data
             mController.NewProject();
             mController.AddRectangle(0, 0, 12, 20);
 
-            mController.ReportCrash(new InvalidOperationException("lost"));
+            // The AppDomain's handler hands on null when the thrown object is no Exception.
+            mController.ReportCrash(null);
             var recovered = RecoveryFile.Instance.FindCrashProtectionProject(".csp");
 
             Assert.Null(RecoveryFile.Instance.FindCrashProtectionProject(".csp"));
             Assert.True(mController.OpenProject(recovered, false, false, false));
             Assert.Single(mController.Project.Areas);
+        }
+
+        /// <summary>
+        /// The recent files are kept in the program's settings, which CS saves at exit and loads at
+        /// the next start, before the controller takes the list from them.
+        /// </summary>
+        [Fact]
+        public void RecentFilesComeBackAtTheNextStart()
+        {
+            var settings = new Settings("ControllerTests", "4");
+            var path = Path.Combine(mFolder, "Column.csp");
+            Assert.True(mController.NewProject());
+            Assert.True(mController.SaveProjectAs(path));
+            settings.Save();
+            HistoryFiles.RecentFiles.SetValue("");
+            try
+            {
+                settings.Load();
+                var next = new TestController();
+                next.SetUI(mUI);
+                Assert.Equal(LaunchAction.Normal, next.Startup(null));
+                Assert.Equal(new[] { path }, next.RecentFiles);
+            }
+            finally
+            {
+                File.Delete(DataFolders.GetCustomerFilePath("ControllerTests 4 Settings.xml"));
+                HistoryFiles.RecentFiles.SetValue("");
+            }
         }
 
         #region Test project

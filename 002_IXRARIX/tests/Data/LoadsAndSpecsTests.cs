@@ -1,14 +1,20 @@
+using System;
 using System.Collections.Generic;
+using System.IO;
 using System.Linq;
 using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Analysis;
 using IXRARIX.ConcreteSection.Data.Loads;
+using IXRARIX.ConcreteSection.Management;
+using IXRARIX.ConcreteSection.Tests.Analysis;
+using IXRARIX.Data;
 using IXRARIX.Data.Load;
 using IXRARIX.Design.Members.Concrete;
 using Xunit;
 
 namespace IXRARIX.ConcreteSection.Tests.Data
 {
+    [Collection("Controller")]
     public class LoadsAndSpecsTests
     {
         /// <summary>
@@ -80,6 +86,39 @@ namespace IXRARIX.ConcreteSection.Tests.Data
             Assert.Equal(0.65, spec.ConcreteFactor);
             Assert.Equal(0.85, spec.SteelFyFactor);
             Assert.Equal(258.2504, spec.CapAxial(null, null, null), 3);
+        }
+
+        /// <summary>
+        /// Code Editor in the load-combination dialog: the editor (here an EDITOR script that adds
+        /// 1.1D under 1.4D) changes BuildingCodes.txt, the codes are read again and the project's
+        /// code combinations follow.
+        /// </summary>
+        [Fact]
+        public void CodeEditorChangesReachTheProjectsCombinations()
+        {
+            var project = ProjectAnalysisTests.NewColumn();
+            var dead = project.ServiceCases.First();
+            Assert.True(CS.Controller.AddLoad(dead));
+            Assert.True(CS.Controller.ModifyLoads(new ModificationSet<Load> { new ModificationPair<Load>(dead.Load, new Load(dead.Load) { Axial = 100 }) }));
+            string codes = Path.Combine(AppContext.BaseDirectory, "BuildingCodes.txt");
+            string original = File.ReadAllText(codes);
+            string editor = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".sh");
+            File.WriteAllText(editor, "#!/bin/sh\nsed -i 's/^1.4D$/1.4D\\n1.1D/' \"$1\"\n");
+            File.SetUnixFileMode(editor, UnixFileMode.UserRead | UnixFileMode.UserWrite | UnixFileMode.UserExecute);
+            Environment.SetEnvironmentVariable("EDITOR", editor);
+            try
+            {
+                Assert.DoesNotContain(project.LoadManager.FactoredCombinations, c => c.EffectiveEquation == "1.1D");
+                Assert.True(CS.Controller.ShowCombinationEditor());
+                Assert.Contains(project.LoadManager.FactoredCombinations, c => c.EffectiveEquation == "1.1D");
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("EDITOR", null);
+                File.WriteAllText(codes, original);
+                BuildingCodes.LoadDatabase();
+                File.Delete(editor);
+            }
         }
     }
 }

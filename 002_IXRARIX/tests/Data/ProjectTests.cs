@@ -8,6 +8,7 @@ using IXRARIX.Core.Geometry;
 using IXRARIX.Core.Utility;
 using IXRARIX.Data.Shapes.Parametric;
 using IXRARIX.Design.Members.Concrete;
+using IXRARIX.UI.Utilities;
 using Xunit;
 
 namespace IXRARIX.ConcreteSection.Tests.Data
@@ -41,6 +42,24 @@ namespace IXRARIX.ConcreteSection.Tests.Data
             Assert.Equal(4, cs.Project.Reinforcement.Count());
             Assert.True(cs.Redo());
             Assert.Contains(cs.Project.Reinforcement, r => r.X == 0 && r.Y == 0);
+            cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
+        }
+
+        /// <summary>
+        /// The example the start screen offers opens as an example (without its file name): a column
+        /// with concrete, four bars and a dead and a live load.
+        /// </summary>
+        [Fact]
+        public void ShippedExampleOpens()
+        {
+            ProjectAnalysisTests.Start();
+            var cs = CS.Controller;
+            var example = Assert.Single(RecentFileExtensions.SetupExampleFiles(CS.FileExtension));
+            Assert.True(cs.OpenProject(example.FilePath, true, false, false));
+            Assert.Null(cs.CurrentFileName);
+            Assert.Single(cs.Project.Areas);
+            Assert.Equal(4, cs.Project.Reinforcement.Count());
+            Assert.Equal(2, cs.Project.Loads.Count());
             cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
         }
 

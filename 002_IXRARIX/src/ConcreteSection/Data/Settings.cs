@@ -1,4 +1,5 @@
 using System;
+using IXRARIX.Data;
 using IXRARIX.Data.Preferences;
 
 namespace IXRARIX.ConcreteSection.Data
@@ -21,6 +22,7 @@ namespace IXRARIX.ConcreteSection.Data
         {
             IPreferenceCategory f = AddCategory("Files");
             f.AddPreference(LastOpenProjectPath);
+            f.AddPreference(HistoryFiles.RecentFiles);
         }
     }
 }

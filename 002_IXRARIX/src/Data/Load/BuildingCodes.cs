@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using IXRARIX.Core.Utility;
@@ -15,6 +16,8 @@ namespace IXRARIX.Data.Load
 
         private static List<BuildingCode> sCodes;
 
+        private static string FilePath => Path.Combine(DataFolders.ExecutingDirectory().FullName, FILE_NAME);
+
         /// <summary>
         /// Reads the codes. A missing file or a line that can't be read is reported; the codes read
         /// before it stay available.
@@ -23,7 +26,7 @@ namespace IXRARIX.Data.Load
         {
             var errors = new List<BaseDataError>();
             sCodes = new List<BuildingCode>();
-            string path = Path.Combine(DataFolders.ExecutingDirectory().FullName, FILE_NAME);
+            string path = FilePath;
             if (!File.Exists(path))
             {
                 errors.Add(new BaseDataError("The building code file " + path + " is missing.", "Reinstall the program.", "Building Codes"));
@@ -78,12 +81,27 @@ namespace IXRARIX.Data.Load
         }
 
         /// <summary>
-        /// The codes are edited in BuildingCodes.txt; this program has no editor window for them,
-        /// so nothing changes here.
+        /// Opens BuildingCodes.txt in a text editor (the one the EDITOR environment variable names,
+        /// else the one the system opens text files with) and waits for it to close. When the file
+        /// changed the codes are read again and the answer is true.
         /// </summary>
         public static bool ShowCombinationEditor()
         {
-            return false;
+            string path = FilePath;
+            string before = File.ReadAllText(path);
+            string editor = Environment.GetEnvironmentVariable("EDITOR");
+            var start = string.IsNullOrEmpty(editor)
+                ? new ProcessStartInfo(path) { UseShellExecute = true }
+                : new ProcessStartInfo(editor) { ArgumentList = { path } };
+            using (var process = Process.Start(start))
+                process?.WaitForExit();
+
+            if (File.ReadAllText(path) == before)
+                return false;
+
+            foreach (var error in LoadDatabase())
+                Log.Warning(error.ToString());
+            return true;
         }
     }
 }

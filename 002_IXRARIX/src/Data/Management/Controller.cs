@@ -90,6 +90,9 @@ namespace IXRARIX.Data.Management
             if (!InitializeData())
                 return LaunchAction.Exit;
 
+            // The settings are loaded now; the recent files come from them.
+            mRecentFiles.Clear();
+            mRecentFiles.AddRange(HistoryFiles.RecentFiles.Text.Split('|', StringSplitOptions.RemoveEmptyEntries));
             return ProcessCommandLine(args);
         }
 
@@ -129,7 +132,8 @@ namespace IXRARIX.Data.Management
         /// </summary>
         public void ReportCrash(Exception ex)
         {
-            Log.Error("Crash: " + string.Join(" / ", ex.GetExceptionMessages()) + "\n" + ex.StackTrace);
+            // ex is null when the thrown object was no Exception.
+            Log.Error("Crash: " + string.Join(" / ", ex.GetExceptionMessages()) + "\n" + ex?.StackTrace);
             if (!IsProjectOpen)
                 return;
 
@@ -194,6 +198,8 @@ namespace IXRARIX.Data.Management
             if (filePath == null && !asExample)
             {
                 LoadSettings();
+                // The settings on file may not hold the files added since they were saved.
+                StoreRecentFiles();
                 startFolder = GetLastOpenPath();
             }
 
@@ -286,7 +292,10 @@ namespace IXRARIX.Data.Management
             int count = HistoryFiles.HistoryFileCount.IntValue;
             if (mRecentFiles.Count > count)
                 mRecentFiles.RemoveRange(count, mRecentFiles.Count - count);
+            StoreRecentFiles();
         }
+
+        private void StoreRecentFiles() => HistoryFiles.RecentFiles.SetValue(string.Join("|", mRecentFiles));
 
         /// <summary>
         /// Shows the user's data folder (preferences, log, layouts) in the file browser.
