@@ -19,6 +19,9 @@ namespace IXRARIX.ConcreteSection.Data.Reporting
 			AddTable<ProjectSettingsTable>(project);
 			AddTable<WarningsTable>(project);
 			AddTable<ModelSummaryTable>(project);
+			AddTable<ConcreteAreasReportTable>(project);
+			AddTable<ReinforcementAreasReportTable>(project);
+			AddTable<LocationReportTable>(project);
 			AddTable<RCSectionView>(project);
 			AddTable<ServiceCaseTable>(project);
 			AddTable<PointLoadTable>(project);
