@@ -154,7 +154,7 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
             Assert.Contains("LRFD 2\t1.2763\t", text);
         }
 
-        private static readonly Type[] TextTables = ReportTypeDefinitions.TableTypes.Where(t => !typeof(GraphicTable).IsAssignableFrom(t)).ToArray();
+        internal static readonly Type[] TextTables = ReportTypeDefinitions.TableTypes.Where(t => !typeof(GraphicTable).IsAssignableFrom(t)).ToArray();
 
         /// <summary>
         /// A report of the project with every table it offers. Only the text tables are registered:

@@ -6,7 +6,12 @@ using IXRARIX.ConcreteSection.Data.Analysis;
 using IXRARIX.ConcreteSection.Data.Reporting;
 using IXRARIX.ConcreteSection.Data.Reporting.ResultTables;
 using IXRARIX.ConcreteSection.Data.Results;
+using IXRARIX.ConcreteSection.Management;
+using IXRARIX.ConcreteSection.Tests.Analysis;
 using IXRARIX.Core.Geometry;
+using IXRARIX.Core.Units;
+using IXRARIX.Core.Utility;
+using IXRARIX.Data;
 using IXRARIX.Data.Load;
 using IXRARIX.Data.Report;
 using Xunit;
@@ -16,8 +21,10 @@ namespace IXRARIX.ConcreteSection.Tests.Reports
     /// <summary>
     /// The report table framework through the program's unity check table. The report and the
     /// project the table reads are given here as interfaces answering from a list of values; the
-    /// program's TextReport of a real project is tested in ProjectAnalysisTests.
+    /// program's TextReport of a real project is tested in ProjectAnalysisTests, and Report Selected
+    /// through the controller at the end of this class.
     /// </summary>
+    [Collection("Controller")]
     public class ReportTests
     {
         /// <summary>
@@ -126,6 +133,35 @@ namespace IXRARIX.ConcreteSection.Tests.Reports
             var lines = table.AsDelimitedText(report, '\t').Split('\n').Select(l => l.TrimEnd('\r')).Where(l => l.Length > 0).ToArray();
             Assert.Equal(2, lines.Length);
             Assert.Equal("Moment Unity Checks", lines[0]);
+        }
+
+        // Report Selected in the model view (as UICommands.ReportSelectedItems calls it): two bars,
+        // the area and a vertex each give their own table with the selected objects' values only;
+        // with nothing selected it fails (the program shows "Nothing was found to report ..."). The
+        // full report lists all four bars.
+        [Fact]
+        public void ReportSelectedGivesTheSelectedObjectsTablesAndTheFullReportTheBars()
+        {
+            var project = ProjectAnalysisTests.NewColumn();
+            var cs = CS.Controller;
+            Unit.UnitStyle = "Metric";
+            TableFactory.InitializeTableFactory(ProjectAnalysisTests.TextTables);
+            string Selected(params BaseData[] items)
+            {
+                cs.ChangeSelection(items);
+                return cs.CreateSelectedModelReport(project.ServiceCases.First()) ? cs.ActiveTextReport.AsDelimitedText('\t').Replace("\r", "") : null;
+            }
+
+            var bars = project.Reinforcement.OrderBy(r => r.Y).ThenBy(r => r.X).ToList();
+            const string barHead = "Reinforcement\nReinforcement\tX (mm)\tY (mm)\tSize\tArea (mm²)\nR1\t-140\t-240\t25M\t499\nR2\t140\t-240\t25M\t499\n";
+            Assert.Equal(barHead + "\n", Selected(bars[0], bars[1]));
+            Assert.Equal("Concrete Areas\nArea\tVertices\tNet Area (mm²)\nB1\t4\t240,000\n\n", Selected(project.Areas.Single()));
+            Assert.Equal("Vertex Locations\nVertex\tX (mm)\tY (mm)\nV1\t-200\t-300\n\n", Selected(project.Vertices.OrderBy(v => v.X + v.Y).First()));
+            Assert.Null(Selected());
+
+            Assert.True(cs.CreateFullProjectReport());
+            Assert.Contains(barHead + "R3\t-140\t240\t25M\t499\nR4\t140\t240\t25M\t499\n", cs.ActiveTextReport.AsDelimitedText('\t').Replace("\r", ""));
+            cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
         }
     }
 }
