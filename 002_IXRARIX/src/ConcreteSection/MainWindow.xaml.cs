@@ -1393,6 +1393,19 @@ namespace IXRARIX.ConcreteSection
             TabbedWindowFrame.StartZoomBox();
         }
 
+        private void OnInvertSelection(object sender, ExecutedRoutedEventArgs e)
+        {
+            CS.Controller.InvertSelection();
+        }
+
+        /// <summary>
+        /// The note is placed where the view's context menu was last opened, as the menu's new note is.
+        /// </summary>
+        private void OnAddStickyNote(object sender, ExecutedRoutedEventArgs e)
+        {
+            mTabbedWindowFrame.GraphicController.PopupNewAbsolute2DStickey(sender, e);
+        }
+
         private void OnMouseLocationChanged(object sender, ExecutedRoutedEventArgs e)
         {
             if (mStatusBar != null && e != null)

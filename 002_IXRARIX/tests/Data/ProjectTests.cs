@@ -39,5 +39,19 @@ namespace IXRARIX.ConcreteSection.Tests.Data
             Assert.Contains(cs.Project.Reinforcement, r => r.X == 0 && r.Y == 0);
             cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
         }
+
+        // Invert Selection (the ribbon's Edit group): what was selected no longer is, and the rest is.
+        [Fact]
+        public void InvertSelectionSelectsTheRest()
+        {
+            var project = ProjectAnalysisTests.NewColumn();
+            var before = project.SelectedItems.ToList();
+            CS.Controller.InvertSelection();
+            Assert.NotEmpty(project.SelectedItems);
+            Assert.Empty(project.SelectedItems.Intersect(before));
+            CS.Controller.InvertSelection();
+            Assert.Equal(before, project.SelectedItems);
+            CS.Controller.CloseProject(ProjectFile.CloseOption.SilentForceClose);
+        }
     }
 }

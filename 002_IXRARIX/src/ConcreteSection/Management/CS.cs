@@ -242,6 +242,15 @@ namespace IXRARIX.ConcreteSection.Management
 
 		public Boolean DeleteSelected() => Command("Delete Selected", () => mCurrentProject.DeleteSelected(mUI.IsVisibleForDelete));
 
+		/// <summary>
+		/// A selection change, like ChangeSelection: it adds no undo level.
+		/// </summary>
+		public void InvertSelection()
+		{
+			if (IsProjectOpen)
+				mUI.BroadcastChangeMessage(mCurrentProject.InvertSelection());
+		}
+
 		public Boolean ExportDxf(String filePath, IDXFExportControl control)
 		{
 			Log.Information("ExportDxf called");
