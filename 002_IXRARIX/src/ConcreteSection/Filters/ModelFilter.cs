@@ -506,6 +506,15 @@ namespace IXRARIX.ConcreteSection.Filters
 				}
 			}
 		}
+
+		/// <summary>The visible service case by name, for the filter's drop-down; an unknown name is ignored.</summary>
+		[DisplayName("Service Case"), Category("Show or Hide"), StringComboBox]
+		[Description("The service case whose loads the Model view shows.")]
+		public string VisibleServiceCaseName
+		{
+			get { return VisibleServiceCase?.Name ?? ""; }
+			set { VisibleServiceCase = mServiceCases.FirstOrDefault((c) => { return c != null && c.Name == value; }); }
+		}
 		#endregion
 
 		#region Read/Write
