@@ -6,6 +6,7 @@ using System.Windows.Input;
 using System.Windows.Media.Media3D;
 
 using IXRARIX.Core.Interfaces;
+using IXRARIX.Core.Units;
 using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Filters;
 using IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Model;
@@ -97,6 +98,9 @@ namespace IXRARIX.ConcreteSection.Graphics.Views
             if (Graphics != null && Controller.IsProjectOpen)
             {
                 ColumnLineHit = ColumnLineNear(ScreenPoint(e));
+                // The status bar shows the model point under the cursor.
+                Point3D? at = Graphics.TextDrawingCanvas.ToModel(ScreenPoint(e));
+                UICommands.MouseLocationChanged.Execute(at.HasValue ? "X = " + Unit.ShowWithUnit(at.Value.X, ETUnit.LENGTH_SMALL_UNIT) + ", Y = " + Unit.ShowWithUnit(at.Value.Y, ETUnit.LENGTH_SMALL_UNIT) : null, this);
             }
         }
 
