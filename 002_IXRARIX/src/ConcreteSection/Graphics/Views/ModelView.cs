@@ -8,6 +8,7 @@ using System.Windows.Media.Media3D;
 using IXRARIX.Core.Interfaces;
 using IXRARIX.Core.Units;
 using IXRARIX.ConcreteSection.Data;
+using IXRARIX.ConcreteSection.Dialogs;
 using IXRARIX.ConcreteSection.Filters;
 using IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Model;
 using IXRARIX.Data.UI;
@@ -118,6 +119,11 @@ namespace IXRARIX.ConcreteSection.Graphics.Views
                 Escape();
                 return true;
             }
+            if (doubleClick && ColumnLineHit != null && ModelFilter.Filter.DrawMode == DrawMode.DRAW_NOTHING)
+            {
+                EditColumnLine(ColumnLineHit);
+                return true;
+            }
             var band = Graphics.RubberBanding;
             switch (ModelFilter.Filter.DrawMode)
             {
@@ -181,6 +187,18 @@ namespace IXRARIX.ConcreteSection.Graphics.Views
                 case DrawMode.DRAW_POLYGON_BOUNDARY:
                     if (d.Length > 0) Controller.AddEqualSidePolygon(ToCore(first), d.Length, POLYGON_SIDES, Math.Atan2(d.Y, d.X));
                     break;
+            }
+        }
+
+        /// <summary>
+        /// A double click on a column line edits it in its dialog.
+        /// </summary>
+        private void EditColumnLine(ColumnLineXY line)
+        {
+            var dialog = new EditColumnlineDialog(Window.GetWindow(this), line);
+            if (dialog.ShowDialog() == true)
+            {
+                Controller.ModifyColumnLine(line, dialog.Data);
             }
         }
 
