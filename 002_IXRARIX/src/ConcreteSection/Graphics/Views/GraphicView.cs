@@ -3,8 +3,10 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
 
+using IXRARIX.ConcreteSection.Data;
 using IXRARIX.Data;
 using IXRARIX.UI.Graphics;
+using static IXRARIX.ConcreteSection.Management.CS;
 
 namespace IXRARIX.ConcreteSection.Graphics.Views
 {
@@ -24,6 +26,11 @@ namespace IXRARIX.ConcreteSection.Graphics.Views
 
         private bool mZoomBoxNext;
         private bool mBoxing;
+
+        /// <summary>
+        /// The note a left press fell on; the drag moves it instead of drawing a box.
+        /// </summary>
+        private StickeyNote mNote;
 
         #endregion
 
@@ -88,13 +95,15 @@ namespace IXRARIX.ConcreteSection.Graphics.Views
         }
 
         /// <summary>
-        /// A left press starts a box; a view that draws takes the press first.
+        /// A left press starts a box, or a line when it falls on a note; a view that draws takes
+        /// the press first.
         /// </summary>
         protected override void OnMouseLeftButtonDown(MouseButtonEventArgs e)
         {
             base.OnMouseLeftButtonDown(e);
             if (e.Handled || Graphics == null) return;
-            Graphics.RubberBanding.Start(ScreenPoint(e), true);
+            mNote = Graphics.NoteHit(ScreenPoint(e));
+            Graphics.RubberBanding.Start(ScreenPoint(e), mNote == null);
             mBoxing = true;
             CaptureMouse();
             e.Handled = true;
@@ -120,7 +129,14 @@ namespace IXRARIX.ConcreteSection.Graphics.Views
             band.Stop();
             if (IsMouseCaptured) ReleaseMouseCapture();
             bool click = System.Math.Abs(end.X - start.X) < CLICK_PIXELS && System.Math.Abs(end.Y - start.Y) < CLICK_PIXELS;
-            if (mZoomBoxNext)
+            if (mNote != null)
+            {
+                // A note dragged has its corner where the mouse lets go.
+                var moved = new StickeyNote(mNote);
+                if (!click && NotesCanvas.SetNoteLocation(moved, end)) Controller.ModifyNote(mNote, moved);
+                mNote = null;
+            }
+            else if (mZoomBoxNext)
             {
                 mZoomBoxNext = false;
                 if (!click) Graphics.ZoomToBox(start, end, Graphics.ActualWidth, Graphics.ActualHeight);
