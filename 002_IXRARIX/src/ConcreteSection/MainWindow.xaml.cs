@@ -111,6 +111,14 @@ namespace IXRARIX.ConcreteSection
                 stream.Dispose();
             }
 
+            // A project opened during start (the command line, crash recovery) was announced to the
+            // start-up window only. The panes are told of it here, before anything is loaded, so the
+            // graphics load all its visuals when they first show.
+            if (CS.Controller.IsProjectOpen)
+            {
+                BroadcastChangeMessage(new Change(ChangeType.Project));
+            }
+
             LoadCursors();
 
             CustomMaterialDialog.SetProgramMaterialDefaults(Concrete.Default, m => { return (m is Concrete || m is Steel); });
