@@ -111,6 +111,14 @@ namespace IXRARIX.ConcreteSection
                 stream.Dispose();
             }
 
+            // A project opened during start (the command line, crash recovery) was announced to the
+            // start-up window only. The panes are told of it here, before anything is loaded, so the
+            // graphics load all its visuals when they first show.
+            if (CS.Controller.IsProjectOpen)
+            {
+                BroadcastChangeMessage(new Change(ChangeType.Project));
+            }
+
             LoadCursors();
 
             CustomMaterialDialog.SetProgramMaterialDefaults(Concrete.Default, m => { return (m is Concrete || m is Steel); });
@@ -1391,6 +1399,19 @@ namespace IXRARIX.ConcreteSection
         private void OnZoomArea(object sender, ExecutedRoutedEventArgs e)
         {
             TabbedWindowFrame.StartZoomBox();
+        }
+
+        private void OnInvertSelection(object sender, ExecutedRoutedEventArgs e)
+        {
+            CS.Controller.InvertSelection();
+        }
+
+        /// <summary>
+        /// The note is placed where the view's context menu was last opened, as the menu's new note is.
+        /// </summary>
+        private void OnAddStickyNote(object sender, ExecutedRoutedEventArgs e)
+        {
+            mTabbedWindowFrame.GraphicController.PopupNewAbsolute2DStickey(sender, e);
         }
 
         private void OnMouseLocationChanged(object sender, ExecutedRoutedEventArgs e)

@@ -6,7 +6,9 @@ using System.Windows.Input;
 using System.Windows.Media.Media3D;
 
 using IXRARIX.Core.Interfaces;
+using IXRARIX.Core.Units;
 using IXRARIX.ConcreteSection.Data;
+using IXRARIX.ConcreteSection.Dialogs;
 using IXRARIX.ConcreteSection.Filters;
 using IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Model;
 using IXRARIX.Data.UI;
@@ -97,6 +99,9 @@ namespace IXRARIX.ConcreteSection.Graphics.Views
             if (Graphics != null && Controller.IsProjectOpen)
             {
                 ColumnLineHit = ColumnLineNear(ScreenPoint(e));
+                // The status bar shows the model point under the cursor.
+                Point3D? at = Graphics.TextDrawingCanvas.ToModel(ScreenPoint(e));
+                UICommands.MouseLocationChanged.Execute(at.HasValue ? "X = " + Unit.ShowWithUnit(at.Value.X, ETUnit.LENGTH_SMALL_UNIT) + ", Y = " + Unit.ShowWithUnit(at.Value.Y, ETUnit.LENGTH_SMALL_UNIT) : null, this);
             }
         }
 
@@ -112,6 +117,11 @@ namespace IXRARIX.ConcreteSection.Graphics.Views
             {
                 AddColumnLineAt(at.Value, mColumnLineInY.Value);
                 Escape();
+                return true;
+            }
+            if (doubleClick && ColumnLineHit != null && ModelFilter.Filter.DrawMode == DrawMode.DRAW_NOTHING)
+            {
+                EditColumnLine(ColumnLineHit);
                 return true;
             }
             var band = Graphics.RubberBanding;
@@ -177,6 +187,18 @@ namespace IXRARIX.ConcreteSection.Graphics.Views
                 case DrawMode.DRAW_POLYGON_BOUNDARY:
                     if (d.Length > 0) Controller.AddEqualSidePolygon(ToCore(first), d.Length, POLYGON_SIDES, Math.Atan2(d.Y, d.X));
                     break;
+            }
+        }
+
+        /// <summary>
+        /// A double click on a column line edits it in its dialog.
+        /// </summary>
+        private void EditColumnLine(ColumnLineXY line)
+        {
+            var dialog = new EditColumnlineDialog(Window.GetWindow(this), line);
+            if (dialog.ShowDialog() == true)
+            {
+                Controller.ModifyColumnLine(line, dialog.Data);
             }
         }
 
