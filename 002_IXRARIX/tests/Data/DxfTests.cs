@@ -10,12 +10,7 @@ using IXRARIX.ConcreteSection.Tests.Analysis;
 using IXRARIX.ConcreteSection.Validation;
 using IXRARIX.Core.Geometry;
 using IXRARIX.Core.Interfaces;
-using IXRARIX.Core.Licensing;
-using IXRARIX.Core.Units;
 using IXRARIX.Core.Utility;
-using IXRARIX.Data.Load;
-using IXRARIX.Data.Management;
-using IXRARIX.Data.Materials;
 using IXRARIX.Data.Shapes.Parametric;
 using IXRARIX.Design.Members.Concrete;
 using Xunit;
@@ -33,17 +28,8 @@ namespace IXRARIX.ConcreteSection.Tests.Data
         [Fact]
         public void ProjectExportReadsBackWithTheSameOutlineAndBars()
         {
-            Product.Construct(IXRARIXProduct.CS, "ConcreteSection", 4, "4.00.0003", new DateTime(2025, 7, 1), "0E6D");
+            ProjectAnalysisTests.Start();
             var cs = CS.Controller;
-            cs.SetUI(ValidationUI.Instance);
-            if (cs.Startup(null) == LaunchAction.Exit)
-            {
-                // Start-up stops where no printer is installed; the data it loads after that check
-                // is loaded here.
-                Unit.InitializeUnitsStystem();
-                MaterialDatabase.LoadDatabase();
-                BuildingCodes.LoadDatabase();
-            }
             cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
             Assert.True(cs.NewProject());
             var bars = BeamReinforcement.Empty.With(BeamBarLocation.TopContinuous, 2, RebarSize.REBAR_8)
