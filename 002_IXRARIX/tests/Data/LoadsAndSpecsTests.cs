@@ -6,7 +6,10 @@ using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Analysis;
 using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.ConcreteSection.Management;
+using IXRARIX.ConcreteSection.Management.ViewModels.Loads;
 using IXRARIX.ConcreteSection.Tests.Analysis;
+using IXRARIX.ConcreteSection.Validation;
+using IXRARIX.Core.Utility;
 using IXRARIX.Data;
 using IXRARIX.Data.Load;
 using IXRARIX.Design.Members.Concrete;
@@ -118,6 +121,48 @@ namespace IXRARIX.ConcreteSection.Tests.Data
                 File.WriteAllText(codes, original);
                 BuildingCodes.LoadDatabase();
                 File.Delete(editor);
+            }
+        }
+
+        /// <summary>
+        /// The Load Case Manager's Add and Edit on the Combinations tab: "Service" with 1.0 D and
+        /// 0.7 L gives 900 + 0.7 × 400 = 1180; a second "Service" is refused with the manager's
+        /// message; an edit through UIFactoredCombination over a copy takes it out of the analysis.
+        /// </summary>
+        [Fact]
+        public void CustomCombinationIsAddedRefusedByNameAndTakenOutOfTheAnalysis()
+        {
+            var project = ProjectAnalysisTests.NewColumn();
+            var dead = project.ServiceCases.First();
+            var live = project.ServiceCases.First(s => s != dead);
+            foreach (var (sc, p) in new[] { (dead, 900.0), (live, 400.0) })
+            {
+                Assert.True(CS.Controller.AddLoad(sc));
+                Assert.True(CS.Controller.ModifyLoads(new ModificationSet<Load> { new ModificationPair<Load>(sc.Load, new Load(sc.Load) { Axial = p }) }));
+            }
+            var service = new List<List<Tuple<string, ServiceCase, double>>> { new List<Tuple<string, ServiceCase, double>> { Tuple.Create("Service", dead, 1.0), Tuple.Create("Service", live, 0.7) } };
+            var ui = new ControllerTests.TestUI();
+            CS.Controller.SetUI(ui);
+            try
+            {
+                Assert.True(CS.Controller.AddCustomCombinations(service));
+                var combination = project.LoadManager.FactoredCombinations.Single(c => c.Name == "Service");
+                Assert.Equal("1.0D + 0.7L", combination.EffectiveEquation);
+                Assert.Equal(1180, project.LoadManager.FactoredLoads.Single(l => l.CaseName == "Service").P, 9);
+
+                Assert.False(CS.Controller.AddCustomCombinations(service));
+                Assert.Equal("Names must be unique.", Assert.Single(ui.Failures));
+
+                var copy = new FactoredCombination(combination);
+                new UIFactoredCombination(copy).Include = false;
+                Assert.True(CS.Controller.ModifyCustomCombinations(new ModificationSet<FactoredCombination> { new ModificationPair<FactoredCombination>(combination, copy) }));
+                Assert.DoesNotContain(project.LoadManager.FactoredLoads, l => l.CaseName == "Service");
+                Assert.Contains(project.LoadManager.FactoredCombinations, c => c.Name == "Service" && !c.IncludeInAnalysis);
+            }
+            finally
+            {
+                CS.Controller.CloseProject(ProjectFile.CloseOption.SilentForceClose);
+                CS.Controller.SetUI(ValidationUI.Instance);
             }
         }
     }
