@@ -3,9 +3,12 @@ using System.Linq;
 using System.Reflection;
 using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Analysis;
+using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.ConcreteSection.Data.Reporting;
+using IXRARIX.ConcreteSection.Data.Reporting.ModelTables;
 using IXRARIX.ConcreteSection.Data.Reporting.ResultTables;
 using IXRARIX.ConcreteSection.Data.Results;
+using IXRARIX.ConcreteSection.Filters;
 using IXRARIX.ConcreteSection.Management;
 using IXRARIX.ConcreteSection.Tests.Analysis;
 using IXRARIX.Core.Geometry;
@@ -21,8 +24,9 @@ namespace IXRARIX.ConcreteSection.Tests.Reports
     /// <summary>
     /// The report table framework through the program's unity check table. The report and the
     /// project the table reads are given here as interfaces answering from a list of values; the
-    /// program's TextReport of a real project is tested in ProjectAnalysisTests, and Report Selected
-    /// through the controller at the end of this class.
+    /// program's TextReport of a real project is tested in ProjectAnalysisTests, and Report Selected,
+    /// the settings panel's Extremes Only and the header sort through the controller at the end of
+    /// this class.
     /// </summary>
     [Collection("Controller")]
     public class ReportTests
@@ -162,6 +166,70 @@ namespace IXRARIX.ConcreteSection.Tests.Reports
             Assert.True(cs.CreateFullProjectReport());
             Assert.Contains(barHead + "R3\t-140\t240\t25M\t499\nR4\t140\t240\t25M\t499\n", cs.ActiveTextReport.AsDelimitedText('\t').Replace("\r", ""));
             cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
+        }
+
+        // The Report Settings panel's Extremes Only, switched on for the selected unity check table
+        // of the analysed column (D 100 kip and 300 kip-in, L 100 kip and 3000 kip-in), reaches the
+        // table through the controller: of LRFD 1 and LRFD 2 only the row with the highest unity
+        // stays.
+        [Fact]
+        public void ExtremesOnlyFromTheSettingsPanelCutsTheUnityTableToItsExtremeRows()
+        {
+            var project = ProjectAnalysisTests.NewColumn();
+            var cs = CS.Controller;
+            var dead = project.ServiceCases.First();
+            var live = project.ServiceCases.First(s => s != dead);
+            foreach (var (sc, p, mx) in new[] { (dead, 100.0, 300.0), (live, 100.0, 3000.0) })
+            {
+                Assert.True(cs.AddLoad(sc));
+                Assert.True(cs.ModifyLoads(new ModificationSet<Load> { new ModificationPair<Load>(sc.Load, new Load(sc.Load) { Axial = p, Mx = mx }) }));
+            }
+            Assert.Null(ProjectAnalysisTests.Analyze().ErrorMsg);
+            var table = SelectedInFullReport<UnityCheckTable>();
+            Assert.Equal(new[] { "LRFD 1", "LRFD 2" }, Generated(table, 0));
+
+            var panel = new ReportFilter();
+            Assert.True(panel.Visible(nameof(ReportFilter.Extremes), null));
+            panel.Extremes.ExtremesOnly = true;
+
+            Assert.True(table.ExtremeFilter.ExtremesOnly);
+            Assert.Equal(new[] { "LRFD 2" }, Generated(table, 0));
+            cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
+        }
+
+        // A click on a column header of the Report tab (here X of the bars) sorts the table on it;
+        // a second click on the same header flips the order back.
+        [Fact]
+        public void SecondSortOnTheSameColumnFlipsTheOrder()
+        {
+            ProjectAnalysisTests.NewColumn();
+            var table = SelectedInFullReport<ReinforcementAreasReportTable>();
+
+            Assert.True(CS.Controller.ActiveReportSortTableColumn(table.Title, 1));
+            Assert.Equal(new[] { "140", "140", "-140", "-140" }, Generated(table, 1));
+            Assert.True(CS.Controller.ActiveReportSortTableColumn(table.Title, 1));
+            Assert.Equal(new[] { "-140", "-140", "140", "140" }, Generated(table, 1));
+            CS.Controller.CloseProject(ProjectFile.CloseOption.SilentForceClose);
+        }
+
+        /// <summary>
+        /// The project's full report with its table of type T selected, as a click inside it in
+        /// the Report tab does.
+        /// </summary>
+        private static T SelectedInFullReport<T>() where T : IReportTable
+        {
+            Unit.UnitStyle = "Metric";
+            TableFactory.InitializeTableFactory(ProjectAnalysisTests.TextTables);
+            Assert.True(CS.Controller.CreateFullProjectReport());
+            var table = CS.Controller.ActiveTextReport.IncludedTables.OfType<T>().Single();
+            Assert.True(CS.Controller.SetActiveReportTable(table.Title));
+            return table;
+        }
+
+        private static string[] Generated(IReportTable table, int col)
+        {
+            ((TextReport)CS.Controller.ActiveTextReport).GetGeneratedReportTables();
+            return Column(table, col);
         }
     }
 }

@@ -1,8 +1,10 @@
+using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Documents;
+using System.Windows.Input;
 using System.Windows.Media;
 using System.Windows.Media.Imaging;
 using IXRARIX.ConcreteSection.Data;
@@ -19,7 +21,8 @@ namespace IXRARIX.ConcreteSection.Controls
     /// The Report tab: the project's active text report as a document, one titled table after
     /// another. A graphic table shows its picture, taken from the view that draws it. The document
     /// is rebuilt when the report or the project changes, at once if the tab is shown, else when
-    /// it is next shown.
+    /// it is next shown. A click inside a table selects it for the Report Settings tab; its column
+    /// headers sort the table and carry the column's menu.
     /// </summary>
     public class ReportView : UserControl
     {
@@ -77,6 +80,7 @@ namespace IXRARIX.ConcreteSection.Controls
                 title.Background = Brushes.LightSteelBlue;
             if (table.PageBreakBefore)
                 title.BreakPageBefore = true;
+            title.MouseLeftButtonUp += (s, e) => Select(table);
             document.Blocks.Add(title);
 
             if (table is GraphicTable graphic)
@@ -89,11 +93,17 @@ namespace IXRARIX.ConcreteSection.Controls
             {
                 var columns = table.IncludedColumns;
                 var grid = new Table { CellSpacing = 0, BorderBrush = Brushes.Gray, BorderThickness = new Thickness(0.5) };
+                grid.MouseLeftButtonUp += (s, e) => Select(table);
                 foreach (ITableColumn column in columns)
                     grid.Columns.Add(new TableColumn { Width = new GridLength(column.TableFractionWidth > 0 ? column.TableFractionWidth : 1.0, GridUnitType.Star) });
                 var group = new TableRowGroup();
                 if (table.ShowColumnHeaders)
-                    group.Rows.Add(Row(columns.Select(c => string.IsNullOrEmpty(c.SubHeader) ? c.Header : c.Header + "\n" + c.SubHeader), columns, true));
+                {
+                    TableRow header = Row(columns.Select(c => string.IsNullOrEmpty(c.SubHeader) ? c.Header : c.Header + "\n" + c.SubHeader), columns, true);
+                    for (int c = 0; c < header.Cells.Count; c++)
+                        HeaderCell(header.Cells[c], table, c);
+                    group.Rows.Add(header);
+                }
                 for (int r = 0; r < table.GeneratedRowCount; r++)
                 {
                     int row = r;
@@ -124,6 +134,73 @@ namespace IXRARIX.ConcreteSection.Controls
                 row.Cells.Add(new TableCell(paragraph) { BorderBrush = Brushes.LightGray, BorderThickness = new Thickness(0.5) });
             }
             return row;
+        }
+
+        /// <summary>
+        /// The column commands act on the selected table, so a table is selected before them.
+        /// </summary>
+        private static void Select(IReportTable table)
+        {
+            if (!ReferenceEquals(CS.Controller.ActiveTextReport?.SelectedTable, table))
+                CS.Controller.SetActiveReportTable(table.Title);
+        }
+
+        /// <summary>
+        /// A click on a header sorts the table on its column (again flips the order). Its menu
+        /// moves the column, makes it wider or narrower, aligns it, hides it or shows the table's
+        /// columns again, and clears the report's filters.
+        /// </summary>
+        private static void HeaderCell(TableCell cell, IReportTable table, int index)
+        {
+            IReadOnlyList<ITableColumn> columns = table.IncludedColumns;
+            ITableColumn column = columns[index];
+            cell.Cursor = Cursors.Hand;
+            cell.MouseLeftButtonUp += (s, e) =>
+            {
+                e.Handled = true;
+                Select(table);
+                CS.Controller.ActiveReportSortTableColumn(table.Title, index);
+            };
+
+            var menu = new ContextMenu();
+            menu.Items.Add(ColumnItem("Move Left", index > 0, table, () => CS.Controller.ActiveReportMoveTableColumn(table.Title, index, index - 1)));
+            menu.Items.Add(ColumnItem("Move Right", index < columns.Count - 1, table, () => CS.Controller.ActiveReportMoveTableColumn(table.Title, index, index + 1)));
+            menu.Items.Add(new Separator());
+            menu.Items.Add(ColumnItem("Wider", true, table, () => CS.Controller.ActiveReportChangeColumnWidths(table.Title, Widths(columns, index, 1.25))));
+            menu.Items.Add(ColumnItem("Narrower", true, table, () => CS.Controller.ActiveReportChangeColumnWidths(table.Title, Widths(columns, index, 0.8))));
+            menu.Items.Add(new Separator());
+            menu.Items.Add(ColumnItem("Align Left", true, table, () => CS.Controller.ActiveReportSetColumnJustification(column, Justification.Left)));
+            menu.Items.Add(ColumnItem("Align Center", true, table, () => CS.Controller.ActiveReportSetColumnJustification(column, Justification.Center)));
+            menu.Items.Add(ColumnItem("Align Right", true, table, () => CS.Controller.ActiveReportSetColumnJustification(column, Justification.Right)));
+            menu.Items.Add(new Separator());
+            menu.Items.Add(ColumnItem("Hide Column", columns.Count > 1, table, () => CS.Controller.ActiveReportColumnsChanged(columns.Where(c => c != column).ToList())));
+            menu.Items.Add(ColumnItem("Show All Columns", columns.Count < table.AvailableColumns.Count, table, () => CS.Controller.ActiveReportColumnsChanged(table.AvailableColumns)));
+            menu.Items.Add(new Separator());
+            menu.Items.Add(ColumnItem("Clear Report Filters", true, table, () => CS.Controller.ActiveReportClearFilters()));
+            cell.ContextMenu = menu;
+        }
+
+        private static MenuItem ColumnItem(string header, bool enabled, IReportTable table, Action command)
+        {
+            var item = new MenuItem { Header = header, IsEnabled = enabled };
+            item.Click += (s, e) =>
+            {
+                Select(table);
+                command();
+            };
+            return item;
+        }
+
+        /// <summary>
+        /// The included columns' shares of the table width, as drawn, with one column's share
+        /// scaled and all of them brought back to a whole.
+        /// </summary>
+        private static double[] Widths(IReadOnlyList<ITableColumn> columns, int index, double scale)
+        {
+            double[] widths = columns.Select(c => c.TableFractionWidth > 0 ? c.TableFractionWidth : 1.0).ToArray();
+            widths[index] *= scale;
+            double total = widths.Sum();
+            return widths.Select(w => w / total).ToArray();
         }
 
         /// <summary>

@@ -98,6 +98,9 @@ namespace IXRARIX.ConcreteSection.Filters
                 // Extremes is null when no table is selected or the selected table has no extreme
                 // filter. Otherwise it wraps the table's filter in a new builder.
                 Extremes = Table?.ExtremeFilter != null ? new ExtremeFilterBuilder(Table.ExtremeFilter) : null;
+                // The panel edits the builder; each edit becomes the selected table's filter.
+                if (Extremes != null)
+                    Extremes.PropertyChanged += (s, e) => CS.Controller.ActiveReportShowExtremes(((ExtremeFilterBuilder)s).Build());
                 // This is needed because Visible() for Extremes and the table properties depends
                 // on the selection that may just have changed.
                 InvalidateCategories();
