@@ -80,7 +80,7 @@ namespace IXRARIX.ConcreteSection.Controls
                 title.Background = Brushes.LightSteelBlue;
             if (table.PageBreakBefore)
                 title.BreakPageBefore = true;
-            title.MouseLeftButtonUp += (s, e) => Select(table);
+            title.PreviewMouseLeftButtonDown += (s, e) => Select(table);
             document.Blocks.Add(title);
 
             if (table is GraphicTable graphic)
@@ -93,7 +93,7 @@ namespace IXRARIX.ConcreteSection.Controls
             {
                 var columns = table.IncludedColumns;
                 var grid = new Table { CellSpacing = 0, BorderBrush = Brushes.Gray, BorderThickness = new Thickness(0.5) };
-                grid.MouseLeftButtonUp += (s, e) => Select(table);
+                grid.PreviewMouseLeftButtonDown += (s, e) => Select(table);
                 foreach (ITableColumn column in columns)
                     grid.Columns.Add(new TableColumn { Width = new GridLength(column.TableFractionWidth > 0 ? column.TableFractionWidth : 1.0, GridUnitType.Star) });
                 var group = new TableRowGroup();
@@ -155,7 +155,8 @@ namespace IXRARIX.ConcreteSection.Controls
             IReadOnlyList<ITableColumn> columns = table.IncludedColumns;
             ITableColumn column = columns[index];
             cell.Cursor = Cursors.Hand;
-            cell.MouseLeftButtonUp += (s, e) =>
+            // The press is taken before the viewer starts a text selection, which takes the mouse.
+            cell.PreviewMouseLeftButtonDown += (s, e) =>
             {
                 e.Handled = true;
                 Select(table);
