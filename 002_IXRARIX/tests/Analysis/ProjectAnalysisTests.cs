@@ -5,7 +5,6 @@ using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Analysis;
 using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.ConcreteSection.Data.Reporting;
-using IXRARIX.ConcreteSection.Data.Results;
 using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.ConcreteSection.Management;
 using IXRARIX.ConcreteSection.Validation;
@@ -67,6 +66,16 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
         }
 
         /// <summary>
+        /// Gives a service case a load and sets its values, as Apply Load and the load inspector do.
+        /// </summary>
+        internal static void AddLoad(ServiceCase serviceCase, double p, double mx = 0, double my = 0)
+        {
+            Assert.True(CS.Controller.AddLoad(serviceCase));
+            var template = new Load(serviceCase.Load) { Axial = p, Mx = mx, My = my };
+            Assert.True(CS.Controller.ModifyLoads(new ModificationSet<Load> { new ModificationPair<Load>(serviceCase.Load, template) }));
+        }
+
+        /// <summary>
         /// Runs the pipeline from the model and waits for its analysis-done message.
         /// </summary>
         internal static Change Analyze()
@@ -98,12 +107,8 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
             var project = NewColumn();
             var dead = project.ServiceCases.First();
             var live = project.ServiceCases.First(s => s != dead);
-            foreach (var (sc, p, mx) in new[] { (dead, 100.0, 300.0), (live, 100.0, 3000.0) })
-            {
-                Assert.True(CS.Controller.AddLoad(sc));
-                var set = new ModificationSet<Load> { new ModificationPair<Load>(sc.Load, new Load(sc.Load) { Axial = p, Mx = mx, My = 50 }) };
-                Assert.True(CS.Controller.ModifyLoads(set));
-            }
+            AddLoad(dead, 100, 300, 50);
+            AddLoad(live, 100, 3000, 50);
             var change = Analyze();
             Assert.Null(change.ErrorMsg);
 

@@ -101,8 +101,7 @@ namespace IXRARIX.ConcreteSection.Tests.Data
         {
             var project = ProjectAnalysisTests.NewColumn();
             var dead = project.ServiceCases.First();
-            Assert.True(CS.Controller.AddLoad(dead));
-            Assert.True(CS.Controller.ModifyLoads(new ModificationSet<Load> { new ModificationPair<Load>(dead.Load, new Load(dead.Load) { Axial = 100 }) }));
+            ProjectAnalysisTests.AddLoad(dead, 100);
             string codes = Path.Combine(AppContext.BaseDirectory, "BuildingCodes.txt");
             string original = File.ReadAllText(codes);
             string editor = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".sh");
@@ -135,11 +134,8 @@ namespace IXRARIX.ConcreteSection.Tests.Data
             var project = ProjectAnalysisTests.NewColumn();
             var dead = project.ServiceCases.First();
             var live = project.ServiceCases.First(s => s != dead);
-            foreach (var (sc, p) in new[] { (dead, 900.0), (live, 400.0) })
-            {
-                Assert.True(CS.Controller.AddLoad(sc));
-                Assert.True(CS.Controller.ModifyLoads(new ModificationSet<Load> { new ModificationPair<Load>(sc.Load, new Load(sc.Load) { Axial = p }) }));
-            }
+            ProjectAnalysisTests.AddLoad(dead, 900);
+            ProjectAnalysisTests.AddLoad(live, 400);
             var service = new List<List<Tuple<string, ServiceCase, double>>> { new List<Tuple<string, ServiceCase, double>> { Tuple.Create("Service", dead, 1.0), Tuple.Create("Service", live, 0.7) } };
             var ui = new ControllerTests.TestUI();
             CS.Controller.SetUI(ui);

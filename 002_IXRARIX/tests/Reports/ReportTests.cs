@@ -3,7 +3,6 @@ using System.Linq;
 using System.Reflection;
 using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Analysis;
-using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.ConcreteSection.Data.Reporting;
 using IXRARIX.ConcreteSection.Data.Reporting.ModelTables;
 using IXRARIX.ConcreteSection.Data.Reporting.ResultTables;
@@ -179,11 +178,8 @@ namespace IXRARIX.ConcreteSection.Tests.Reports
             var cs = CS.Controller;
             var dead = project.ServiceCases.First();
             var live = project.ServiceCases.First(s => s != dead);
-            foreach (var (sc, p, mx) in new[] { (dead, 100.0, 300.0), (live, 100.0, 3000.0) })
-            {
-                Assert.True(cs.AddLoad(sc));
-                Assert.True(cs.ModifyLoads(new ModificationSet<Load> { new ModificationPair<Load>(sc.Load, new Load(sc.Load) { Axial = p, Mx = mx }) }));
-            }
+            ProjectAnalysisTests.AddLoad(dead, 100, 300);
+            ProjectAnalysisTests.AddLoad(live, 100, 3000);
             Assert.Null(ProjectAnalysisTests.Analyze().ErrorMsg);
             var table = SelectedInFullReport<UnityCheckTable>();
             Assert.Equal(new[] { "LRFD 1", "LRFD 2" }, Generated(table, 0));

@@ -1,11 +1,9 @@
 using System.IO;
 using System.Linq;
 using System.Threading.Tasks;
-using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.ConcreteSection.Management;
 using IXRARIX.ConcreteSection.Tests.Analysis;
 using IXRARIX.ConcreteSection.Validation;
-using IXRARIX.Data;
 using IXRARIX.UI.Validation;
 using Xunit;
 
@@ -23,9 +21,7 @@ namespace IXRARIX.ConcreteSection.Tests.Validation
         {
             var project = ProjectAnalysisTests.NewColumn();
             var dead = project.ServiceCases.First();
-            Assert.True(CS.Controller.AddLoad(dead));
-            var template = new Load(dead.Load) { Axial = 100, Mx = 300, My = 50 };
-            Assert.True(CS.Controller.ModifyLoads(new ModificationSet<Load> { new ModificationPair<Load>(dead.Load, template) }));
+            ProjectAnalysisTests.AddLoad(dead, 100, 300, 50);
             var folder = Directory.CreateTempSubdirectory().FullName;
             Assert.True(CS.Controller.SaveProjectAs(Path.Combine(folder, "Column" + CS.FileExtension)));
             File.WriteAllText(Path.Combine(folder, "Column" + Validator.ScriptExtension),
