@@ -65,16 +65,10 @@ namespace IXRARIX.UI.Dialogs
             grid.ColumnDefinitions.Add(new ColumnDefinition());
             foreach (var preference in category.Preferences)
             {
-                int row = grid.RowDefinitions.Count;
-                grid.RowDefinitions.Add(new RowDefinition { Height = GridLength.Auto });
                 var name = new TextBlock { Text = preference.Name, ToolTip = preference.Description, VerticalAlignment = VerticalAlignment.Center, Margin = new Thickness(0, 2, 8, 2) };
                 var editor = Editor(preference);
                 editor.Margin = new Thickness(0, 2, 0, 2);
-                Grid.SetRow(name, row);
-                Grid.SetRow(editor, row);
-                Grid.SetColumn(editor, 1);
-                grid.Children.Add(name);
-                grid.Children.Add(editor);
+                GridRows.Add(grid, name, editor);
             }
             return grid;
         }

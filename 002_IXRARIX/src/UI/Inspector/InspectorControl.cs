@@ -7,6 +7,7 @@ using System.Windows.Input;
 using System.Windows.Media;
 using System.Windows.Threading;
 using IXRARIX.Data;
+using IXRARIX.UI.Dialogs;
 
 namespace IXRARIX.UI.Inspector
 {
@@ -135,20 +136,12 @@ namespace IXRARIX.UI.Inspector
 
         private void AddRow(Grid grid, IXRARIXPropertyInfo item)
         {
-            int row = grid.RowDefinitions.Count;
-            grid.RowDefinitions.Add(new RowDefinition { Height = GridLength.Auto });
-
             var name = new TextBlock { Text = item.DisplayName, ToolTip = item.Description, Margin = new Thickness(4, 2, 4, 2), VerticalAlignment = VerticalAlignment.Center, TextTrimming = TextTrimming.CharacterEllipsis };
             var editor = Editor(item);
             editor.Margin = new Thickness(0, 1, 2, 1);
             name.MouseLeftButtonDown += (s, e) => mDescription.Text = item.Description;
             editor.GotKeyboardFocus += (s, e) => mDescription.Text = item.Description;
-
-            Grid.SetRow(name, row);
-            Grid.SetRow(editor, row);
-            Grid.SetColumn(editor, 1);
-            grid.Children.Add(name);
-            grid.Children.Add(editor);
+            GridRows.Add(grid, name, editor);
         }
 
         private FrameworkElement Editor(IXRARIXPropertyInfo item)

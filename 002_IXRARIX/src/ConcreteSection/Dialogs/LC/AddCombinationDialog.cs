@@ -37,12 +37,7 @@ namespace IXRARIX.ConcreteSection.Dialogs.LC
             {
                 var factor = new TextBox { Text = "0", Margin = new Thickness(0, 1, 0, 1) };
                 var label = new TextBlock { Text = serviceCase.Name, Margin = new Thickness(0, 1, 8, 1), VerticalAlignment = VerticalAlignment.Center };
-                factors.RowDefinitions.Add(new RowDefinition { Height = GridLength.Auto });
-                Grid.SetRow(label, mFactors.Count);
-                Grid.SetRow(factor, mFactors.Count);
-                Grid.SetColumn(factor, 1);
-                factors.Children.Add(label);
-                factors.Children.Add(factor);
+                GridRows.Add(factors, label, factor);
                 mFactors.Add(Tuple.Create(serviceCase, factor));
             }
 
