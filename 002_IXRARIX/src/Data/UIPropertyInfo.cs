@@ -120,12 +120,7 @@ namespace IXRARIX.Data
             error = null;
             if (HasUnits)
             {
-                double value = Unit.parse(mUnits.Unit, var, out ETUnitError unitError, mUnits.Range);
-                if (unitError == ETUnitError.NO_UNIT_ERROR && mUnits.Range == ETUnitRange.SPECIFIED_RANGE &&
-                    (value < mUnits.Minimum || value > mUnits.Maximum))
-                {
-                    unitError = ETUnitError.OUT_OF_RANGE_ERROR;
-                }
+                double value = Unit.parse(mUnits.Unit, var, out ETUnitError unitError, mUnits.Range, mUnits.Minimum, mUnits.Maximum);
                 error = UnitErrorText(unitError, var);
                 return error == null ? value : 0;
             }

@@ -228,9 +228,11 @@ namespace IXRARIX.Core.Units
 
         /// <summary>
         /// Reads a typed value, with an optional unit label after the number (the current display
-        /// unit when none), and returns it in the base unit. On an error 0 is returned.
+        /// unit when none), and returns it in the base unit. On an error 0 is returned. A specified
+        /// range runs from minimum to maximum, in base units.
         /// </summary>
-        public static double parse(ETUnit unit, string text, out ETUnitError error, ETUnitRange range)
+        public static double parse(ETUnit unit, string text, out ETUnitError error, ETUnitRange range,
+                                   double minimum = double.NegativeInfinity, double maximum = double.PositiveInfinity)
         {
             var match = sValueAndUnit.Match(text ?? "");
             if (!match.Success || !double.TryParse(match.Groups[1].Value, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.CurrentCulture, out double v))
@@ -247,12 +249,22 @@ namespace IXRARIX.Core.Units
             }
 
             double value = v / option.Factor;
-            bool inRange = range == ETUnitRange.POSITIVE_VALUE ? value > 0
-                         : range == ETUnitRange.NOT_NEGATIVE_VALUE ? value >= 0
-                         : range == ETUnitRange.NOT_ZERO_VALUE ? value != 0
-                         : true;
+            bool inRange = InRange(value, range, minimum, maximum);
             error = inRange ? ETUnitError.NO_UNIT_ERROR : ETUnitError.OUT_OF_RANGE_ERROR;
             return inRange ? value : 0;
+        }
+
+        /// <summary>
+        /// Whether a value in base units lies in the range; a specified range runs from minimum to
+        /// maximum.
+        /// </summary>
+        public static bool InRange(double value, ETUnitRange range, double minimum, double maximum)
+        {
+            return range == ETUnitRange.POSITIVE_VALUE ? value > 0
+                 : range == ETUnitRange.NOT_NEGATIVE_VALUE ? value >= 0
+                 : range == ETUnitRange.NOT_ZERO_VALUE ? value != 0
+                 : range == ETUnitRange.SPECIFIED_RANGE ? value >= minimum && value <= maximum
+                 : true;
         }
 
         #endregion

@@ -48,12 +48,7 @@ namespace IXRARIX.Data.Preferences
             if (!double.TryParse(text, NumberStyles.Float, CultureInfo.InvariantCulture, out double value) || !double.IsFinite(value))
                 return false;
 
-            bool inRange = mRange == ETUnitRange.POSITIVE_VALUE ? value > 0
-                         : mRange == ETUnitRange.NOT_NEGATIVE_VALUE ? value >= 0
-                         : mRange == ETUnitRange.NOT_ZERO_VALUE ? value != 0
-                         : mRange == ETUnitRange.SPECIFIED_RANGE ? value >= mMinimum && value <= mMaximum
-                         : true;
-            if (!inRange)
+            if (!IXRARIX.Core.Units.Unit.InRange(value, mRange, mMinimum, mMaximum))
                 return false;
             DoubleValue = value;
             return true;
