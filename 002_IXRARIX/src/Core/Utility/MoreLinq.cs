@@ -18,11 +18,6 @@ namespace IXRARIX.Core.Utility
         public static IEnumerable<T> Enumerate<T>(this T[] items) => items.AsEnumerable();
 
         /// <summary>
-        /// The items as a plain sequence; the extension form of Enumerate, for an array in hand.
-        /// </summary>
-        public static IEnumerable<T> Enumerate<T>(this IEnumerable<T> items) => items;
-
-        /// <summary>
         /// Adds every item, for collections (a set) that have no AddRange of their own.
         /// </summary>
         public static void AddRange<T>(this ICollection<T> collection, IEnumerable<T> items)

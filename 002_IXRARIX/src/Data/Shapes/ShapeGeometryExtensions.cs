@@ -20,13 +20,13 @@ namespace IXRARIX.Data.Shapes
 
         public static Point3D MaxBoundary(this IShapeGeometry shape)
         {
-            var corners = Enumerable.Range(0, shape.Outlines).SelectMany(i => shape.OutlinePolygon(i).CornerPoints).ToList();
+            var corners = shape.AllBoundaryPoints().ToList();
             return new Point3D(corners.Max(p => p.X), corners.Max(p => p.Y));
         }
 
         public static Point3D MinBoundary(this IShapeGeometry shape)
         {
-            var corners = Enumerable.Range(0, shape.Outlines).SelectMany(i => shape.OutlinePolygon(i).CornerPoints).ToList();
+            var corners = shape.AllBoundaryPoints().ToList();
             return new Point3D(corners.Min(p => p.X), corners.Min(p => p.Y));
         }
     }
