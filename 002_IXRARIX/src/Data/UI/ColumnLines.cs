@@ -79,11 +79,16 @@ namespace IXRARIX.Data.UI
         /// </summary>
         public void AddGridLineAt(double dist, ColumnLineXY.ETGridLineXYDir direction, string label)
         {
+            Span(AddLine(dist, direction, label, true));
+        }
+
+        private ColumnLineXY AddLine(double dist, ColumnLineXY.ETGridLineXYDir direction, string label, bool userModified)
+        {
             var line = direction == ColumnLineXY.ETGridLineXYDir.X
-                ? new ColumnLineXY(direction, label, new Point3D(0, dist), new Point3D(0, dist), true)
-                : new ColumnLineXY(direction, label, new Point3D(dist, 0), new Point3D(dist, 0), true);
+                ? new ColumnLineXY(direction, label, new Point3D(0, dist), new Point3D(0, dist), userModified)
+                : new ColumnLineXY(direction, label, new Point3D(dist, 0), new Point3D(dist, 0), userModified);
             mLines.Add(line);
-            Span(line);
+            return line;
         }
 
         /// <summary>
@@ -120,8 +125,7 @@ namespace IXRARIX.Data.UI
                 {
                     text = label(next++);
                 } while (mLines.Any(l => l.Label == text));
-                AddGridLineAt(place, direction, text);
-                mLines[mLines.Count - 1].UserModified = false;
+                AddLine(place, direction, text, false);
             }
         }
 
