@@ -96,7 +96,7 @@ namespace IXRARIX.ConcreteSection
                 Loaded += MainWindow_Loaded;
                 DataContext = this;
                 CS.Controller.SetUI(this);
-                mWinLocation = new WinLocationManager(Controller<Project, Change>.ProductName, int.Parse(Controller<Project, Change>.MajorVersion),
+                mWinLocation = new WinLocationManager(Controller<Project, Change>.ProductName, Controller<Project, Change>.MajorVersion,
                                                       null, IsShiftKeyDown);
                 mBusy = false;
                 mControllerProgress = new ThreadedProgress();
