@@ -197,10 +197,17 @@ namespace IXRARIX.UI.Inspector
             var box = new TextBox { Text = shown };
             box.KeyDown += (s, e) =>
             {
-                if (e.Key == Key.Enter && box.Text != shown)
+                if (e.Key == Key.Enter)
                 {
-                    shown = box.Text;
-                    Commit(item, box.Text);
+                    if (box.Text != shown)
+                    {
+                        shown = box.Text;
+                        Commit(item, box.Text);
+                    }
+                    if (UIObject.TreatEnterAsTab.BoolValue)
+                    {
+                        box.MoveFocus(new TraversalRequest(FocusNavigationDirection.Next));
+                    }
                 }
                 else if (e.Key == Key.Escape)
                 {
