@@ -5,8 +5,11 @@ using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Analysis;
 using IXRARIX.ConcreteSection.Data.Loads;
 using IXRARIX.ConcreteSection.Data.Reporting;
+using IXRARIX.ConcreteSection.Data.Reporting.ResultTables;
 using IXRARIX.ConcreteSection.Data.Structure;
+using IXRARIX.ConcreteSection.Filters;
 using IXRARIX.ConcreteSection.Management;
+using IXRARIX.ConcreteSection.Tests.Reports;
 using IXRARIX.ConcreteSection.Validation;
 using IXRARIX.Core.Licensing;
 using IXRARIX.Core.Units;
@@ -46,16 +49,25 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
         }
 
         /// <summary>
+        /// The program's headless start, then a new empty project in place of the one open.
+        /// </summary>
+        internal static Project NewProject()
+        {
+            Start();
+            CS.Controller.CloseProject(IXRARIX.Core.Utility.ProjectFile.CloseOption.SilentForceClose);
+            Assert.True(CS.Controller.NewProject());
+            return (Project)CS.Controller.Project;
+        }
+
+        /// <summary>
         /// The program's headless start (validation UI), then a new project with the quick-add
         /// rectangle of 400 x 600 mm and two 25M bars top and bottom (cover 47.4 mm, no stirrup, so
         /// the bars sit 60 mm in from each face).
         /// </summary>
         internal static Project NewColumn()
         {
-            Start();
+            NewProject();
             var cs = CS.Controller;
-            cs.CloseProject(IXRARIX.Core.Utility.ProjectFile.CloseOption.SilentForceClose);
-            Assert.True(cs.NewProject());
             var bars = BeamReinforcement.Empty.With(BeamBarLocation.TopContinuous, 2, RebarSize.REBAR_25M)
                                               .With(BeamBarLocation.BottomContinuous, 2, RebarSize.REBAR_25M);
             double cover = 47.4 * Mm;
@@ -157,6 +169,18 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
             Assert.Contains("Area = 253,980 mm²\nXc = 0 mm\nYc = 0 mm\nIx = 8,005,793,461 mm⁴\n", text);
             Assert.Contains("LRFD 1\t0.1444\t", text);
             Assert.Contains("LRFD 2\t1.2763\t", text);
+
+            // Extremes Only, switched on in the Report Settings panel for the full report's selected
+            // unity table, reaches the table through the controller: of LRFD 1 and LRFD 2 only the
+            // row with the highest unity stays.
+            var table = ReportTests.SelectedInFullReport<UnityCheckTable>();
+            Assert.Equal(new[] { "LRFD 1", "LRFD 2" }, ReportTests.Generated(table, 0));
+            var panel = new ReportFilter();
+            Assert.True(panel.Visible(nameof(ReportFilter.Extremes), null));
+            panel.Extremes.ExtremesOnly = true;
+            Assert.True(table.ExtremeFilter.ExtremesOnly);
+            Assert.Equal(new[] { "LRFD 2" }, ReportTests.Generated(table, 0));
+            CS.Controller.CloseProject(IXRARIX.Core.Utility.ProjectFile.CloseOption.SilentForceClose);
         }
 
         internal static readonly Type[] TextTables = ReportTypeDefinitions.TableTypes.Where(t => !typeof(GraphicTable).IsAssignableFrom(t)).ToArray();
@@ -182,10 +206,7 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
         [Fact]
         public void EmptyProjectReportGivesTheTablesEmptyForms()
         {
-            Start();
-            CS.Controller.CloseProject(IXRARIX.Core.Utility.ProjectFile.CloseOption.SilentForceClose);
-            Assert.True(CS.Controller.NewProject());
-            var report = ReportOf(CS.Controller.Project);
+            var report = ReportOf(NewProject());
             var text = report.AsDelimitedText('\t').Replace("\r", "");
 
             Assert.Contains("Concrete Boundary Net Area: 0 mm²\n     0 Service Case(s) With Loads\n", text);

@@ -28,10 +28,8 @@ namespace IXRARIX.ConcreteSection.Tests.Data
         [Fact]
         public void ProjectExportReadsBackWithTheSameOutlineAndBars()
         {
-            ProjectAnalysisTests.Start();
+            ProjectAnalysisTests.NewProject();
             var cs = CS.Controller;
-            cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
-            Assert.True(cs.NewProject());
             var bars = BeamReinforcement.Empty.With(BeamBarLocation.TopContinuous, 2, RebarSize.REBAR_8)
                                               .With(BeamBarLocation.BottomContinuous, 2, RebarSize.REBAR_8);
             Assert.True(cs.QuickAdd(new QuickAngularShape(new RectangleShape(20, 12), bars, new ConcreteBeamCover(1.5, 1.5, 1.5), 0)));
@@ -67,10 +65,8 @@ namespace IXRARIX.ConcreteSection.Tests.Data
         [Fact]
         public void CircleExportedInMillimetresKeepsItsRadius()
         {
-            ProjectAnalysisTests.Start();
+            ProjectAnalysisTests.NewProject();
             var cs = CS.Controller;
-            cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
-            Assert.True(cs.NewProject());
             Assert.True(cs.QuickAdd(new QuickRoundShape(new CircleShape(600 / 25.4), RebarSize.REBAR_30M, 8, 1.5, 0)));
             string path = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".dxf");
             try

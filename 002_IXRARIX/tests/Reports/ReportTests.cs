@@ -7,7 +7,6 @@ using IXRARIX.ConcreteSection.Data.Reporting;
 using IXRARIX.ConcreteSection.Data.Reporting.ModelTables;
 using IXRARIX.ConcreteSection.Data.Reporting.ResultTables;
 using IXRARIX.ConcreteSection.Data.Results;
-using IXRARIX.ConcreteSection.Filters;
 using IXRARIX.ConcreteSection.Management;
 using IXRARIX.ConcreteSection.Tests.Analysis;
 using IXRARIX.Core.Geometry;
@@ -23,9 +22,9 @@ namespace IXRARIX.ConcreteSection.Tests.Reports
     /// <summary>
     /// The report table framework through the program's unity check table. The report and the
     /// project the table reads are given here as interfaces answering from a list of values; the
-    /// program's TextReport of a real project is tested in ProjectAnalysisTests, and Report Selected,
-    /// the settings panel's Extremes Only and the header sort through the controller at the end of
-    /// this class.
+    /// program's TextReport of a real project (and the settings panel's Extremes Only on its unity
+    /// table) is tested in ProjectAnalysisTests, and Report Selected and the header sort through the
+    /// controller at the end of this class.
     /// </summary>
     [Collection("Controller")]
     public class ReportTests
@@ -167,32 +166,6 @@ namespace IXRARIX.ConcreteSection.Tests.Reports
             cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
         }
 
-        // The Report Settings panel's Extremes Only, switched on for the selected unity check table
-        // of the analysed column (D 100 kip and 300 kip-in, L 100 kip and 3000 kip-in), reaches the
-        // table through the controller: of LRFD 1 and LRFD 2 only the row with the highest unity
-        // stays.
-        [Fact]
-        public void ExtremesOnlyFromTheSettingsPanelCutsTheUnityTableToItsExtremeRows()
-        {
-            var project = ProjectAnalysisTests.NewColumn();
-            var cs = CS.Controller;
-            var dead = project.ServiceCases.First();
-            var live = project.ServiceCases.First(s => s != dead);
-            ProjectAnalysisTests.AddLoad(dead, 100, 300);
-            ProjectAnalysisTests.AddLoad(live, 100, 3000);
-            Assert.Null(ProjectAnalysisTests.Analyze().ErrorMsg);
-            var table = SelectedInFullReport<UnityCheckTable>();
-            Assert.Equal(new[] { "LRFD 1", "LRFD 2" }, Generated(table, 0));
-
-            var panel = new ReportFilter();
-            Assert.True(panel.Visible(nameof(ReportFilter.Extremes), null));
-            panel.Extremes.ExtremesOnly = true;
-
-            Assert.True(table.ExtremeFilter.ExtremesOnly);
-            Assert.Equal(new[] { "LRFD 2" }, Generated(table, 0));
-            cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
-        }
-
         // A click on a column header of the Report tab (here X of the bars) sorts the table on it;
         // a second click on the same header flips the order back.
         [Fact]
@@ -212,7 +185,7 @@ namespace IXRARIX.ConcreteSection.Tests.Reports
         /// The project's full report with its table of type T selected, as a click inside it in
         /// the Report tab does.
         /// </summary>
-        private static T SelectedInFullReport<T>() where T : IReportTable
+        internal static T SelectedInFullReport<T>() where T : IReportTable
         {
             Unit.UnitStyle = "Metric";
             TableFactory.InitializeTableFactory(ProjectAnalysisTests.TextTables);
@@ -222,7 +195,7 @@ namespace IXRARIX.ConcreteSection.Tests.Reports
             return table;
         }
 
-        private static string[] Generated(IReportTable table, int col)
+        internal static string[] Generated(IReportTable table, int col)
         {
             ((TextReport)CS.Controller.ActiveTextReport).GetGeneratedReportTables();
             return Column(table, col);

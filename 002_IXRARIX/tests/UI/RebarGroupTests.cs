@@ -17,10 +17,8 @@ namespace IXRARIX.ConcreteSection.Tests.UI
         [Fact]
         public void FaceBarsOfARectangleAreAddedThroughTheController()
         {
-            ProjectAnalysisTests.Start();
+            ProjectAnalysisTests.NewProject();
             var cs = CS.Controller;
-            cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
-            Assert.True(cs.NewProject());
             Assert.True(cs.AddRectangleBoundary(new Point3D(10, 15), 20, 30));
             var copy = new UIRegularShapeCopyReinforcement(cs.Project.Model.Areas.Single(), RebarSize.REBAR_8, false) { BarsPerFace = 3 };
 
