@@ -14,7 +14,7 @@ namespace IXRARIX.UI.Dialogs
         public static string DisplayText(Preference preference)
         {
             return preference is PhysicalPreference physical
-                ? Unit.show(physical.Unit, physical.DoubleValue, ETUnitFormat.NICE_UNIT, -1, ETShowUnit.SHOW_UNIT)
+                ? Unit.ShowWithUnit(physical.DoubleValue, physical.Unit)
                 : preference.ValueText;
         }
 

@@ -59,11 +59,11 @@ namespace IXRARIX.UI.Framework
                 {
                     ColumnLineXY a = sorted[i - 1], b = sorted[i];
                     // Lines along X are spaced in Y and measured at their start, and the other way.
-                    IPoint3D s = a.StartPos, e = b.StartPos;
+                    IPoint3D s = a.StartPos;
                     var start = group.Key == ColumnLineXY.ETGridLineXYDir.X
                         ? new Core.Geometry.Point3D(s.X, a.Offset, 0) : new Core.Geometry.Point3D(a.Offset, s.Y, 0);
                     var finish = group.Key == ColumnLineXY.ETGridLineXYDir.X
-                        ? new Core.Geometry.Point3D(s.X, b.Offset, 0) : new Core.Geometry.Point3D(b.Offset, e.Y, 0);
+                        ? new Core.Geometry.Point3D(s.X, b.Offset, 0) : new Core.Geometry.Point3D(b.Offset, s.Y, 0);
                     var away = group.Key == ColumnLineXY.ETGridLineXYDir.X
                         ? new Core.Geometry.Vector3D(-fontSize * BUBBLE, 0, 0) : new Core.Geometry.Vector3D(0, -fontSize * BUBBLE, 0);
                     DrawDimensionLine(new DimensionLine(start, finish, away), target, columnSize * pixelSize, columnColor, visual, 0, unit);
@@ -86,7 +86,7 @@ namespace IXRARIX.UI.Framework
             target.Children.Add(Bar(s + offset, e + offset, thickness, color));
             target.Children.Add(Bar(s, s + offset * 1.2, thickness, color));
             target.Children.Add(Bar(e, e + offset * 1.2, thickness, color));
-            string text = Unit.show(unit, length, ETUnitFormat.NICE_UNIT, -1, ETShowUnit.SHOW_UNIT);
+            string text = Unit.ShowWithUnit(length, unit);
             double height = Math.Max(offset.Length * 0.6, thickness * 6);
             Point middle = new Point((s.X + e.X) / 2, (s.Y + e.Y) / 2) + offset * 1.5;
             target.Children.Add(Label(middle, text, height, color, false));

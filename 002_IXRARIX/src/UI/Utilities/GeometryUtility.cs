@@ -30,7 +30,7 @@ namespace IXRARIX.UI.Utilities
         /// </summary>
         public static T Closest<T>(this IEnumerable<T> points, IPoint3D to) where T : IPoint3D
         {
-            return points.OrderBy(p => (p.X - to.X) * (p.X - to.X) + (p.Y - to.Y) * (p.Y - to.Y) + (p.Z - to.Z) * (p.Z - to.Z)).FirstOrDefault();
+            return points.OrderBy(p => p.DistanceSquaredTo(to)).FirstOrDefault();
         }
     }
 }
