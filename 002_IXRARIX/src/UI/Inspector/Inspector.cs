@@ -143,8 +143,8 @@ namespace IXRARIX.UI.Inspector
         }
 
         /// <summary>
-        /// Writes an edit from the inspector: typed text for a number is read first and, when it
-        /// can't be (or the object refuses it with an ArgumentException), nothing is written and the
+        /// Writes an edit from the inspector: the row reads typed text for a number and, when it
+        /// can't (or the object refuses it with an ArgumentException), nothing is written and the
         /// message is returned. After a write the objects are told (OnObjectsModified); null is
         /// returned.
         /// </summary>
@@ -153,15 +153,6 @@ namespace IXRARIX.UI.Inspector
             if (item.IsPropertyReadOnly)
             {
                 return item.DisplayName + " can't be changed.";
-            }
-
-            if (value is string text && (item.PropertyType == typeof(double) || item.PropertyType == typeof(int)))
-            {
-                item.Parse(text, out string error);
-                if (error != null)
-                {
-                    return error;
-                }
             }
 
             try
