@@ -9,6 +9,7 @@ using IXRARIX.Core.Interfaces;
 using IXRARIX.Core.Units;
 using IXRARIX.Data.UI;
 using IXRARIX.UI.Graphics;
+using IXRARIX.UI.Graphics.Objects;
 
 namespace IXRARIX.UI.Framework
 {
@@ -154,20 +155,8 @@ namespace IXRARIX.UI.Framework
                 Background = Brushes.Transparent,
                 Child = new Viewbox { Child = block, Margin = new Thickness(6) }
             };
-            var mesh = new MeshGeometry3D();
             double h = size / 2;
-            mesh.Positions.Add(new Point3D(center.X - h, center.Y - h, 0));
-            mesh.Positions.Add(new Point3D(center.X + h, center.Y - h, 0));
-            mesh.Positions.Add(new Point3D(center.X + h, center.Y + h, 0));
-            mesh.Positions.Add(new Point3D(center.X - h, center.Y + h, 0));
-            mesh.TextureCoordinates.Add(new Point(0, 1));
-            mesh.TextureCoordinates.Add(new Point(1, 1));
-            mesh.TextureCoordinates.Add(new Point(1, 0));
-            mesh.TextureCoordinates.Add(new Point(0, 0));
-            foreach (int k in new[] { 0, 1, 2, 0, 2, 3 })
-            {
-                mesh.TriangleIndices.Add(k);
-            }
+            var mesh = ViewCube.Quad(new Point3D(center.X - h, center.Y - h, 0), new Vector3D(size, 0, 0), new Vector3D(0, size, 0));
             var material = new DiffuseMaterial(new VisualBrush(holder));
             return new GeometryModel3D(mesh, material);
         }

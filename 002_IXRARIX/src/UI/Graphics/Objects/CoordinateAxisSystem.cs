@@ -21,6 +21,7 @@ namespace IXRARIX.UI.Graphics.Objects
         private readonly ModelVisual3D mLabels = new ModelVisual3D();
         private readonly string[] mNames;
         private readonly Color[] mColors;
+        private readonly Material[] mNameMaterials;
         private readonly double mLabelPixels;
         private readonly double mLength;
         private readonly double mThickness;
@@ -47,6 +48,12 @@ namespace IXRARIX.UI.Graphics.Objects
             mLabelParent = labelParent;
             mNames = new[] { xName ?? "X", yName ?? "Y", zName ?? "Z" };
             mColors = new[] { xColor, yColor, zColor };
+            mNameMaterials = new Material[3];
+            for (int i = 0; i < 3; i++)
+            {
+                var text = new TextBlock { Text = mNames[i], Foreground = new SolidColorBrush(mColors[i]) };
+                mNameMaterials[i] = new DiffuseMaterial(new VisualBrush(text));
+            }
             mLabelPixels = double.IsNaN(labelPixels) ? DEFAULT_LABEL_PIXELS : labelPixels;
             mLength = pixelLength;
             mThickness = pixelThickness;
@@ -74,7 +81,7 @@ namespace IXRARIX.UI.Graphics.Objects
         }
 
         /// <summary>
-        /// Puts the names at the ends of the bars, facing the camera.
+        /// Puts the names at the ends of the bars, facing the camera (their pictures are made once).
         /// </summary>
         public void UpdateText(TargetPositionCamera camera)
         {
@@ -92,21 +99,8 @@ namespace IXRARIX.UI.Graphics.Objects
             {
                 Point3D at = new Point3D() + sAxes[i] * (mLength * mPixelSize + height / 2);
                 double width = height * 0.7 * mNames[i].Length;
-                var mesh = new MeshGeometry3D();
-                mesh.Positions.Add(at - up * height / 2);
-                mesh.Positions.Add(at - up * height / 2 + right * width);
-                mesh.Positions.Add(at + up * height / 2 + right * width);
-                mesh.Positions.Add(at + up * height / 2);
-                mesh.TextureCoordinates.Add(new System.Windows.Point(0, 1));
-                mesh.TextureCoordinates.Add(new System.Windows.Point(1, 1));
-                mesh.TextureCoordinates.Add(new System.Windows.Point(1, 0));
-                mesh.TextureCoordinates.Add(new System.Windows.Point(0, 0));
-                foreach (int k in new[] { 0, 1, 2, 0, 2, 3 })
-                {
-                    mesh.TriangleIndices.Add(k);
-                }
-                var text = new TextBlock { Text = mNames[i], Foreground = new SolidColorBrush(mColors[i]) };
-                group.Children.Add(new GeometryModel3D(mesh, new DiffuseMaterial(new VisualBrush(text))));
+                var mesh = ViewCube.Quad(at - up * height / 2, right * width, up * height);
+                group.Children.Add(new GeometryModel3D(mesh, mNameMaterials[i]));
             }
             mLabels.Content = group;
         }

@@ -170,11 +170,20 @@ namespace IXRARIX.UI.Graphics.Objects
             Vector3D u = Math.Abs(normal.Z) > 0 ? new Vector3D(1, 0, 0) : new Vector3D(0, 0, 1);
             Vector3D v = Vector3D.CrossProduct(normal, u);
             Point3D c = new Point3D() + normal * 0.5;
+            return new GeometryModel3D(Quad(c - u * 0.5 - v * 0.5, u, v), material);
+        }
+
+        /// <summary>
+        /// A flat four-cornered face from corner along across and up, its texture (a label, a
+        /// cube face) upright on it (also the axis names and the column-line bubbles).
+        /// </summary>
+        internal static MeshGeometry3D Quad(Point3D corner, Vector3D across, Vector3D up)
+        {
             var mesh = new MeshGeometry3D();
-            mesh.Positions.Add(c - u * 0.5 - v * 0.5);
-            mesh.Positions.Add(c + u * 0.5 - v * 0.5);
-            mesh.Positions.Add(c + u * 0.5 + v * 0.5);
-            mesh.Positions.Add(c - u * 0.5 + v * 0.5);
+            mesh.Positions.Add(corner);
+            mesh.Positions.Add(corner + across);
+            mesh.Positions.Add(corner + across + up);
+            mesh.Positions.Add(corner + up);
             mesh.TextureCoordinates.Add(new Point(0, 1));
             mesh.TextureCoordinates.Add(new Point(1, 1));
             mesh.TextureCoordinates.Add(new Point(1, 0));
@@ -183,7 +192,7 @@ namespace IXRARIX.UI.Graphics.Objects
             {
                 mesh.TriangleIndices.Add(k);
             }
-            return new GeometryModel3D(mesh, material);
+            return mesh;
         }
 
         private static GeometryModel3D AxisModel(Point3D origin, Vector3D dir, Color color)
