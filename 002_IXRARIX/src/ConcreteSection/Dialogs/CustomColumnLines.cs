@@ -11,9 +11,10 @@ using IXRARIX.UI.Dialogs;
 namespace IXRARIX.ConcreteSection.Dialogs
 {
     /// <summary>
-    /// Asks for column lines by position: the X positions of vertical lines (labelled A, B, ...)
-    /// and the Y positions of horizontal lines (labelled 1, 2, ...), in the length unit shown,
-    /// separated by commas or spaces. Positions the project already has a line at are skipped.
+    /// Asks for column lines by position: the X positions of vertical lines (labelled 1, 2, ...)
+    /// and the Y positions of horizontal lines (labelled A, B, ...), in the length unit shown,
+    /// separated by commas or spaces, each taking the first label no line has. Positions the
+    /// project already has a line at are skipped; the project spans the lines over the model.
     /// </summary>
     public class CustomColumnLines : Window
     {
@@ -62,29 +63,19 @@ namespace IXRARIX.ConcreteSection.Dialogs
             }
 
             var existing = mExisting?.GridLines ?? new List<ColumnLineXY>();
-            // Lines reach across the positions asked for and the lines there are, a little beyond.
-            var allX = xs.Concat(existing.Where(l => l.Direction == ColumnLineXY.ETGridLineXYDir.Y).Select(l => l.X)).DefaultIfEmpty(0.0).ToList();
-            var allY = ys.Concat(existing.Where(l => l.Direction == ColumnLineXY.ETGridLineXYDir.X).Select(l => l.Y)).DefaultIfEmpty(0.0).ToList();
-            double margin = Math.Max(1.0, 0.1 * Math.Max(allX.Max() - allX.Min(), allY.Max() - allY.Min()));
-            double xMin = allX.Min() - margin, xMax = allX.Max() + margin;
-            double yMin = allY.Min() - margin, yMax = allY.Max() + margin;
-
             mLines = new List<ColumnLineXY>();
-            int letters = existing.Count(l => l.Direction == ColumnLineXY.ETGridLineXYDir.Y);
             foreach (double x in xs.Distinct().OrderBy(v => v))
-            {
-                if (existing.Any(l => l.Direction == ColumnLineXY.ETGridLineXYDir.Y && Core.Utility.DoubleUtility.Equals(l.X, x)))
-                    continue;
-                mLines.Add(new ColumnLineXY(ColumnLineXY.ETGridLineXYDir.Y, Letter(letters++), new Point3D(x, yMin), new Point3D(x, yMax), true));
-            }
-            int numbers = existing.Count(l => l.Direction == ColumnLineXY.ETGridLineXYDir.X);
+                Add(existing, ColumnLineXY.ETGridLineXYDir.Y, new Point3D(x, 0));
             foreach (double y in ys.Distinct().OrderBy(v => v))
-            {
-                if (existing.Any(l => l.Direction == ColumnLineXY.ETGridLineXYDir.X && Core.Utility.DoubleUtility.Equals(l.Y, y)))
-                    continue;
-                mLines.Add(new ColumnLineXY(ColumnLineXY.ETGridLineXYDir.X, (++numbers).ToString(), new Point3D(xMin, y), new Point3D(xMax, y), true));
-            }
+                Add(existing, ColumnLineXY.ETGridLineXYDir.X, new Point3D(0, y));
             DialogResult = true;
+        }
+
+        private void Add(List<ColumnLineXY> existing, ColumnLineXY.ETGridLineXYDir direction, Point3D place)
+        {
+            var line = new ColumnLineXY(direction, ColumnLines.NextLabel(direction, existing.Concat(mLines).Select(l => l.Label)), place, new Point3D(place), true);
+            if (!existing.Any(l => l.Direction == direction && Core.Utility.DoubleUtility.Equals(l.Offset, line.Offset)))
+                mLines.Add(line);
         }
 
         /// <summary>
@@ -101,17 +92,6 @@ namespace IXRARIX.ConcreteSection.Dialogs
                 values.Add(value);
             }
             return values;
-        }
-
-        /// <summary>
-        /// A, B, ..., Z, AA, AB, ...
-        /// </summary>
-        private static string Letter(int index)
-        {
-            string label = string.Empty;
-            for (index++; index > 0; index = (index - 1) / 26)
-                label = (char)('A' + (index - 1) % 26) + label;
-            return label;
         }
     }
 }

@@ -107,25 +107,39 @@ namespace IXRARIX.Data.UI
             mLines.Clear();
             mLines.AddRange(kept);
 
-            AddAutomaticLines(ColumnLineXY.ETGridLineXYDir.Y, verts.Select(v => v.X), i => (i + 1).ToString());
-            AddAutomaticLines(ColumnLineXY.ETGridLineXYDir.X, verts.Select(v => v.Y), Letters);
+            AddAutomaticLines(ColumnLineXY.ETGridLineXYDir.Y, verts.Select(v => v.X));
+            AddAutomaticLines(ColumnLineXY.ETGridLineXYDir.X, verts.Select(v => v.Y));
 
             mLines.ForEach(Span);
         }
 
-        private void AddAutomaticLines(ColumnLineXY.ETGridLineXYDir direction, IEnumerable<double> places, Func<int, string> label)
+        private void AddAutomaticLines(ColumnLineXY.ETGridLineXYDir direction, IEnumerable<double> places)
         {
-            int next = 0;
             foreach (var place in places.OrderBy(p => p).Distinct(DoubleUtility.EqualityComparer).ToList())
             {
                 if (mLines.Any(l => l.Direction == direction && DoubleUtility.Equals(l.Offset, place)))
                     continue;
-                string text;
-                do
-                {
-                    text = label(next++);
-                } while (mLines.Any(l => l.Label == text));
-                AddLine(place, direction, text, false);
+                AddLine(place, direction, NextLabel(direction), false);
+            }
+        }
+
+        /// <summary>
+        /// The first label no line has, of the kind a line in the direction takes: 1, 2, 3 ... for
+        /// lines in Y, A, B, C ... for lines in X.
+        /// </summary>
+        public string NextLabel(ColumnLineXY.ETGridLineXYDir direction) => NextLabel(direction, mLines.Select(l => l.Label));
+
+        /// <summary>
+        /// The same, for lines not yet added as well: the labels taken are given.
+        /// </summary>
+        public static string NextLabel(ColumnLineXY.ETGridLineXYDir direction, IEnumerable<string> taken)
+        {
+            var used = new HashSet<string>(taken);
+            for (int i = 0; ; i++)
+            {
+                string label = direction == ColumnLineXY.ETGridLineXYDir.Y ? (i + 1).ToString() : Letters(i);
+                if (!used.Contains(label))
+                    return label;
             }
         }
 
