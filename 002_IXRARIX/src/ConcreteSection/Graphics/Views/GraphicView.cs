@@ -3,7 +3,9 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
 
+using System.Windows.Media.Media3D;
 using IXRARIX.ConcreteSection.Data;
+using IXRARIX.Core.Units;
 using IXRARIX.Data;
 using IXRARIX.UI.Graphics;
 using static IXRARIX.ConcreteSection.Management.CS;
@@ -112,9 +114,17 @@ namespace IXRARIX.ConcreteSection.Graphics.Views
         protected override void OnMouseMove(MouseEventArgs e)
         {
             base.OnMouseMove(e);
-            if (Graphics?.RubberBanding.IsActive == true)
+            if (Graphics == null) return;
+            Point screen = ScreenPoint(e);
+            if (Graphics.RubberBanding.IsActive)
             {
-                Graphics.RubberBanding.MoveTo(ScreenPoint(e));
+                Graphics.RubberBanding.MoveTo(screen);
+            }
+            if (Controller.IsProjectOpen)
+            {
+                // The status bar shows the model point under the cursor.
+                Point3D? at = Graphics.TextDrawingCanvas.ToModel(screen);
+                UICommands.MouseLocationChanged.Execute(at.HasValue ? "X = " + Unit.ShowWithUnit(at.Value.X, ETUnit.LENGTH_SMALL_UNIT) + ", Y = " + Unit.ShowWithUnit(at.Value.Y, ETUnit.LENGTH_SMALL_UNIT) : null, this);
             }
         }
 

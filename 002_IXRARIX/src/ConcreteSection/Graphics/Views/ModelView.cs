@@ -98,10 +98,8 @@ namespace IXRARIX.ConcreteSection.Graphics.Views
             base.OnMouseMove(e);
             if (Graphics != null && Controller.IsProjectOpen)
             {
-                ColumnLineHit = ColumnLineNear(ScreenPoint(e));
-                // The status bar shows the model point under the cursor.
                 Point3D? at = Graphics.TextDrawingCanvas.ToModel(ScreenPoint(e));
-                UICommands.MouseLocationChanged.Execute(at.HasValue ? "X = " + Unit.ShowWithUnit(at.Value.X, ETUnit.LENGTH_SMALL_UNIT) + ", Y = " + Unit.ShowWithUnit(at.Value.Y, ETUnit.LENGTH_SMALL_UNIT) : null, this);
+                ColumnLineHit = at.HasValue ? (Controller.Project.ColumnLines.Visual as ColumnLineVisual)?.HitTest(at.Value) : null;
             }
         }
 
@@ -204,38 +202,11 @@ namespace IXRARIX.ConcreteSection.Graphics.Views
 
         private static void AddColumnLineAt(Point3D at, bool inY)
         {
-            var lines = Controller.Project.ColumnLines.GridLines;
-            double min = inY ? lines.Select(l => Math.Min(l.StartPos.Y, l.EndPos.Y)).DefaultIfEmpty(at.Y - 1).Min() : lines.Select(l => Math.Min(l.StartPos.X, l.EndPos.X)).DefaultIfEmpty(at.X - 1).Min();
-            double max = inY ? lines.Select(l => Math.Max(l.StartPos.Y, l.EndPos.Y)).DefaultIfEmpty(at.Y + 1).Max() : lines.Select(l => Math.Max(l.StartPos.X, l.EndPos.X)).DefaultIfEmpty(at.X + 1).Max();
+            // The project places the line by its X (a line in Y) or Y and spans it over the model.
             var direction = inY ? ColumnLineXY.ETGridLineXYDir.Y : ColumnLineXY.ETGridLineXYDir.X;
-            string label = NewLabel(lines, direction);
-            var line = inY
-                ? new ColumnLineXY(direction, label, new CorePoint3D(at.X, min, 0), new CorePoint3D(at.X, max, 0), true)
-                : new ColumnLineXY(direction, label, new CorePoint3D(min, at.Y, 0), new CorePoint3D(max, at.Y, 0), true);
-            Controller.AddColumnLine(line);
-        }
-
-        /// <summary>
-        /// The first label of the line's kind no line has: 1, 2, 3 ... for lines in Y, A, B, C ...
-        /// for lines in X.
-        /// </summary>
-        private static string NewLabel(List<ColumnLineXY> lines, ColumnLineXY.ETGridLineXYDir direction)
-        {
-            for (int i = 1; ; i++)
-            {
-                string label = direction == ColumnLineXY.ETGridLineXYDir.Y ? i.ToString() : Letters(i);
-                if (!lines.Any(l => l.Label == label)) return label;
-            }
-        }
-
-        private static string Letters(int n)
-        {
-            string s = "";
-            for (; n > 0; n = (n - 1) / 26)
-            {
-                s = (char)('A' + (n - 1) % 26) + s;
-            }
-            return s;
+            string label = Controller.Project.ColumnLines.NextLabel(direction);
+            var place = inY ? new CorePoint3D(at.X, 0, 0) : new CorePoint3D(0, at.Y, 0);
+            Controller.AddColumnLine(new ColumnLineXY(direction, label, place, new CorePoint3D(place), true));
         }
 
         /// <summary>
@@ -254,25 +225,6 @@ namespace IXRARIX.ConcreteSection.Graphics.Views
                 }
             }
             return canvas.ToModel(screen);
-        }
-
-        private ColumnLineXY ColumnLineNear(Point screen)
-        {
-            var canvas = Graphics.TextDrawingCanvas;
-            foreach (var line in Controller.Project.ColumnLines.GridLines)
-            {
-                Point? a = canvas.ToScreen(new Point3D(line.StartPos.X, line.StartPos.Y, 0));
-                Point? b = canvas.ToScreen(new Point3D(line.EndPos.X, line.EndPos.Y, 0));
-                if (a.HasValue && b.HasValue && DistanceToSegment(screen, a.Value, b.Value) <= NEAR_PIXELS) return line;
-            }
-            return null;
-        }
-
-        private static double DistanceToSegment(Point p, Point a, Point b)
-        {
-            Vector ab = b - a;
-            double t = ab.LengthSquared > 0 ? Math.Max(0, Math.Min(1, (p - a) * ab / ab.LengthSquared)) : 0;
-            return (p - (a + ab * t)).Length;
         }
 
         private static IPoint3D ToCore(Point3D p)
