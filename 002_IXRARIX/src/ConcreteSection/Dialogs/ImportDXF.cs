@@ -154,7 +154,10 @@ namespace IXRARIX.ConcreteSection.Dialogs
         /// </summary>
         public double UnitFactor => Unit.unitFactor(ETUnit.LENGTH_SMALL_UNIT, (string)mUnits.SelectedItem) / mMultiplyBy;
 
-        public IPoint3D InsertionPoint => new Point3D(Length(mInsertX.Text), Length(mInsertY.Text));
+        /// <summary>
+        /// The insertion point OK read from the boxes.
+        /// </summary>
+        public IPoint3D InsertionPoint { get; private set; }
 
         public Area Slab { get; } = new Area(Model.NextAreaTemplate);
 
@@ -169,8 +172,6 @@ namespace IXRARIX.ConcreteSection.Dialogs
         /// </summary>
         private static Data.Structure.Model.Model Model => (Data.Structure.Model.Model)CS.Controller.Project.Model;
 
-        private static double Length(string text) => Unit.parse(ETUnit.LENGTH_SMALL_UNIT, text, out ETUnitError error, ETUnitRange.ANY_VALUE);
-
         private void OnOK()
         {
             if (!double.TryParse(MultiplyText(), NumberStyles.Float, CultureInfo.CurrentCulture, out mMultiplyBy) || mMultiplyBy <= 0.0)
@@ -183,13 +184,14 @@ namespace IXRARIX.ConcreteSection.Dialogs
                 MessageBox.Show(this, "Please choose at least one layer.", Title);
                 return;
             }
-            Unit.parse(ETUnit.LENGTH_SMALL_UNIT, mInsertX.Text, out ETUnitError errorX, ETUnitRange.ANY_VALUE);
-            Unit.parse(ETUnit.LENGTH_SMALL_UNIT, mInsertY.Text, out ETUnitError errorY, ETUnitRange.ANY_VALUE);
+            double x = Unit.parse(ETUnit.LENGTH_SMALL_UNIT, mInsertX.Text, out ETUnitError errorX, ETUnitRange.ANY_VALUE);
+            double y = Unit.parse(ETUnit.LENGTH_SMALL_UNIT, mInsertY.Text, out ETUnitError errorY, ETUnitRange.ANY_VALUE);
             if (errorX != ETUnitError.NO_UNIT_ERROR || errorY != ETUnitError.NO_UNIT_ERROR)
             {
                 MessageBox.Show(this, "Please enter the insertion point as two lengths.", Title);
                 return;
             }
+            InsertionPoint = new Point3D(x, y);
             DialogResult = true;
         }
 
