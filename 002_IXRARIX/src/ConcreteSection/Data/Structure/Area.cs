@@ -237,19 +237,12 @@ namespace IXRARIX.ConcreteSection.Data.Structure
             }
         }
 
-        private IPoint3D Turned(double x, double y)
-        {
-            double c = Math.Cos(mTheta), s = Math.Sin(mTheta);
-            return new Point3D(mCenter.X + x * c - y * s, mCenter.Y + x * s + y * c);
-        }
+        private IPoint3D Turned(double x, double y) => Turn(new Point3D(mCenter.X + x, mCenter.Y + y));
 
-        private IEnumerable<IPoint3D> OnCircle(int count)
-        {
-            return Enumerable.Range(0, Math.Max(count, 0))
-                .Select(i => (IPoint3D)new Point3D(mCenter.X + mRadius * Math.Cos(mTheta + 2 * Math.PI * i / count),
-                                                   mCenter.Y + mRadius * Math.Sin(mTheta + 2 * Math.PI * i / count)))
-                .ToList();
-        }
+        /// <summary>
+        /// The corners of the regular polygon of count sides on the circle, turned by the angle.
+        /// </summary>
+        private IEnumerable<IPoint3D> OnCircle(int count) => new Polygon3D(mRadius, Math.Max(count, 0), mCenter).CornerPoints.Select(Turn).ToList();
 
         /// <summary>
         /// Size and angle from the vertices: a rectangle's first side gives its width and angle, the
@@ -333,7 +326,7 @@ namespace IXRARIX.ConcreteSection.Data.Structure
         public bool SetupBoundary()
         {
             if (mType == AreaType.Circle && mCenter != null)
-                mOutline = new Polygon3D(new Polygon3D(mRadius, CircleSegments, mCenter).CornerPoints.Select(p => Turn(p)));
+                mOutline = new Polygon3D(OnCircle(CircleSegments));
             else
                 mOutline = new Polygon3D(mVertices.Select(v => (IPoint3D)new Point3D(v)));
 
