@@ -140,6 +140,7 @@ namespace IXRARIX.ConcreteSection.Tests.Data
                 .Select((c, i) => new Area("B" + i, Corners((c.Item1, c.Item2), (c.Item1 + 10, c.Item2), (c.Item1 + 10, c.Item2 + 10), (c.Item1, c.Item2 + 10))))
                 .ToList();
             squares.ForEach(a => a.PrivateProjectSelect(SelectAction.Select));
+            var mesh = squares[0].Mesh = new MeshSettings();
             var holes = new List<IPolygon3D>();
             var change = new Change(ChangeType.Data);
 
@@ -147,6 +148,7 @@ namespace IXRARIX.ConcreteSection.Tests.Data
 
             Assert.Null(change.ErrorMsg);
             Assert.Equal(900, squares[0].NetArea, 9);
+            Assert.Same(mesh, squares[0].Mesh);
             Assert.Equal(7, change.Removed.Count());
             Assert.Equal(100, Assert.Single(holes).Area, 9);
         }

@@ -37,7 +37,7 @@ namespace IXRARIX.ConcreteSection.Data.Structure
 
             var outline = Corners(outers[0], tolerance).Select(p => findOrCreateVertex(p, change)).ToList();
             var kept = selected[0];
-            kept.PrivateProjectAssignment(new Area(kept.Name, outline));
+            kept.PrivateProjectAssignment(new Area(kept.Name, outline, kept));
             change.Modify(kept);
             foreach (var other in selected.Skip(1))
                 change.Remove(other);
