@@ -9,11 +9,6 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
 {
     public class AreaBinderTests
     {
-        private static Polygon3D Rectangle(double x0, double y0, double x1, double y1)
-        {
-            return new Polygon3D(new Point3D(x0, y0), new Point3D(x1, y0), new Point3D(x1, y1), new Point3D(x0, y1));
-        }
-
         private static Tuple<IPolygon3D, int, string, double, IMeshMaterial> Source(IPolygon3D outline, int id)
         {
             return Tuple.Create<IPolygon3D, int, string, double, IMeshMaterial>(outline, id, "B" + id, 1, null);
@@ -26,12 +21,12 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
         {
             var sources = new List<Tuple<IPolygon3D, int, string, double, IMeshMaterial>>
             {
-                Source(Rectangle(0, 30, 40, 40), 1),
-                Source(Rectangle(15, 0, 25, 32), 2),
-                Source(Rectangle(60, 0, 70, 10), 3),
+                Source(MeshControllerTests.Rectangle(0, 30, 40, 40), 1),
+                Source(MeshControllerTests.Rectangle(15, 0, 25, 32), 2),
+                Source(MeshControllerTests.Rectangle(60, 0, 70, 10), 3),
             };
 
-            bool bound = new AreaBinder(true).Bind(sources, new List<IPolygon3D> { Rectangle(18, 10, 22, 14) }, out var regions);
+            bool bound = new AreaBinder(true).Bind(sources, new List<IPolygon3D> { MeshControllerTests.Rectangle(18, 10, 22, 14) }, out var regions);
 
             Assert.True(bound);
             Assert.Equal(2, regions.Count);

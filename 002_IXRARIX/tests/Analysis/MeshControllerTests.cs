@@ -12,12 +12,12 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
 {
     public class MeshControllerTests
     {
-        private static Polygon3D Rectangle(double x0, double y0, double x1, double y1)
+        internal static Polygon3D Rectangle(double x0, double y0, double x1, double y1)
         {
             return new Polygon3D(new Point3D(x0, y0), new Point3D(x1, y0), new Point3D(x1, y1), new Point3D(x0, y1));
         }
 
-        private static double Area(CSElement e)
+        internal static double Area(CSElement e)
         {
             var p = e.CornerPoints;
             return 0.5 * ((p[1].X - p[0].X) * (p[2].Y - p[0].Y) - (p[1].Y - p[0].Y) * (p[2].X - p[0].X));

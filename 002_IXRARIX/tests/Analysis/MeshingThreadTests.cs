@@ -62,13 +62,13 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
             Assert.False(result.TaskInfo.HasError);
             var elements = result.Mesh.Mesh.Elements;
             double barArea = bars[0].Outlines.Single().Area;
-            Assert.Equal(b * h - 4 * barArea, elements.Where(e => e.Steel == null).Sum(Area), 4);
+            Assert.Equal(b * h - 4 * barArea, elements.Where(e => e.Steel == null).Sum(MeshControllerTests.Area), 4);
             foreach (var bar in bars)
             {
-                Assert.Equal(barArea, elements.Where(e => e.ID == bar.ID).Sum(Area), 9);
+                Assert.Equal(barArea, elements.Where(e => e.ID == bar.ID).Sum(MeshControllerTests.Area), 9);
                 Assert.All(elements.Where(e => e.ID == bar.ID), e => Assert.Same(Steel.Default, e.Steel));
             }
-            Assert.All(elements, e => Assert.InRange(Area(e), 1e-12, b * h / 500 + 1e-9));
+            Assert.All(elements, e => Assert.InRange(MeshControllerTests.Area(e), 1e-12, b * h / 500 + 1e-9));
         }
 
         // With no solid area there is no concrete outline, and meshing fails with its own message.
@@ -79,12 +79,6 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
 
             Assert.Null(result.Mesh);
             Assert.Equal("There is no concrete to mesh.", result.TaskInfo.Error.Heading);
-        }
-
-        private static double Area(CSElement e)
-        {
-            var p = e.CornerPoints;
-            return 0.5 * ((p[1].X - p[0].X) * (p[2].Y - p[0].Y) - (p[1].Y - p[0].Y) * (p[2].X - p[0].X));
         }
     }
 }

@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using IXRARIX.Core.Geometry;
 using IXRARIX.Core.Mesher;
 using IXRARIX.Core.ShapeCalculator;
 using Xunit;
@@ -13,20 +12,15 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
             public double E { get; set; }
         }
 
-        private static Polygon3D Rectangle(double x0, double y0, double x1, double y1)
-        {
-            return new Polygon3D(new Point3D(x0, y0), new Point3D(x1, y0), new Point3D(x1, y1), new Point3D(x0, y1));
-        }
-
         // A 10 x 20 concrete rectangle (E 3600) with a 2 x 2 steel bar (E 29000) at (7, 3) in a hole
         // cut for it. With n = 29000 / 3600 the transformed area is 196 + 4 n; the bar pulls the
         // centroid towards itself, and the inertias follow from the parallel-axis theorem.
         [Fact]
         public void TransformedSectionProperties()
         {
-            var concrete = new MeshArea(1, "c", Rectangle(0, 0, 10, 20), new Material { E = 3600 }, 1);
-            concrete.AddHole(Rectangle(6, 2, 8, 4));
-            var steel = new MeshArea(2, "s", Rectangle(6, 2, 8, 4), new Material { E = 29000 }, 1);
+            var concrete = new MeshArea(1, "c", MeshControllerTests.Rectangle(0, 0, 10, 20), new Material { E = 3600 }, 1);
+            concrete.AddHole(MeshControllerTests.Rectangle(6, 2, 8, 4));
+            var steel = new MeshArea(2, "s", MeshControllerTests.Rectangle(6, 2, 8, 4), new Material { E = 29000 }, 1);
             var calc = new SCalculator(new List<IMeshArea> { concrete, steel }, 3600);
 
             double n = 29000.0 / 3600;
