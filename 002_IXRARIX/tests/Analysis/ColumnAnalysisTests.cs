@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Linq;
 using IXRARIX.ConcreteSection.Data;
 using IXRARIX.ConcreteSection.Data.Analysis;
@@ -22,6 +23,14 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
         // default criteria (εo 0.002, εu 0.0038, K 1, γ 0.15, failure at εu, 20 slices of 100 points,
         // tolerances 3 %, 1 kip, 12 kip-in) and ACI 318-19 reductions for a tied column.
         //
+        /// <summary>
+        /// The column's four 25M bars (400W), 140 mm and 240 mm from the centre lines.
+        /// </summary>
+        internal static List<Reinforcement> FourBars() =>
+            new[] { (-140, -240), (140, -240), (140, 240), (-140, 240) }
+                .Select((p, i) => new Reinforcement("R" + (i + 1), new Point3D(p.Item1 * Mm, p.Item2 * Mm), new ReinforcementSection(ShapeDatabase.DB.FindShape("25M"), Steel.Default)))
+                .ToList();
+
         // Hand values (kip, in): Ag = 15.748 × 23.622 = 372.0 in²; As = 4 π (12.6 mm)² = 3.092 in².
         // Uncracked: Ec = 1.8088 f'c / εo = 3617.6 ksi, n = 29000 / Ec = 8.016, A = Ag + (n - 1) As =
         // 393.70 in², centroid at the centre, Ix = b h³/12 + (n - 1) As (240 mm)² = 19235 in⁴.
@@ -35,9 +44,7 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
             double b = 400 * Mm, h = 600 * Mm;
             var outline = new Polygon3D(new Point3D(-b / 2, -h / 2), new Point3D(b / 2, -h / 2), new Point3D(b / 2, h / 2), new Point3D(-b / 2, h / 2));
             var concrete = new MeshArea(1, "B1", outline, Concrete.Default, 1);
-            var bars = new[] { (-140, -240), (140, -240), (140, 240), (-140, 240) }
-                .Select((p, i) => new Reinforcement("R" + (i + 1), new Point3D(p.Item1 * Mm, p.Item2 * Mm), new ReinforcementSection(ShapeDatabase.DB.FindShape("25M"), Steel.Default)))
-                .ToList();
+            var bars = FourBars();
             var mesh = new MeshData(MeshController.Mesh(concrete, bars.SelectMany(r => r.MeshAreas()), pt => outline.Area / 500, () => { }));
             var loads = new[] { new SectionLoad(200, 600, 200, 1, "inside", ""), new SectionLoad(200, 4000, 0, 2, "outside", "") };
 

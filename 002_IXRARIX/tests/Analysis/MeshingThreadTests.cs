@@ -8,7 +8,6 @@ using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.Core.Geometry;
 using IXRARIX.Core.Pipeline;
 using IXRARIX.Data.Materials;
-using IXRARIX.Data.Shapes.Database;
 using Xunit;
 
 namespace IXRARIX.ConcreteSection.Tests.Analysis
@@ -47,9 +46,7 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
         {
             double b = 400 * Mm, h = 600 * Mm;
             var area = new Area("B1", new List<Vertex> { new Vertex(-b / 2, -h / 2, "1"), new Vertex(b / 2, -h / 2, "2"), new Vertex(b / 2, h / 2, "3"), new Vertex(-b / 2, h / 2, "4") });
-            var bars = new[] { (-140, -240), (140, -240), (140, 240), (-140, 240) }
-                .Select((p, i) => new Reinforcement("R" + (i + 1), new Point3D(p.Item1 * Mm, p.Item2 * Mm), new ReinforcementSection(ShapeDatabase.DB.FindShape("25M"), Steel.Default)))
-                .ToList();
+            var bars = ColumnAnalysisTests.FourBars();
             for (int i = 0; i < bars.Count; i++)
             {
                 bars[i].PrivateProjectSetID(10 + i);
