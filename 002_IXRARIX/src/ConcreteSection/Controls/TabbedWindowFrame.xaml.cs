@@ -400,8 +400,10 @@ namespace IXRARIX.ConcreteSection.Controls
             // release and adopt below act on the updated mode.
             mGraphicController.UpdateGraphicViewType(ActiveViewType);
 
-            if (null != ActiveGraphicView)
-                ActiveGraphicView.ReleaseView();
+            if (CSGraphicMode.Model == oldMode)
+                mModelView.ReleaseView();
+            else if (CSGraphicMode.Results == oldMode)
+                mResultView.ReleaseView();
 
             CSGraphicMode newMode = CSGraphicMode.Model;
             if (0 == SelectedIndex)
