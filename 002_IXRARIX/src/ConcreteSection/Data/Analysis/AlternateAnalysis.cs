@@ -651,9 +651,9 @@ namespace IXRARIX.ConcreteSection.Data.Analysis
 					if (element.Steel != null)
 					{
 						// Steel counts as concrete area scaled by the modular ratio.
-						phi1 = element.Steel.E / Econc;
-						phi2 = element.Steel.E / Econc;
-						phi3 = element.Steel.E / Econc;
+						phi1 = mParent.mSteel[i].E / Econc;
+						phi2 = mParent.mSteel[i].E / Econc;
+						phi3 = mParent.mSteel[i].E / Econc;
 					}
 					else
 					{
