@@ -166,6 +166,8 @@ namespace IXRARIX.ConcreteSection.Data.Analysis
                 case StrengthReduction.ACI:
                 case StrengthReduction.CSA:
                     return "Strength Reduction Method: " + design.Name() + ", Transverse Reinforcement: " + reinf.Description();
+                case StrengthReduction.Euro:
+                    return "Strength Reduction Method: " + design.Name();
 
                 //WHEN ADDING NEW STRENGTH REDUCTION -- Update ConcreteAnalysis.dataview.
                 default: throw new IXRARIXException("Added a new StrengthReduction");
