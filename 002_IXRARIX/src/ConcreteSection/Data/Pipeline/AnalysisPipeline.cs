@@ -97,6 +97,12 @@ namespace IXRARIX.ConcreteSection.Data.Pipeline
             // if this is not running or we are into analysis work
             if (Running == false || IntoLoadWork == true)
             {
+                // without a finished mesh the whole pipeline has to run again.
+                if (IntoLoadWork == false)
+                {
+                    StartAtBegining();
+                    return;
+                }
                 // cancel whatever is happening now and go at it.
                 CancelThenStart(source => DoLoadAsyncWork(source), () => SetLoadLevel("Starting"));
             }
