@@ -487,7 +487,7 @@ namespace IXRARIX.ConcreteSection.Data
 
                 // Vertices left behind by the edit are tidied before registration, so their
                 // removal is recorded in the same change.
-                Utilities.CleanUpVerts(change, mModel.Areas, mModel.Vertices);
+                Utilities.CleanUpVerts(change, areas, mModel.Vertices);
             }
 
             // Registration must come before the boundary reset and the pipeline restart. Otherwise
