@@ -116,7 +116,7 @@ namespace IXRARIX.ConcreteSection.Data.Reporting
         private bool HasResultsOrInteraction()
         {
             return mActiveTextReport.IncludedTables.Any(t =>
-                t.Group == TableGroup.Results || t is MomentInteraction);
+                t.Group == TableGroup.Results || t.TableContains(typeof(MomentInteraction), true));
         }
 
         public Change CreateEmptyReport(Change change)
@@ -343,7 +343,7 @@ namespace IXRARIX.ConcreteSection.Data.Reporting
                     t.SortColumn = columnIndex;
                 }
                 t.ToggleSortOrder();
-                FinishChange(change, ActiveTable);
+                FinishChange(change, t);
             }
         }
 
@@ -359,7 +359,7 @@ namespace IXRARIX.ConcreteSection.Data.Reporting
             if (t != null)
             {
                 t.MoveColumn(iColumnFrom, iColumnTo);
-                FinishChange(change, ActiveTable);
+                FinishChange(change, t);
             }
         }
 
