@@ -199,9 +199,10 @@ namespace IXRARIX.ConcreteSection.Data.Structure
             // base shape's polygon.
             if (mRotation.NotZero())
             {
-                // Each polygon turns about its own centroid around global Z, so holes turn about
-                // their own centres rather than about the outline's centre.
-                IPolygon3D rotated = new Polygon3D(poly.CornerPoints.Select(pt => pt.WithRotateAbout(poly.Centroid, mRotation, Vector3D.GlobalZ)));
+                // Every polygon turns about the section origin around global Z, so holes and
+                // outline pieces keep their places relative to each other.
+                var origin = new Point3D();
+                IPolygon3D rotated = new Polygon3D(poly.CornerPoints.Select(pt => pt.WithRotateAbout(origin, mRotation, Vector3D.GlobalZ)));
                 return rotated;
             }
             else
