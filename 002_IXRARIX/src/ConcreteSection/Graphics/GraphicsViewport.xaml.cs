@@ -1380,11 +1380,9 @@ namespace IXRARIX.ConcreteSection.Graphics
 				// Second, zoom in
 				double zx = width / dim.X;
 				double zy = height / dim.Y;
-				double aspectratio = width / height;
 				double zoomToUse = zy;
-				// The smaller zoom of the two axes is used, after the width ratio is accounted
-				// for, so the whole box fits on screen.
-				if (aspectratio * zx < zy)
+				// The smaller zoom of the two axes is used, so the whole box fits on screen.
+				if (zx < zy)
 				{
 					zoomToUse = zx;
 				}
