@@ -104,7 +104,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Model
 
         public bool IsVisible
         {
-            get { return ModelFilter.Filter.VisibleServiceCase != null; }
+            get { return ModelFilter.Filter.VisibleServiceCase != null && ModelFilter.Filter.VisibleServiceCase.Equals(mLoad.Parent); }
         }
 
         protected override BaseVisual3D.PreferenceData Preferences
