@@ -52,7 +52,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Model
         readonly private int mHomeID;
 
         // results of the drawing task in the thread pool
-        private DrawingResults mResults;
+        private DrawingResults mResults = new DrawingResults();
 
         #endregion // end members
 
