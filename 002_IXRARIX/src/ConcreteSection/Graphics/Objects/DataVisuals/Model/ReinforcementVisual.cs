@@ -137,7 +137,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Model
             }
 
             MeshGeometry3D mgeom = CreateExtrudedMeshGeometry(
-                outline, innerline, true, ReinforcementLength, true, pictureViewTopExtension + 4);
+                outline, innerline, true, ReinforcementLength, true, pictureViewTopExtension);
 
             pictureViewObject.Geometry = mgeom;
             pictureViewObject.Material = Material;
