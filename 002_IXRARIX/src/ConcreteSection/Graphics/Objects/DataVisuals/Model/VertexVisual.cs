@@ -132,6 +132,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Model
 
 		protected override void RefreshGeometry()
 		{
+			pictureViewLines.Geometry = mSphere;
 			base.RefreshGeometry();
 		}
 
