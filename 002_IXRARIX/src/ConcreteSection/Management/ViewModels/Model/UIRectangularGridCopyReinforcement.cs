@@ -26,13 +26,13 @@ namespace IXRARIX.ConcreteSection.Management.ViewModels.Model {
         }
 
         public override IEnumerable<IPoint3D> BarLocations() {
-            // With one copy or fewer the axis holds only the start coordinate, which also avoids
+            // With no copies the axis holds only the start coordinate, which also avoids
             // stepping by an unused spacing. Otherwise the range runs Copies spacings wide. For
             // example, X 0, copies 2 and spacing 100 give the ticks 0, 100 and 200.
-            IEnumerable<double> xTicks = Info.CopiesX <= 1
+            IEnumerable<double> xTicks = Info.CopiesX < 1
                 ? MoreLinq.SequenceOne(X)
                 : MoreLinq.InclusiveRange_Step(X, X + Info.CopiesX * Info.SpacingX, Info.SpacingX);
-            IEnumerable<double> yTicks = Info.CopiesY <= 1
+            IEnumerable<double> yTicks = Info.CopiesY < 1
                 ? MoreLinq.SequenceOne(Y)
                 : MoreLinq.InclusiveRange_Step(Y, Y + Info.CopiesY * Info.SpacingY, Info.SpacingY);
             // Lazy iterator: the points are computed again on every enumeration, from the values
