@@ -88,9 +88,10 @@ namespace IXRARIX.ConcreteSection.Management.ViewModels.Model
                 case Area.AreaType.EqualSidedPolygon:
                 case Area.AreaType.Circle:
 
-                    // For a polygon the radius compared here is the vertex radius, which is larger
-                    // than the inscribed radius the layout actually shrinks from.
-                    return coverConfinmentBarPlus >= mShape.Radius ?
+                    // For a polygon the radius compared here is the inscribed radius, which is the
+                    // radius the layout actually shrinks from.
+                    return coverConfinmentBarPlus >= (mShape.Type == Area.AreaType.EqualSidedPolygon ?
+                               mShape.Radius * Math.Cos(Math.PI / mShape.SideCount) : mShape.Radius) ?
                         "Cover + Confinement + Bar must be less than the shape radius." :
                         null;
                 case Area.AreaType.Rectangle:
