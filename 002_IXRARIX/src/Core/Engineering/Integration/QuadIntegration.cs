@@ -23,9 +23,9 @@ namespace IXRARIX.Core.Engineering.Integration {
 			// Bilinear shape functions over the reference square. Each is 1 at its own corner and
 			// 0 at the other three, so F reproduces A, B, C and D at the corners.
 			var N0 = 0.25 * (1.0 - xi) * (1.0 - eta);
-			var N1 = 0.25 * (1.0 - xi) * (1.0 + eta);
+			var N1 = 0.25 * (1.0 + xi) * (1.0 - eta);
 			var N2 = 0.25 * (1.0 + xi) * (1.0 + eta);
-			var N3 = 0.25 * (1.0 + xi) * (1.0 - eta);
+			var N3 = 0.25 * (1.0 - xi) * (1.0 + eta);
 			return N0 * q.A + N1 * q.B + N2 * q.C + N3 * q.D;
 		}
 
