@@ -413,7 +413,7 @@ namespace IXRARIX.Core.Geometry
         }
 
         /// <summary>
-        /// Uses the cached _length, which is only refreshed by length() or copy. A zero cached
+        /// Uses the cached _length, which is only refreshed by length(), copy or extend. A zero cached
         /// length returns the raw difference vector.
         /// </summary>
         public Vector2D cosines()
@@ -481,6 +481,7 @@ namespace IXRARIX.Core.Geometry
             _point2.Y = _point2.Y + _extendEndsAmount * _v.Y;
             _point1.X = _point1.X - _extendEndsAmount * _v.X;
             _point1.Y = _point1.Y - _extendEndsAmount * _v.Y;
+            length();
         }
 
         /// <summary>
