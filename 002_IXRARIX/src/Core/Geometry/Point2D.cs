@@ -71,7 +71,7 @@ namespace IXRARIX.Core.Geometry
 
         public double polar_theta()
         {
-            return Math.Atan2( X, Y );
+            return Math.Atan2( Y, X );
         }
 
         public void move_to(double _x, double _y)
