@@ -94,7 +94,7 @@ namespace IXRARIX.Core.Utility
                 FileInfo FI = new FileInfo(fileNameAndPath);
 
             // Update current name and path
-                defaultPath = FI.DirectoryName; currentName = FI.Name.Replace(FI.Extension, "");
+                defaultPath = FI.DirectoryName; currentName = FI.Extension.Length > 0 ? FI.Name.Replace(FI.Extension, "") : FI.Name;
 
             // Write file and update current modification status
                 if (saved = WriteFile(filter)) { fileChanged = false; }
@@ -135,7 +135,7 @@ namespace IXRARIX.Core.Utility
 
                     // As in SaveAs, the name is switched before reading, so a failed read keeps
                     // the new name but leaves the change flag untouched.
-                    defaultPath = FI.DirectoryName; currentName = FI.Name.Replace(FI.Extension, "");
+                    defaultPath = FI.DirectoryName; currentName = FI.Extension.Length > 0 ? FI.Name.Replace(FI.Extension, "") : FI.Name;
 
                     if (ReadFile()) { fileChanged = false; wasOpened = true; }
                 }
