@@ -269,8 +269,8 @@ namespace IXRARIX.Design.Members.Aluminum
 
             if (shape.IsChannel)
             {
-                bottom = isWeak ? -shape.x : shape.Width - shape.x;
-                top = isWeak ? -shape.Depth / 2 : shape.Depth / 2;
+                bottom = isWeak ? -shape.x : -shape.Depth / 2;
+                top = isWeak ? shape.Width - shape.x : shape.Depth / 2;
             }
 
             if (shape.IsTee)
@@ -1041,7 +1041,7 @@ namespace IXRARIX.Design.Members.Aluminum
                 return (4.9 * a.E * a.I2 * Cb / Math.Pow(Lb, 2) * (Math.Sqrt(Math.Pow(a.B1, 2) + 0.052 * Math.Pow(Lb * a.Tf / a.Shape.R2, 2)) - a.B1), "M_e unequal leg");
             }
 
-            return (Cb * 0.46 * a.E * Math.Pow(a.Depth, 2) * Math.Pow(a.Width, 2) / Lb, "M_e equal leg");
+            return (Cb * 0.46 * a.E * Math.Pow(a.Depth, 2) * Math.Pow(a.Tf, 2) / Lb, "M_e equal leg");
         }
 
         private static double PlasticModulus(AluminumShape a, bool isWeak)
@@ -1488,7 +1488,7 @@ namespace IXRARIX.Design.Members.Aluminum
             var h = a.Depth - t;
             var b = a.Width - t;
 
-            return 2 * t * (b - t) * (h - t) - 4.5 * Math.Pow(t, 3) * (4 - Math.PI);
+            return 2 * t * b * h - 4.5 * Math.Pow(t, 3) * (4 - Math.PI);
         }
 
         #endregion
