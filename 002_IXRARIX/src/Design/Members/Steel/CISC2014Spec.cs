@@ -479,7 +479,7 @@ namespace IXRARIX.Design.Members.Steel
 						return ClassFromLimits(ratio, 1700.0 * (1.0 - 0.61 * axialRatio) / sqrtFy, 1900.0 * (1.0 - 0.65 * axialRatio) / sqrtFy);
 					case ElementType.Circular:
 						// The circular limits divide by Fy itself, not by √Fy.
-						return ClassFromLimits(ratio, 1800.0 / Fy, 66000.0 / Fy);
+						return ClassFromLimits(ratio, 18000.0 / Fy, 66000.0 / Fy);
 					default:
 						return SectionClass.Slender;
 				}
@@ -1089,7 +1089,7 @@ namespace IXRARIX.Design.Members.Steel
 						return shape.Depth * shape.Tw / 2.0;
 					case SteelShape.ShapeType.Tee:
 						if (isWeak == (shape.IxGeo > shape.IyGeo))
-							return 2.0 * shape.Width * shape.Tf;
+							return shape.Width * shape.Tf;
 						return shape.Depth * shape.Tw;
 					case SteelShape.ShapeType.Pipe:
 						// Pipes use half the gross area.
@@ -1167,8 +1167,8 @@ namespace IXRARIX.Design.Members.Steel
 			private static CheckUnity CombinedTensionOverall(SteelShape shape, CheckUnity unityPu, double Mzru, double Myru)
 			{
 				SectionClass strongFlange = ClassifyFlange(shape, false, Mzru > 0.0);
-				SectionClass strongWeb = ClassifyWeb(shape, unityPu.Demand, false, Myru > 0.0);
-				SectionClass weakFlange = ClassifyFlange(shape, true, Mzru > 0.0);
+				SectionClass strongWeb = ClassifyWeb(shape, unityPu.Demand, false, Mzru > 0.0);
+				SectionClass weakFlange = ClassifyFlange(shape, true, Myru > 0.0);
 				SectionClass weakWeb = ClassifyWeb(shape, unityPu.Demand, true, Myru > 0.0);
 				// Section capacities only, without LTB and without the 0.9 factor.
 				double capacityZr = SectionBendingCapacity(shape, strongFlange, strongWeb, false).Capacity;
