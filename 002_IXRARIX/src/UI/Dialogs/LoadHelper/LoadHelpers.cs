@@ -23,10 +23,9 @@ namespace IXRARIX.UI.Dialogs.LoadHelper
 
         public static string stripLoadName(string fullText)
         {
-            // Removes the first two characters when " (" appears anywhere, not only a leading "
-            // (".
+            // Removes the first two characters only when the text starts with " (".
             string i = " (";
-            if (fullText.Contains(i))
+            if (fullText.StartsWith(i, StringComparison.Ordinal))
                 fullText = fullText.Remove(0, i.Length);
             int index = fullText.LastIndexOf('(');
             // Cuts the character before the last "(", so "Dead (2 kPa)" gives "Dead".
