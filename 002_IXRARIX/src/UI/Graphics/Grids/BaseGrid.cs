@@ -674,7 +674,7 @@ namespace IXRARIX.UI.Graphics.Grids
                                                  closestLoc = localFinally.Item2;
                                              }}
                                  });
-            distance_out = closest;
+            distance_out = Math.Sqrt(closest);
 
             return closestLoc;
 
@@ -707,6 +707,8 @@ namespace IXRARIX.UI.Graphics.Grids
             for (int i = 0; i < 4; ++i)
                 for (int j = 0; j < 4; ++j)
                     m_rotationMatrix[i, j] = temp[i, j];
+
+            m_bIsValid = false;
 
             m_Rotation[0] = angX;
             m_Rotation[1] = angY;
