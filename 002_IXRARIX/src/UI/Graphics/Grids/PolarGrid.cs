@@ -41,15 +41,14 @@ public override void UpdateGridData(bool bDoXGridLines, bool bDoYGridLines, bool
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 public override void setExtents(Point3D ext)
         {
-            double dx, dy, dz;
-            dx = ext.X / 2; dy = ext.Y / 2; dz = ext.Z / 2;
-            // Each range is centred on the origin, so half the extent lies on either side.
-            m_pStart[0] = m_origin.X - dx;
-            m_pEnd[0] = m_origin.X + dx;
-            m_pStart[1] = m_origin.Y - dy;
-            m_pEnd[1] = m_origin.Y + dy;
-            m_pStart[2] = m_origin.Z - dz;
-            m_pEnd[2] = m_origin.Z + dz;
+            double dz = ext.Z / 2;
+            // The radius and angle run from 0, while Z is centred on zero with half the extent on either side.
+            m_pStart[0] = 0;
+            m_pEnd[0] = ext.X;
+            m_pStart[1] = 0;
+            m_pEnd[1] = ext.Y;
+            m_pStart[2] = -dz;
+            m_pEnd[2] = dz;
             UpdateGridData();
         }
 
