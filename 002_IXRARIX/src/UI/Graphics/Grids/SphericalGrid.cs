@@ -51,17 +51,15 @@ namespace IXRARIX.UI.Graphics.Grids
 
     public override void setExtents(Point3D ext)
     {
-      // Spacing is taken from the current extents before they change; an axis with zero divisions
+      // Spacing is taken from the requested extents; an axis with zero divisions
       // keeps spacing 0.
-      Point3D current = extents();
-
       Point3D spacing = new Point3D(0, 0, 0);
       if (m_nDivisions[0] != 0.0)
-         spacing.X = current.X / m_nDivisions[0];
+         spacing.X = ext.X / m_nDivisions[0];
       if (m_nDivisions[1] != 0.0)
-         spacing.Y = current.Y / m_nDivisions[1];
+         spacing.Y = ext.Y / m_nDivisions[1];
       if (m_nDivisions[2] != 0.0)
-         spacing.Z = current.Z / m_nDivisions[2];
+         spacing.Z = ext.Z / m_nDivisions[2];
 
       m_pStart[0] = m_origin.X;
       m_pStart[1] = m_origin.Y;
@@ -191,10 +189,10 @@ namespace IXRARIX.UI.Graphics.Grids
       // This replaces the stored angle steps, spreading a quarter turn over the division count,
       // e.g. 3 divisions gives steps of pi/6.
       if (m_nDivisions[1] > 0.0)
-        m_phi = 1.5707963267948966 / (double)(m_nDivisions[1]);
+        m_theta = 1.5707963267948966 / (double)(m_nDivisions[1]);
 
       if (m_nDivisions[2] > 0.0)
-        m_theta = 1.5707963267948966 / (double)(m_nDivisions[2]);
+        m_phi = 1.5707963267948966 / (double)(m_nDivisions[2]);
 
       dCount = 0;
       // One sphere per radial division, with radii dRadius, 2*dRadius and so on up to the full
