@@ -1479,21 +1479,21 @@ namespace IXRARIX.UI.Graphics.Grids
 
                 //In the limited view only the directions that the grid type has are shown
                 bool xVisible = !mInspector.limitedView ||
-                    type == BaseGrid.ETGraphicGridType.XY_PLANE_GRID ||
-                    type == BaseGrid.ETGraphicGridType.ZX_PLANE_GRID ||
-                    type == BaseGrid.ETGraphicGridType.CUBE_GRAPHIC_GRID ||
+                    type == BaseGrid.ETGraphicGridType.IRREGULAR_XY_GRAPHIC_GRID ||
+                    type == BaseGrid.ETGraphicGridType.IRREGULAR_ZX_GRAPHIC_GRID ||
+                    type == BaseGrid.ETGraphicGridType.IRREGULAR_CUBE_GRAPHIC_GRID ||
                     type == BaseGrid.ETGraphicGridType.LINE_X_GRAPHIC_GRID;
 
                 bool yVisible = !mInspector.limitedView ||
-                    type == BaseGrid.ETGraphicGridType.XY_PLANE_GRID ||
-                    type == BaseGrid.ETGraphicGridType.YZ_PLANE_GRID ||
-                    type == BaseGrid.ETGraphicGridType.CUBE_GRAPHIC_GRID ||
+                    type == BaseGrid.ETGraphicGridType.IRREGULAR_XY_GRAPHIC_GRID ||
+                    type == BaseGrid.ETGraphicGridType.IRREGULAR_YZ_GRAPHIC_GRID ||
+                    type == BaseGrid.ETGraphicGridType.IRREGULAR_CUBE_GRAPHIC_GRID ||
                     type == BaseGrid.ETGraphicGridType.LINE_Y_GRAPHIC_GRID;
 
                 bool zVisible = !mInspector.limitedView ||
-                    type == BaseGrid.ETGraphicGridType.YZ_PLANE_GRID ||
-                    type == BaseGrid.ETGraphicGridType.ZX_PLANE_GRID ||
-                    type == BaseGrid.ETGraphicGridType.CUBE_GRAPHIC_GRID ||
+                    type == BaseGrid.ETGraphicGridType.IRREGULAR_YZ_GRAPHIC_GRID ||
+                    type == BaseGrid.ETGraphicGridType.IRREGULAR_ZX_GRAPHIC_GRID ||
+                    type == BaseGrid.ETGraphicGridType.IRREGULAR_CUBE_GRAPHIC_GRID ||
                     type == BaseGrid.ETGraphicGridType.LINE_Z_GRAPHIC_GRID;
 
                 if (propertyName == "XSegments")
