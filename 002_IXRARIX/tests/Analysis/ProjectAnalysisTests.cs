@@ -9,6 +9,7 @@ using IXRARIX.ConcreteSection.Data.Reporting.ResultTables;
 using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.ConcreteSection.Filters;
 using IXRARIX.ConcreteSection.Management;
+using IXRARIX.ConcreteSection.Management.ViewModels;
 using IXRARIX.ConcreteSection.Tests.Reports;
 using IXRARIX.ConcreteSection.Validation;
 using IXRARIX.Core.Licensing;
@@ -180,6 +181,18 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
             panel.Extremes.ExtremesOnly = true;
             Assert.True(table.ExtremeFilter.ExtremesOnly);
             Assert.Equal(new[] { "LRFD 2" }, ReportTests.Generated(table, 0));
+
+            // Delete All Results drops the mesh too, so the next load edit meshes again before it
+            // analyses (closing the project then stops that analysis).
+            CS.Controller.DeleteAllResults();
+            var next = new TaskCompletionSource<Change>();
+            EventHandler<Change> first = (s, c) => { if (c.Type == ChangeType.MeshingDone || c.Type == ChangeType.AnalysisDone) next.TrySetResult(c); };
+            ValidationUI.Instance.MessageEvent += first;
+            Assert.True(CS.Controller.ModifyLoads(new ModificationSet<Load> { new ModificationPair<Load>(dead.Load, new Load(dead.Load) { Axial = 50 }) }));
+            Assert.True(next.Task.Wait(TimeSpan.FromMinutes(1)));
+            ValidationUI.Instance.MessageEvent -= first;
+            Assert.Equal(ChangeType.MeshingDone, next.Task.Result.Type);
+            Assert.NotNull(project.Mesh);
             CS.Controller.CloseProject(IXRARIX.Core.Utility.ProjectFile.CloseOption.SilentForceClose);
         }
 
@@ -206,12 +219,17 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
         [Fact]
         public void EmptyProjectReportGivesTheTablesEmptyForms()
         {
-            var report = ReportOf(NewProject());
+            var project = NewProject();
+            var report = ReportOf(project);
             var text = report.AsDelimitedText('\t').Replace("\r", "");
 
             Assert.Contains("Concrete Boundary Net Area: 0 mm²\n     0 Service Case(s) With Loads\n", text);
             Assert.All(report.IncludedTables.Skip(3), t => Assert.Equal(0, t.GeneratedRowCount));
             Assert.Contains("Loads\nLocation\tService Case\tAxial (kN)\tMoment X (kN-m)\tMoment Y (kN-m)\n", text);
+
+            // The settings table names the strength reduction chosen in Project Settings, Eurocode included.
+            new UIProjectSettings(project.Criteria).StrengthReduction = StrengthReduction.Euro;
+            Assert.Contains("Strength Reduction Method: Eurocode 2 : 2023\n", ReportOf(project).AsDelimitedText('\t').Replace("\r", ""));
         }
     }
 }
