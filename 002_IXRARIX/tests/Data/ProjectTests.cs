@@ -4,6 +4,7 @@ using System.Linq;
 using IXRARIX.ConcreteSection.Data.Structure;
 using IXRARIX.ConcreteSection.Management;
 using IXRARIX.ConcreteSection.Tests.Analysis;
+using IXRARIX.ConcreteSection.Validation;
 using IXRARIX.Core.Geometry;
 using IXRARIX.Core.Utility;
 using IXRARIX.Data.Shapes.Parametric;
@@ -88,6 +89,29 @@ namespace IXRARIX.ConcreteSection.Tests.Data
                 Assert.Equal(bars, cs.Project.Reinforcement.Count());
             }
             cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
+        }
+
+        // Deleting a selected corner takes the boundary that uses it, and with it the boundary's
+        // other vertices, which nothing uses any more.
+        [Fact]
+        public void DeletingACornerTakesItsBoundaryAndTheOtherVertices()
+        {
+            var project = ProjectAnalysisTests.NewProject();
+            var cs = CS.Controller;
+            cs.SetUI(new ControllerTests.TestUI());
+            try
+            {
+                Assert.True(cs.AddRectangleBoundary(Point3D.Origin, 10, 20));
+                cs.ChangeSelection(Assert.Single(project.Areas).Vertices[0]);
+                Assert.True(cs.DeleteSelected());
+                Assert.Empty(project.Areas);
+                Assert.Empty(project.Model.Vertices);
+            }
+            finally
+            {
+                cs.SetUI(ValidationUI.Instance);
+                cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
+            }
         }
 
         // Invert Selection (the ribbon's Edit group): what was selected no longer is, and the rest is.
