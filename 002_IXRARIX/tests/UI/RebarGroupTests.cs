@@ -31,6 +31,12 @@ namespace IXRARIX.ConcreteSection.Tests.UI
             Assert.Equal(8, bars.Count);
             Assert.Equal(new[] { face, 10, 20 - face }, bars.Select(b => b.X).Distinct().OrderBy(x => x).Select(x => System.Math.Round(x, 9)));
             Assert.Equal(new[] { face, 15, 30 - face }, bars.Select(b => b.Y).Distinct().OrderBy(y => y).Select(y => System.Math.Round(y, 9)));
+
+            // "Rectangular Grid": one copy in X gives the first bar and its copy.
+            var grid = new UIRectangularGridCopyReinforcement(RebarSize.REBAR_8, false) { X = 5, Y = 5 };
+            grid.Info.CopiesX = 1;
+            grid.Info.SpacingX = 10;
+            Assert.Equal(new[] { (5.0, 5.0), (15.0, 5.0) }, grid.BarLocations().Select(p => (p.X, p.Y)));
             cs.CloseProject(ProjectFile.CloseOption.SilentForceClose);
         }
     }
