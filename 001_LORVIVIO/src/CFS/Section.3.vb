@@ -52,10 +52,10 @@ Partial Friend Class Section
         ' Tables are indexed by (Style, case). Style 2 to 8 is the element's Web value. The case 1
         ' to 16 is built from fastening, end condition, Zload and Zend in the order of Notation1.
         ' An entry never assigned stays zero and routes the check to the older equations.
-        Dim Cw(8, 16) As Single, Cphidef(8, 16) As Single
-        Dim Crdef(8, 16) As Single
+        Dim Cw(8, 16) As Single, Crdef(8, 16) As Single
         Dim Cndef(8, 16) As Single
         Dim Chdef(8, 16) As Single
+        Dim Omegadef(8, 16) As Single
         Dim Phidef(8, 16) As Single
         Dim PhiCan(8, 16) As Single
         Dim Crmin(8, 16) As Single
@@ -94,72 +94,72 @@ Partial Friend Class Section
         ' Rows 2, 5 and 4 are the same for every edition. Rows 3, 6, 7 and 8 below change with
         ' Param.Spec.
         J = 2
-        Cw(J, 1) = 4 : Cphidef(J, 1) = 0.14 : Crdef(J, 1) = 0.35 : Cndef(J, 1) = 0.02 : Chdef(J, 1) = 1.75 : Phidef(J, 1) = 0.85
+        Cw(J, 1) = 4 : Crdef(J, 1) = 0.14 : Cndef(J, 1) = 0.35 : Chdef(J, 1) = 0.02 : Omegadef(J, 1) = 1.75 : Phidef(J, 1) = 0.85
         PhiCan(J, 1) = 0.75 : Crmin(J, 1) = 9
-        Cw(J, 2) = 13 : Cphidef(J, 2) = 0.23 : Crdef(J, 2) = 0.14 : Cndef(J, 2) = 0.01 : Chdef(J, 2) = 1.65 : Phidef(J, 2) = 0.9
+        Cw(J, 2) = 13 : Crdef(J, 2) = 0.23 : Cndef(J, 2) = 0.14 : Chdef(J, 2) = 0.01 : Omegadef(J, 2) = 1.65 : Phidef(J, 2) = 0.9
         PhiCan(J, 2) = 0.8 : Crmin(J, 2) = 5
-        Cw(J, 3) = 7.5 : Cphidef(J, 3) = 0.08 : Crdef(J, 3) = 0.12 : Cndef(J, 3) = 0.048 : Chdef(J, 3) = 1.75 : Phidef(J, 3) = 0.85
+        Cw(J, 3) = 7.5 : Crdef(J, 3) = 0.08 : Cndef(J, 3) = 0.12 : Chdef(J, 3) = 0.048 : Omegadef(J, 3) = 1.75 : Phidef(J, 3) = 0.85
         PhiCan(J, 3) = 0.75 : Crmin(J, 3) = 12
-        Cw(J, 4) = 20 : Cphidef(J, 4) = 0.1 : Crdef(J, 4) = 0.08 : Cndef(J, 4) = 0.031 : Chdef(J, 4) = 1.75 : Phidef(J, 4) = 0.85
+        Cw(J, 4) = 20 : Crdef(J, 4) = 0.1 : Cndef(J, 4) = 0.08 : Chdef(J, 4) = 0.031 : Omegadef(J, 4) = 1.75 : Phidef(J, 4) = 0.85
         PhiCan(J, 4) = 0.75 : Crmin(J, 4) = 12
-        Cw(J, 5) = 4 : Cphidef(J, 5) = 0.4 : Crdef(J, 5) = 0.6 : Cndef(J, 5) = 0.03 : Chdef(J, 5) = 1.8 : Phidef(J, 5) = 0.85
+        Cw(J, 5) = 4 : Crdef(J, 5) = 0.4 : Cndef(J, 5) = 0.6 : Chdef(J, 5) = 0.03 : Omegadef(J, 5) = 1.8 : Phidef(J, 5) = 0.85
         PhiCan(J, 5) = 0.7 : Crmin(J, 5) = 2
-        Cw(J, 6) = 13 : Cphidef(J, 6) = 0.32 : Crdef(J, 6) = 0.1 : Cndef(J, 6) = 0.01 : Chdef(J, 6) = 1.8 : Phidef(J, 6) = 0.85
+        Cw(J, 6) = 13 : Crdef(J, 6) = 0.32 : Cndef(J, 6) = 0.1 : Chdef(J, 6) = 0.01 : Omegadef(J, 6) = 1.8 : Phidef(J, 6) = 0.85
         PhiCan(J, 6) = 0.7 : Crmin(J, 6) = 1
-        Cw(J, 7) = 2 : Cphidef(J, 7) = 0.11 : Crdef(J, 7) = 0.37 : Cndef(J, 7) = 0.01 : Chdef(J, 7) = 2 : Phidef(J, 7) = 0.75
+        Cw(J, 7) = 2 : Crdef(J, 7) = 0.11 : Cndef(J, 7) = 0.37 : Chdef(J, 7) = 0.01 : Omegadef(J, 7) = 2 : Phidef(J, 7) = 0.75
         PhiCan(J, 7) = 0.65 : Crmin(J, 7) = 1
-        Cw(J, 8) = 13 : Cphidef(J, 8) = 0.47 : Crdef(J, 8) = 0.25 : Cndef(J, 8) = 0.04 : Chdef(J, 8) = 1.9 : Phidef(J, 8) = 0.8
+        Cw(J, 8) = 13 : Crdef(J, 8) = 0.47 : Cndef(J, 8) = 0.25 : Chdef(J, 8) = 0.04 : Omegadef(J, 8) = 1.9 : Phidef(J, 8) = 0.8
         PhiCan(J, 8) = 0.65 : Crmin(J, 8) = 1
-        Cw(J, 9) = 4 : Cphidef(J, 9) = 0.14 : Crdef(J, 9) = 0.35 : Cndef(J, 9) = 0.02 : Chdef(J, 9) = 1.85 : Phidef(J, 9) = 0.8
+        Cw(J, 9) = 4 : Crdef(J, 9) = 0.14 : Cndef(J, 9) = 0.35 : Chdef(J, 9) = 0.02 : Omegadef(J, 9) = 1.85 : Phidef(J, 9) = 0.8
         PhiCan(J, 9) = 0.7 : Crmin(J, 9) = 5
-        Cw(J, 10) = 13 : Cphidef(J, 10) = 0.23 : Crdef(J, 10) = 0.14 : Cndef(J, 10) = 0.01 : Chdef(J, 10) = 1.65 : Phidef(J, 10) = 0.9
+        Cw(J, 10) = 13 : Crdef(J, 10) = 0.23 : Cndef(J, 10) = 0.14 : Chdef(J, 10) = 0.01 : Omegadef(J, 10) = 1.65 : Phidef(J, 10) = 0.9
         PhiCan(J, 10) = 0.8 : Crmin(J, 10) = 5
-        Cw(J, 11) = 13 : Cphidef(J, 11) = 0.32 : Crdef(J, 11) = 0.05 : Cndef(J, 11) = 0.04 : Chdef(J, 11) = 1.65 : Phidef(J, 11) = 0.9
+        Cw(J, 11) = 13 : Crdef(J, 11) = 0.32 : Cndef(J, 11) = 0.05 : Chdef(J, 11) = 0.04 : Omegadef(J, 11) = 1.65 : Phidef(J, 11) = 0.9
         PhiCan(J, 11) = 0.8 : Crmin(J, 11) = 3
-        Cw(J, 12) = 24 : Cphidef(J, 12) = 0.52 : Crdef(J, 12) = 0.15 : Cndef(J, 12) = 0.001 : Chdef(J, 12) = 1.9 : Phidef(J, 12) = 0.8
+        Cw(J, 12) = 24 : Crdef(J, 12) = 0.52 : Cndef(J, 12) = 0.15 : Chdef(J, 12) = 0.001 : Omegadef(J, 12) = 1.9 : Phidef(J, 12) = 0.8
         PhiCan(J, 12) = 0.65 : Crmin(J, 12) = 3
-        Cw(J, 13) = 4 : Cphidef(J, 13) = 0.4 : Crdef(J, 13) = 0.6 : Cndef(J, 13) = 0.03 : Chdef(J, 13) = 1.8 : Phidef(J, 13) = 0.85
+        Cw(J, 13) = 4 : Crdef(J, 13) = 0.4 : Cndef(J, 13) = 0.6 : Chdef(J, 13) = 0.03 : Omegadef(J, 13) = 1.8 : Phidef(J, 13) = 0.85
         PhiCan(J, 13) = 0.7 : Crmin(J, 13) = 2
-        Cw(J, 14) = 13 : Cphidef(J, 14) = 0.32 : Crdef(J, 14) = 0.1 : Cndef(J, 14) = 0.01 : Chdef(J, 14) = 1.8 : Phidef(J, 14) = 0.85
+        Cw(J, 14) = 13 : Crdef(J, 14) = 0.32 : Cndef(J, 14) = 0.1 : Chdef(J, 14) = 0.01 : Omegadef(J, 14) = 1.8 : Phidef(J, 14) = 0.85
         PhiCan(J, 14) = 0.7 : Crmin(J, 14) = 1
-        Cw(J, 15) = 2 : Cphidef(J, 15) = 0.11 : Crdef(J, 15) = 0.37 : Cndef(J, 15) = 0.01 : Chdef(J, 15) = 2 : Phidef(J, 15) = 0.75
+        Cw(J, 15) = 2 : Crdef(J, 15) = 0.11 : Cndef(J, 15) = 0.37 : Chdef(J, 15) = 0.01 : Omegadef(J, 15) = 2 : Phidef(J, 15) = 0.75
         PhiCan(J, 15) = 0.65 : Crmin(J, 15) = 1
-        Cw(J, 16) = 13 : Cphidef(J, 16) = 0.47 : Crdef(J, 16) = 0.25 : Cndef(J, 16) = 0.04 : Chdef(J, 16) = 1.9 : Phidef(J, 16) = 0.8
+        Cw(J, 16) = 13 : Crdef(J, 16) = 0.47 : Cndef(J, 16) = 0.25 : Chdef(J, 16) = 0.04 : Omegadef(J, 16) = 1.9 : Phidef(J, 16) = 0.8
         PhiCan(J, 16) = 0.65 : Crmin(J, 16) = 1
 
 
         J = 5
-        Cw(J, 1) = 4 : Cphidef(J, 1) = 0.14 : Crdef(J, 1) = 0.35 : Cndef(J, 1) = 0.02 : Chdef(J, 1) = 1.75 : Phidef(J, 1) = 0.85
+        Cw(J, 1) = 4 : Crdef(J, 1) = 0.14 : Cndef(J, 1) = 0.35 : Chdef(J, 1) = 0.02 : Omegadef(J, 1) = 1.75 : Phidef(J, 1) = 0.85
         PhiCan(J, 1) = 0.75 : Crmin(J, 1) = 9
-        Cw(J, 2) = 13 : Cphidef(J, 2) = 0.23 : Crdef(J, 2) = 0.14 : Cndef(J, 2) = 0.01 : Chdef(J, 2) = 1.65 : Phidef(J, 2) = 0.9
+        Cw(J, 2) = 13 : Crdef(J, 2) = 0.23 : Cndef(J, 2) = 0.14 : Chdef(J, 2) = 0.01 : Omegadef(J, 2) = 1.65 : Phidef(J, 2) = 0.9
         PhiCan(J, 2) = 0.8 : Crmin(J, 2) = 5
-        Cw(J, 3) = 7.5 : Cphidef(J, 3) = 0.08 : Crdef(J, 3) = 0.12 : Cndef(J, 3) = 0.048 : Chdef(J, 3) = 1.75 : Phidef(J, 3) = 0.85
+        Cw(J, 3) = 7.5 : Crdef(J, 3) = 0.08 : Cndef(J, 3) = 0.12 : Chdef(J, 3) = 0.048 : Omegadef(J, 3) = 1.75 : Phidef(J, 3) = 0.85
         PhiCan(J, 3) = 0.75 : Crmin(J, 3) = 12
-        Cw(J, 4) = 20 : Cphidef(J, 4) = 0.1 : Crdef(J, 4) = 0.08 : Cndef(J, 4) = 0.031 : Chdef(J, 4) = 1.75 : Phidef(J, 4) = 0.85
+        Cw(J, 4) = 20 : Crdef(J, 4) = 0.1 : Cndef(J, 4) = 0.08 : Chdef(J, 4) = 0.031 : Omegadef(J, 4) = 1.75 : Phidef(J, 4) = 0.85
         PhiCan(J, 4) = 0.75 : Crmin(J, 4) = 12
-        Cw(J, 5) = 4 : Cphidef(J, 5) = 0.4 : Crdef(J, 5) = 0.6 : Cndef(J, 5) = 0.03 : Chdef(J, 5) = 1.8 : Phidef(J, 5) = 0.85
+        Cw(J, 5) = 4 : Crdef(J, 5) = 0.4 : Cndef(J, 5) = 0.6 : Chdef(J, 5) = 0.03 : Omegadef(J, 5) = 1.8 : Phidef(J, 5) = 0.85
         PhiCan(J, 5) = 0.7 : Crmin(J, 5) = 2
-        Cw(J, 6) = 13 : Cphidef(J, 6) = 0.32 : Crdef(J, 6) = 0.1 : Cndef(J, 6) = 0.01 : Chdef(J, 6) = 1.8 : Phidef(J, 6) = 0.85
+        Cw(J, 6) = 13 : Crdef(J, 6) = 0.32 : Cndef(J, 6) = 0.1 : Chdef(J, 6) = 0.01 : Omegadef(J, 6) = 1.8 : Phidef(J, 6) = 0.85
         PhiCan(J, 6) = 0.7 : Crmin(J, 6) = 1
-        Cw(J, 7) = 2 : Cphidef(J, 7) = 0.11 : Crdef(J, 7) = 0.37 : Cndef(J, 7) = 0.01 : Chdef(J, 7) = 2 : Phidef(J, 7) = 0.75
+        Cw(J, 7) = 2 : Crdef(J, 7) = 0.11 : Cndef(J, 7) = 0.37 : Chdef(J, 7) = 0.01 : Omegadef(J, 7) = 2 : Phidef(J, 7) = 0.75
         PhiCan(J, 7) = 0.65 : Crmin(J, 7) = 1
-        Cw(J, 8) = 13 : Cphidef(J, 8) = 0.47 : Crdef(J, 8) = 0.25 : Cndef(J, 8) = 0.04 : Chdef(J, 8) = 1.9 : Phidef(J, 8) = 0.8
+        Cw(J, 8) = 13 : Crdef(J, 8) = 0.47 : Cndef(J, 8) = 0.25 : Chdef(J, 8) = 0.04 : Omegadef(J, 8) = 1.9 : Phidef(J, 8) = 0.8
         PhiCan(J, 8) = 0.65 : Crmin(J, 8) = 1
-        Cw(J, 9) = 4 : Cphidef(J, 9) = 0.14 : Crdef(J, 9) = 0.35 : Cndef(J, 9) = 0.02 : Chdef(J, 9) = 1.85 : Phidef(J, 9) = 0.8
+        Cw(J, 9) = 4 : Crdef(J, 9) = 0.14 : Cndef(J, 9) = 0.35 : Chdef(J, 9) = 0.02 : Omegadef(J, 9) = 1.85 : Phidef(J, 9) = 0.8
         PhiCan(J, 9) = 0.7 : Crmin(J, 9) = 5
-        Cw(J, 10) = 13 : Cphidef(J, 10) = 0.23 : Crdef(J, 10) = 0.14 : Cndef(J, 10) = 0.01 : Chdef(J, 10) = 1.65 : Phidef(J, 10) = 0.9
+        Cw(J, 10) = 13 : Crdef(J, 10) = 0.23 : Cndef(J, 10) = 0.14 : Chdef(J, 10) = 0.01 : Omegadef(J, 10) = 1.65 : Phidef(J, 10) = 0.9
         PhiCan(J, 10) = 0.8 : Crmin(J, 10) = 5
-        Cw(J, 11) = 13 : Cphidef(J, 11) = 0.32 : Crdef(J, 11) = 0.05 : Cndef(J, 11) = 0.04 : Chdef(J, 11) = 1.65 : Phidef(J, 11) = 0.9
+        Cw(J, 11) = 13 : Crdef(J, 11) = 0.32 : Cndef(J, 11) = 0.05 : Chdef(J, 11) = 0.04 : Omegadef(J, 11) = 1.65 : Phidef(J, 11) = 0.9
         PhiCan(J, 11) = 0.8 : Crmin(J, 11) = 3
-        Cw(J, 12) = 24 : Cphidef(J, 12) = 0.52 : Crdef(J, 12) = 0.15 : Cndef(J, 12) = 0.001 : Chdef(J, 12) = 1.9 : Phidef(J, 12) = 0.8
+        Cw(J, 12) = 24 : Crdef(J, 12) = 0.52 : Cndef(J, 12) = 0.15 : Chdef(J, 12) = 0.001 : Omegadef(J, 12) = 1.9 : Phidef(J, 12) = 0.8
         PhiCan(J, 12) = 0.65 : Crmin(J, 12) = 3
-        Cw(J, 13) = 4 : Cphidef(J, 13) = 0.4 : Crdef(J, 13) = 0.6 : Cndef(J, 13) = 0.03 : Chdef(J, 13) = 1.8 : Phidef(J, 13) = 0.85
+        Cw(J, 13) = 4 : Crdef(J, 13) = 0.4 : Cndef(J, 13) = 0.6 : Chdef(J, 13) = 0.03 : Omegadef(J, 13) = 1.8 : Phidef(J, 13) = 0.85
         PhiCan(J, 13) = 0.7 : Crmin(J, 13) = 2
-        Cw(J, 14) = 13 : Cphidef(J, 14) = 0.32 : Crdef(J, 14) = 0.1 : Cndef(J, 14) = 0.01 : Chdef(J, 14) = 1.8 : Phidef(J, 14) = 0.85
+        Cw(J, 14) = 13 : Crdef(J, 14) = 0.32 : Cndef(J, 14) = 0.1 : Chdef(J, 14) = 0.01 : Omegadef(J, 14) = 1.8 : Phidef(J, 14) = 0.85
         PhiCan(J, 14) = 0.7 : Crmin(J, 14) = 1
-        Cw(J, 15) = 2 : Cphidef(J, 15) = 0.11 : Crdef(J, 15) = 0.37 : Cndef(J, 15) = 0.01 : Chdef(J, 15) = 2 : Phidef(J, 15) = 0.75
+        Cw(J, 15) = 2 : Crdef(J, 15) = 0.11 : Cndef(J, 15) = 0.37 : Chdef(J, 15) = 0.01 : Omegadef(J, 15) = 2 : Phidef(J, 15) = 0.75
         PhiCan(J, 15) = 0.65 : Crmin(J, 15) = 1
-        Cw(J, 16) = 13 : Cphidef(J, 16) = 0.47 : Crdef(J, 16) = 0.25 : Cndef(J, 16) = 0.04 : Chdef(J, 16) = 1.9 : Phidef(J, 16) = 0.8
+        Cw(J, 16) = 13 : Crdef(J, 16) = 0.47 : Cndef(J, 16) = 0.25 : Chdef(J, 16) = 0.04 : Omegadef(J, 16) = 1.9 : Phidef(J, 16) = 0.8
         PhiCan(J, 16) = 0.65 : Crmin(J, 16) = 1
 
         ' Style 3: cases 7, 8, 15 and 16 stay zero in both branches, so they always fall back. The
@@ -168,61 +168,61 @@ Partial Friend Class Section
         If IsSpec2001(Param.Spec) = True Or IsSpec2004(Param.Spec) = True Then
 
             Notation3 = "NAS Eq. C3.4.1-1"
-            Cw(J, 1) = 10 : Cphidef(J, 1) = 0.14 : Crdef(J, 1) = 0.28 : Cndef(J, 1) = 0.001 : Chdef(J, 1) = 2 : Phidef(J, 1) = 0.75
+            Cw(J, 1) = 10 : Crdef(J, 1) = 0.14 : Cndef(J, 1) = 0.28 : Chdef(J, 1) = 0.001 : Omegadef(J, 1) = 2 : Phidef(J, 1) = 0.75
             PhiCan(J, 1) = 0.6 : Crmin(J, 1) = 5
-            Cw(J, 2) = 20 : Cphidef(J, 2) = 0.15 : Crdef(J, 2) = 0.05 : Cndef(J, 2) = 0.003 : Chdef(J, 2) = 1.65 : Phidef(J, 2) = 0.9
+            Cw(J, 2) = 20 : Crdef(J, 2) = 0.15 : Cndef(J, 2) = 0.05 : Chdef(J, 2) = 0.003 : Omegadef(J, 2) = 1.65 : Phidef(J, 2) = 0.9
             PhiCan(J, 2) = 0.8 : Crmin(J, 2) = 5
-            Cw(J, 3) = 15.5 : Cphidef(J, 3) = 0.09 : Crdef(J, 3) = 0.08 : Cndef(J, 3) = 0.04 : Chdef(J, 3) = 2 : Phidef(J, 3) = 0.75
+            Cw(J, 3) = 15.5 : Crdef(J, 3) = 0.09 : Cndef(J, 3) = 0.08 : Chdef(J, 3) = 0.04 : Omegadef(J, 3) = 2 : Phidef(J, 3) = 0.75
             PhiCan(J, 3) = 0.65 : Crmin(J, 3) = 3
-            Cw(J, 4) = 36 : Cphidef(J, 4) = 0.14 : Crdef(J, 4) = 0.08 : Cndef(J, 4) = 0.04 : Chdef(J, 4) = 2 : Phidef(J, 4) = 0.75
+            Cw(J, 4) = 36 : Crdef(J, 4) = 0.14 : Cndef(J, 4) = 0.08 : Chdef(J, 4) = 0.04 : Omegadef(J, 4) = 2 : Phidef(J, 4) = 0.75
             PhiCan(J, 4) = 0.65 : Crmin(J, 4) = 3
-            Cw(J, 5) = 10 : Cphidef(J, 5) = 0.14 : Crdef(J, 5) = 0.28 : Cndef(J, 5) = 0.001 : Chdef(J, 5) = 2 : Phidef(J, 5) = 0.75
+            Cw(J, 5) = 10 : Crdef(J, 5) = 0.14 : Cndef(J, 5) = 0.28 : Chdef(J, 5) = 0.001 : Omegadef(J, 5) = 2 : Phidef(J, 5) = 0.75
             PhiCan(J, 5) = 0.6 : Crmin(J, 5) = 5
-            Cw(J, 6) = 20.5 : Cphidef(J, 6) = 0.17 : Crdef(J, 6) = 0.11 : Cndef(J, 6) = 0.001 : Chdef(J, 6) = 1.75
+            Cw(J, 6) = 20.5 : Crdef(J, 6) = 0.17 : Cndef(J, 6) = 0.11 : Chdef(J, 6) = 0.001 : Omegadef(J, 6) = 1.75
             Phidef(J, 6) = 0.85 : PhiCan(J, 6) = 0.75 : Crmin(J, 6) = 3
-            Cw(J, 9) = 10 : Cphidef(J, 9) = 0.14 : Crdef(J, 9) = 0.28 : Cndef(J, 9) = 0.001 : Chdef(J, 9) = 2 : Phidef(J, 9) = 0.75
+            Cw(J, 9) = 10 : Crdef(J, 9) = 0.14 : Cndef(J, 9) = 0.28 : Chdef(J, 9) = 0.001 : Omegadef(J, 9) = 2 : Phidef(J, 9) = 0.75
             PhiCan(J, 9) = 0.6 : Crmin(J, 9) = 5
-            Cw(J, 10) = 20.5 : Cphidef(J, 10) = 0.17 : Crdef(J, 10) = 0.11 : Cndef(J, 10) = 0.001 : Chdef(J, 10) = 1.75
+            Cw(J, 10) = 20.5 : Crdef(J, 10) = 0.17 : Cndef(J, 10) = 0.11 : Chdef(J, 10) = 0.001 : Omegadef(J, 10) = 1.75
             Phidef(J, 10) = 0.85 : PhiCan(J, 10) = 0.75 : Crmin(J, 10) = 3
-            Cw(J, 11) = 15.5 : Cphidef(J, 11) = 0.09 : Crdef(J, 11) = 0.08 : Cndef(J, 11) = 0.04 : Chdef(J, 11) = 2 : Phidef(J, 11) = 0.75
+            Cw(J, 11) = 15.5 : Crdef(J, 11) = 0.09 : Cndef(J, 11) = 0.08 : Chdef(J, 11) = 0.04 : Omegadef(J, 11) = 2 : Phidef(J, 11) = 0.75
             PhiCan(J, 11) = 0.65 : Crmin(J, 11) = 3
-            Cw(J, 12) = 36 : Cphidef(J, 12) = 0.14 : Crdef(J, 12) = 0.08 : Cndef(J, 12) = 0.04 : Chdef(J, 12) = 2 : Phidef(J, 12) = 0.75
+            Cw(J, 12) = 36 : Crdef(J, 12) = 0.14 : Cndef(J, 12) = 0.08 : Chdef(J, 12) = 0.04 : Omegadef(J, 12) = 2 : Phidef(J, 12) = 0.75
             PhiCan(J, 12) = 0.65 : Crmin(J, 12) = 3
-            Cw(J, 13) = 10 : Cphidef(J, 13) = 0.14 : Crdef(J, 13) = 0.28 : Cndef(J, 13) = 0.001 : Chdef(J, 13) = 2 : Phidef(J, 13) = 0.75
+            Cw(J, 13) = 10 : Crdef(J, 13) = 0.14 : Cndef(J, 13) = 0.28 : Chdef(J, 13) = 0.001 : Omegadef(J, 13) = 2 : Phidef(J, 13) = 0.75
             PhiCan(J, 13) = 0.6 : Crmin(J, 13) = 5
-            Cw(J, 14) = 20.5 : Cphidef(J, 14) = 0.17 : Crdef(J, 14) = 0.11 : Cndef(J, 14) = 0.001 : Chdef(J, 14) = 1.75
+            Cw(J, 14) = 20.5 : Crdef(J, 14) = 0.17 : Cndef(J, 14) = 0.11 : Chdef(J, 14) = 0.001 : Omegadef(J, 14) = 1.75
             Phidef(J, 14) = 0.85 : PhiCan(J, 14) = 0.75 : Crmin(J, 14) = 3
         Else
             Notation3 = "NAS Eq. C3.4.1-1"
             If SpecYear(Param.Spec) >= 2016 Then Notation3 = "NAS Eq. G5-1"
 
-            Cw(J, 1) = 10 : Cphidef(J, 1) = 0.14 : Crdef(J, 1) = 0.28 : Cndef(J, 1) = 0.001 : Chdef(J, 1) = 2 : Phidef(J, 1) = 0.75
+            Cw(J, 1) = 10 : Crdef(J, 1) = 0.14 : Cndef(J, 1) = 0.28 : Chdef(J, 1) = 0.001 : Omegadef(J, 1) = 2 : Phidef(J, 1) = 0.75
             PhiCan(J, 1) = 0.6 : Crmin(J, 1) = 5
 
-            Cw(J, 2) = 20.5 : Cphidef(J, 2) = 0.17 : Crdef(J, 2) = 0.11 : Cndef(J, 2) = 0.001 : Chdef(J, 2) = 1.75
+            Cw(J, 2) = 20.5 : Crdef(J, 2) = 0.17 : Cndef(J, 2) = 0.11 : Chdef(J, 2) = 0.001 : Omegadef(J, 2) = 1.75
             Phidef(J, 2) = 0.85 : PhiCan(J, 2) = 0.75 : Crmin(J, 2) = 5
 
-            Cw(J, 3) = 15.5 : Cphidef(J, 3) = 0.09 : Crdef(J, 3) = 0.08 : Cndef(J, 3) = 0.04 : Chdef(J, 3) = 2 : Phidef(J, 3) = 0.75
+            Cw(J, 3) = 15.5 : Crdef(J, 3) = 0.09 : Cndef(J, 3) = 0.08 : Chdef(J, 3) = 0.04 : Omegadef(J, 3) = 2 : Phidef(J, 3) = 0.75
             PhiCan(J, 3) = 0.65 : Crmin(J, 3) = 3
-            Cw(J, 4) = 36 : Cphidef(J, 4) = 0.14 : Crdef(J, 4) = 0.08 : Cndef(J, 4) = 0.04 : Chdef(J, 4) = 2 : Phidef(J, 4) = 0.75
+            Cw(J, 4) = 36 : Crdef(J, 4) = 0.14 : Cndef(J, 4) = 0.08 : Chdef(J, 4) = 0.04 : Omegadef(J, 4) = 2 : Phidef(J, 4) = 0.75
             PhiCan(J, 4) = 0.65 : Crmin(J, 4) = 3
-            Cw(J, 5) = 10 : Cphidef(J, 5) = 0.14 : Crdef(J, 5) = 0.28 : Cndef(J, 5) = 0.001 : Chdef(J, 5) = 2 : Phidef(J, 5) = 0.75
+            Cw(J, 5) = 10 : Crdef(J, 5) = 0.14 : Cndef(J, 5) = 0.28 : Chdef(J, 5) = 0.001 : Omegadef(J, 5) = 2 : Phidef(J, 5) = 0.75
             PhiCan(J, 5) = 0.6 : Crmin(J, 5) = 5
-            Cw(J, 6) = 20.5 : Cphidef(J, 6) = 0.17 : Crdef(J, 6) = 0.11 : Cndef(J, 6) = 0.001 : Chdef(J, 6) = 1.75
+            Cw(J, 6) = 20.5 : Crdef(J, 6) = 0.17 : Cndef(J, 6) = 0.11 : Chdef(J, 6) = 0.001 : Omegadef(J, 6) = 1.75
             Phidef(J, 6) = 0.85 : PhiCan(J, 6) = 0.75 : Crmin(J, 6) = 3
 
-            Cw(J, 9) = 10 : Cphidef(J, 9) = 0.14 : Crdef(J, 9) = 0.28 : Cndef(J, 9) = 0.001 : Chdef(J, 9) = 2 : Phidef(J, 9) = 0.75
+            Cw(J, 9) = 10 : Crdef(J, 9) = 0.14 : Cndef(J, 9) = 0.28 : Chdef(J, 9) = 0.001 : Omegadef(J, 9) = 2 : Phidef(J, 9) = 0.75
             PhiCan(J, 9) = 0.6 : Crmin(J, 9) = 5
-            Cw(J, 10) = 20.5 : Cphidef(J, 10) = 0.17 : Crdef(J, 10) = 0.11 : Cndef(J, 10) = 0.001 : Chdef(J, 10) = 1.75
+            Cw(J, 10) = 20.5 : Crdef(J, 10) = 0.17 : Cndef(J, 10) = 0.11 : Chdef(J, 10) = 0.001 : Omegadef(J, 10) = 1.75
             Phidef(J, 10) = 0.85 : PhiCan(J, 10) = 0.75 : Crmin(J, 10) = 3
-            Cw(J, 11) = 15.5 : Cphidef(J, 11) = 0.09 : Crdef(J, 11) = 0.08 : Cndef(J, 11) = 0.04 : Chdef(J, 11) = 2 : Phidef(J, 11) = 0.75
+            Cw(J, 11) = 15.5 : Crdef(J, 11) = 0.09 : Cndef(J, 11) = 0.08 : Chdef(J, 11) = 0.04 : Omegadef(J, 11) = 2 : Phidef(J, 11) = 0.75
             PhiCan(J, 11) = 0.65 : Crmin(J, 11) = 3
-            Cw(J, 12) = 36 : Cphidef(J, 12) = 0.14 : Crdef(J, 12) = 0.08 : Cndef(J, 12) = 0.04 : Chdef(J, 12) = 2 : Phidef(J, 12) = 0.75
+            Cw(J, 12) = 36 : Crdef(J, 12) = 0.14 : Cndef(J, 12) = 0.08 : Chdef(J, 12) = 0.04 : Omegadef(J, 12) = 2 : Phidef(J, 12) = 0.75
             PhiCan(J, 12) = 0.65 : Crmin(J, 12) = 3
 
-            Cw(J, 13) = 10 : Cphidef(J, 13) = 0.14 : Crdef(J, 13) = 0.28 : Cndef(J, 13) = 0.001 : Chdef(J, 13) = 2 : Phidef(J, 13) = 0.75
+            Cw(J, 13) = 10 : Crdef(J, 13) = 0.14 : Cndef(J, 13) = 0.28 : Chdef(J, 13) = 0.001 : Omegadef(J, 13) = 2 : Phidef(J, 13) = 0.75
             PhiCan(J, 13) = 0.6 : Crmin(J, 13) = 5
-            Cw(J, 14) = 20.5 : Cphidef(J, 14) = 0.17 : Crdef(J, 14) = 0.11 : Cndef(J, 14) = 0.001 : Chdef(J, 14) = 1.75
+            Cw(J, 14) = 20.5 : Crdef(J, 14) = 0.17 : Cndef(J, 14) = 0.11 : Chdef(J, 14) = 0.001 : Omegadef(J, 14) = 1.75
             Phidef(J, 14) = 0.85 : PhiCan(J, 14) = 0.75 : Crmin(J, 14) = 3
 
         End If
@@ -230,159 +230,159 @@ Partial Friend Class Section
         ' Style 6: the branches differ only in the R/t limit of case 2 (5 against 5.5).
         J = 6
         If IsSpec2001(Param.Spec) = True Or IsSpec2004(Param.Spec) = True Then
-            Cw(J, 1) = 4 : Cphidef(J, 1) = 0.14 : Crdef(J, 1) = 0.35 : Cndef(J, 1) = 0.02 : Chdef(J, 1) = 1.75 : Phidef(J, 1) = 0.85
+            Cw(J, 1) = 4 : Crdef(J, 1) = 0.14 : Cndef(J, 1) = 0.35 : Chdef(J, 1) = 0.02 : Omegadef(J, 1) = 1.75 : Phidef(J, 1) = 0.85
             PhiCan(J, 1) = 0.75 : Crmin(J, 1) = 9
-            Cw(J, 2) = 13 : Cphidef(J, 2) = 0.23 : Crdef(J, 2) = 0.14 : Cndef(J, 2) = 0.01 : Chdef(J, 2) = 1.65 : Phidef(J, 2) = 0.9
+            Cw(J, 2) = 13 : Crdef(J, 2) = 0.23 : Cndef(J, 2) = 0.14 : Chdef(J, 2) = 0.01 : Omegadef(J, 2) = 1.65 : Phidef(J, 2) = 0.9
             PhiCan(J, 2) = 0.8 : Crmin(J, 2) = 5
-            Cw(J, 3) = 9 : Cphidef(J, 3) = 0.05 : Crdef(J, 3) = 0.16 : Cndef(J, 3) = 0.052 : Chdef(J, 3) = 1.75 : Phidef(J, 3) = 0.85
+            Cw(J, 3) = 9 : Crdef(J, 3) = 0.05 : Cndef(J, 3) = 0.16 : Chdef(J, 3) = 0.052 : Omegadef(J, 3) = 1.75 : Phidef(J, 3) = 0.85
             PhiCan(J, 3) = 0.75 : Crmin(J, 3) = 12
-            Cw(J, 4) = 24 : Cphidef(J, 4) = 0.07 : Crdef(J, 4) = 0.07 : Cndef(J, 4) = 0.04 : Chdef(J, 4) = 1.85 : Phidef(J, 4) = 0.8
+            Cw(J, 4) = 24 : Crdef(J, 4) = 0.07 : Cndef(J, 4) = 0.07 : Chdef(J, 4) = 0.04 : Omegadef(J, 4) = 1.85 : Phidef(J, 4) = 0.8
             PhiCan(J, 4) = 0.7 : Crmin(J, 4) = 12
-            Cw(J, 5) = 4 : Cphidef(J, 5) = 0.4 : Crdef(J, 5) = 0.6 : Cndef(J, 5) = 0.03 : Chdef(J, 5) = 1.8 : Phidef(J, 5) = 0.85
+            Cw(J, 5) = 4 : Crdef(J, 5) = 0.4 : Cndef(J, 5) = 0.6 : Chdef(J, 5) = 0.03 : Omegadef(J, 5) = 1.8 : Phidef(J, 5) = 0.85
             PhiCan(J, 5) = 0.7 : Crmin(J, 5) = 2
-            Cw(J, 6) = 13 : Cphidef(J, 6) = 0.32 : Crdef(J, 6) = 0.1 : Cndef(J, 6) = 0.01 : Chdef(J, 6) = 1.8 : Phidef(J, 6) = 0.85
+            Cw(J, 6) = 13 : Crdef(J, 6) = 0.32 : Cndef(J, 6) = 0.1 : Chdef(J, 6) = 0.01 : Omegadef(J, 6) = 1.8 : Phidef(J, 6) = 0.85
             PhiCan(J, 6) = 0.7 : Crmin(J, 6) = 1
-            Cw(J, 7) = 2 : Cphidef(J, 7) = 0.11 : Crdef(J, 7) = 0.37 : Cndef(J, 7) = 0.01 : Chdef(J, 7) = 2 : Phidef(J, 7) = 0.75
+            Cw(J, 7) = 2 : Crdef(J, 7) = 0.11 : Cndef(J, 7) = 0.37 : Chdef(J, 7) = 0.01 : Omegadef(J, 7) = 2 : Phidef(J, 7) = 0.75
             PhiCan(J, 7) = 0.65 : Crmin(J, 7) = 1
-            Cw(J, 8) = 13 : Cphidef(J, 8) = 0.47 : Crdef(J, 8) = 0.25 : Cndef(J, 8) = 0.04 : Chdef(J, 8) = 1.9 : Phidef(J, 8) = 0.8
+            Cw(J, 8) = 13 : Crdef(J, 8) = 0.47 : Cndef(J, 8) = 0.25 : Chdef(J, 8) = 0.04 : Omegadef(J, 8) = 1.9 : Phidef(J, 8) = 0.8
             PhiCan(J, 8) = 0.65 : Crmin(J, 8) = 1
-            Cw(J, 9) = 5 : Cphidef(J, 9) = 0.09 : Crdef(J, 9) = 0.02 : Cndef(J, 9) = 0.001 : Chdef(J, 9) = 1.8 : Phidef(J, 9) = 0.85
+            Cw(J, 9) = 5 : Crdef(J, 9) = 0.09 : Cndef(J, 9) = 0.02 : Chdef(J, 9) = 0.001 : Omegadef(J, 9) = 1.8 : Phidef(J, 9) = 0.85
             PhiCan(J, 9) = 0.75 : Crmin(J, 9) = 5
-            Cw(J, 10) = 13 : Cphidef(J, 10) = 0.23 : Crdef(J, 10) = 0.14 : Cndef(J, 10) = 0.01 : Chdef(J, 10) = 1.65 : Phidef(J, 10) = 0.9
+            Cw(J, 10) = 13 : Crdef(J, 10) = 0.23 : Cndef(J, 10) = 0.14 : Chdef(J, 10) = 0.01 : Omegadef(J, 10) = 1.65 : Phidef(J, 10) = 0.9
             PhiCan(J, 10) = 0.8 : Crmin(J, 10) = 5
-            Cw(J, 11) = 13 : Cphidef(J, 11) = 0.32 : Crdef(J, 11) = 0.05 : Cndef(J, 11) = 0.04 : Chdef(J, 11) = 1.65 : Phidef(J, 11) = 0.9
+            Cw(J, 11) = 13 : Crdef(J, 11) = 0.32 : Cndef(J, 11) = 0.05 : Chdef(J, 11) = 0.04 : Omegadef(J, 11) = 1.65 : Phidef(J, 11) = 0.9
             PhiCan(J, 11) = 0.8 : Crmin(J, 11) = 3
-            Cw(J, 12) = 24 : Cphidef(J, 12) = 0.52 : Crdef(J, 12) = 0.15 : Cndef(J, 12) = 0.001 : Chdef(J, 12) = 1.9 : Phidef(J, 12) = 0.8
+            Cw(J, 12) = 24 : Crdef(J, 12) = 0.52 : Cndef(J, 12) = 0.15 : Chdef(J, 12) = 0.001 : Omegadef(J, 12) = 1.9 : Phidef(J, 12) = 0.8
             PhiCan(J, 12) = 0.65 : Crmin(J, 12) = 3
-            Cw(J, 13) = 4 : Cphidef(J, 13) = 0.4 : Crdef(J, 13) = 0.6 : Cndef(J, 13) = 0.03 : Chdef(J, 13) = 1.8 : Phidef(J, 13) = 0.85
+            Cw(J, 13) = 4 : Crdef(J, 13) = 0.4 : Cndef(J, 13) = 0.6 : Chdef(J, 13) = 0.03 : Omegadef(J, 13) = 1.8 : Phidef(J, 13) = 0.85
             PhiCan(J, 13) = 0.7 : Crmin(J, 13) = 2
-            Cw(J, 14) = 13 : Cphidef(J, 14) = 0.32 : Crdef(J, 14) = 0.1 : Cndef(J, 14) = 0.01 : Chdef(J, 14) = 1.8 : Phidef(J, 14) = 0.85
+            Cw(J, 14) = 13 : Crdef(J, 14) = 0.32 : Cndef(J, 14) = 0.1 : Chdef(J, 14) = 0.01 : Omegadef(J, 14) = 1.8 : Phidef(J, 14) = 0.85
             PhiCan(J, 14) = 0.7 : Crmin(J, 14) = 1
-            Cw(J, 15) = 2 : Cphidef(J, 15) = 0.11 : Crdef(J, 15) = 0.37 : Cndef(J, 15) = 0.01 : Chdef(J, 15) = 2 : Phidef(J, 15) = 0.75
+            Cw(J, 15) = 2 : Crdef(J, 15) = 0.11 : Cndef(J, 15) = 0.37 : Chdef(J, 15) = 0.01 : Omegadef(J, 15) = 2 : Phidef(J, 15) = 0.75
             PhiCan(J, 15) = 0.65 : Crmin(J, 15) = 1
-            Cw(J, 16) = 13 : Cphidef(J, 16) = 0.47 : Crdef(J, 16) = 0.25 : Cndef(J, 16) = 0.04 : Chdef(J, 16) = 1.9 : Phidef(J, 16) = 0.8
+            Cw(J, 16) = 13 : Crdef(J, 16) = 0.47 : Cndef(J, 16) = 0.25 : Chdef(J, 16) = 0.04 : Omegadef(J, 16) = 1.9 : Phidef(J, 16) = 0.8
             PhiCan(J, 16) = 0.65 : Crmin(J, 16) = 1
         Else
-            Cw(J, 1) = 4 : Cphidef(J, 1) = 0.14 : Crdef(J, 1) = 0.35 : Cndef(J, 1) = 0.02 : Chdef(J, 1) = 1.75 : Phidef(J, 1) = 0.85
+            Cw(J, 1) = 4 : Crdef(J, 1) = 0.14 : Cndef(J, 1) = 0.35 : Chdef(J, 1) = 0.02 : Omegadef(J, 1) = 1.75 : Phidef(J, 1) = 0.85
             PhiCan(J, 1) = 0.75 : Crmin(J, 1) = 9
-            Cw(J, 2) = 13 : Cphidef(J, 2) = 0.23 : Crdef(J, 2) = 0.14 : Cndef(J, 2) = 0.01 : Chdef(J, 2) = 1.65 : Phidef(J, 2) = 0.9
+            Cw(J, 2) = 13 : Crdef(J, 2) = 0.23 : Cndef(J, 2) = 0.14 : Chdef(J, 2) = 0.01 : Omegadef(J, 2) = 1.65 : Phidef(J, 2) = 0.9
             PhiCan(J, 2) = 0.8 : Crmin(J, 2) = 5.5
-            Cw(J, 3) = 9 : Cphidef(J, 3) = 0.05 : Crdef(J, 3) = 0.16 : Cndef(J, 3) = 0.052 : Chdef(J, 3) = 1.75 : Phidef(J, 3) = 0.85
+            Cw(J, 3) = 9 : Crdef(J, 3) = 0.05 : Cndef(J, 3) = 0.16 : Chdef(J, 3) = 0.052 : Omegadef(J, 3) = 1.75 : Phidef(J, 3) = 0.85
             PhiCan(J, 3) = 0.75 : Crmin(J, 3) = 12
-            Cw(J, 4) = 24 : Cphidef(J, 4) = 0.07 : Crdef(J, 4) = 0.07 : Cndef(J, 4) = 0.04 : Chdef(J, 4) = 1.85 : Phidef(J, 4) = 0.8
+            Cw(J, 4) = 24 : Crdef(J, 4) = 0.07 : Cndef(J, 4) = 0.07 : Chdef(J, 4) = 0.04 : Omegadef(J, 4) = 1.85 : Phidef(J, 4) = 0.8
             PhiCan(J, 4) = 0.7 : Crmin(J, 4) = 12
-            Cw(J, 5) = 4 : Cphidef(J, 5) = 0.4 : Crdef(J, 5) = 0.6 : Cndef(J, 5) = 0.03 : Chdef(J, 5) = 1.8 : Phidef(J, 5) = 0.85
+            Cw(J, 5) = 4 : Crdef(J, 5) = 0.4 : Cndef(J, 5) = 0.6 : Chdef(J, 5) = 0.03 : Omegadef(J, 5) = 1.8 : Phidef(J, 5) = 0.85
             PhiCan(J, 5) = 0.7 : Crmin(J, 5) = 2
-            Cw(J, 6) = 13 : Cphidef(J, 6) = 0.32 : Crdef(J, 6) = 0.1 : Cndef(J, 6) = 0.01 : Chdef(J, 6) = 1.8 : Phidef(J, 6) = 0.85
+            Cw(J, 6) = 13 : Crdef(J, 6) = 0.32 : Cndef(J, 6) = 0.1 : Chdef(J, 6) = 0.01 : Omegadef(J, 6) = 1.8 : Phidef(J, 6) = 0.85
             PhiCan(J, 6) = 0.7 : Crmin(J, 6) = 1
-            Cw(J, 7) = 2 : Cphidef(J, 7) = 0.11 : Crdef(J, 7) = 0.37 : Cndef(J, 7) = 0.01 : Chdef(J, 7) = 2 : Phidef(J, 7) = 0.75
+            Cw(J, 7) = 2 : Crdef(J, 7) = 0.11 : Cndef(J, 7) = 0.37 : Chdef(J, 7) = 0.01 : Omegadef(J, 7) = 2 : Phidef(J, 7) = 0.75
             PhiCan(J, 7) = 0.65 : Crmin(J, 7) = 1
-            Cw(J, 8) = 13 : Cphidef(J, 8) = 0.47 : Crdef(J, 8) = 0.25 : Cndef(J, 8) = 0.04 : Chdef(J, 8) = 1.9 : Phidef(J, 8) = 0.8
+            Cw(J, 8) = 13 : Crdef(J, 8) = 0.47 : Cndef(J, 8) = 0.25 : Chdef(J, 8) = 0.04 : Omegadef(J, 8) = 1.9 : Phidef(J, 8) = 0.8
             PhiCan(J, 8) = 0.65 : Crmin(J, 8) = 1
-            Cw(J, 9) = 5 : Cphidef(J, 9) = 0.09 : Crdef(J, 9) = 0.02 : Cndef(J, 9) = 0.001 : Chdef(J, 9) = 1.8 : Phidef(J, 9) = 0.85
+            Cw(J, 9) = 5 : Crdef(J, 9) = 0.09 : Cndef(J, 9) = 0.02 : Chdef(J, 9) = 0.001 : Omegadef(J, 9) = 1.8 : Phidef(J, 9) = 0.85
             PhiCan(J, 9) = 0.75 : Crmin(J, 9) = 5
-            Cw(J, 10) = 13 : Cphidef(J, 10) = 0.23 : Crdef(J, 10) = 0.14 : Cndef(J, 10) = 0.01 : Chdef(J, 10) = 1.65 : Phidef(J, 10) = 0.9
+            Cw(J, 10) = 13 : Crdef(J, 10) = 0.23 : Cndef(J, 10) = 0.14 : Chdef(J, 10) = 0.01 : Omegadef(J, 10) = 1.65 : Phidef(J, 10) = 0.9
             PhiCan(J, 10) = 0.8 : Crmin(J, 10) = 5
-            Cw(J, 11) = 13 : Cphidef(J, 11) = 0.32 : Crdef(J, 11) = 0.05 : Cndef(J, 11) = 0.04 : Chdef(J, 11) = 1.65 : Phidef(J, 11) = 0.9
+            Cw(J, 11) = 13 : Crdef(J, 11) = 0.32 : Cndef(J, 11) = 0.05 : Chdef(J, 11) = 0.04 : Omegadef(J, 11) = 1.65 : Phidef(J, 11) = 0.9
             PhiCan(J, 11) = 0.8 : Crmin(J, 11) = 3
-            Cw(J, 12) = 24 : Cphidef(J, 12) = 0.52 : Crdef(J, 12) = 0.15 : Cndef(J, 12) = 0.001 : Chdef(J, 12) = 1.9 : Phidef(J, 12) = 0.8
+            Cw(J, 12) = 24 : Crdef(J, 12) = 0.52 : Cndef(J, 12) = 0.15 : Chdef(J, 12) = 0.001 : Omegadef(J, 12) = 1.9 : Phidef(J, 12) = 0.8
             PhiCan(J, 12) = 0.65 : Crmin(J, 12) = 3
-            Cw(J, 13) = 4 : Cphidef(J, 13) = 0.4 : Crdef(J, 13) = 0.6 : Cndef(J, 13) = 0.03 : Chdef(J, 13) = 1.8 : Phidef(J, 13) = 0.85
+            Cw(J, 13) = 4 : Crdef(J, 13) = 0.4 : Cndef(J, 13) = 0.6 : Chdef(J, 13) = 0.03 : Omegadef(J, 13) = 1.8 : Phidef(J, 13) = 0.85
             PhiCan(J, 13) = 0.7 : Crmin(J, 13) = 2
-            Cw(J, 14) = 13 : Cphidef(J, 14) = 0.32 : Crdef(J, 14) = 0.1 : Cndef(J, 14) = 0.01 : Chdef(J, 14) = 1.8 : Phidef(J, 14) = 0.85
+            Cw(J, 14) = 13 : Crdef(J, 14) = 0.32 : Cndef(J, 14) = 0.1 : Chdef(J, 14) = 0.01 : Omegadef(J, 14) = 1.8 : Phidef(J, 14) = 0.85
             PhiCan(J, 14) = 0.7 : Crmin(J, 14) = 1
-            Cw(J, 15) = 2 : Cphidef(J, 15) = 0.11 : Crdef(J, 15) = 0.37 : Cndef(J, 15) = 0.01 : Chdef(J, 15) = 2 : Phidef(J, 15) = 0.75
+            Cw(J, 15) = 2 : Crdef(J, 15) = 0.11 : Cndef(J, 15) = 0.37 : Chdef(J, 15) = 0.01 : Omegadef(J, 15) = 2 : Phidef(J, 15) = 0.75
             PhiCan(J, 15) = 0.65 : Crmin(J, 15) = 1
-            Cw(J, 16) = 13 : Cphidef(J, 16) = 0.47 : Crdef(J, 16) = 0.25 : Cndef(J, 16) = 0.04 : Chdef(J, 16) = 1.9 : Phidef(J, 16) = 0.8
+            Cw(J, 16) = 13 : Crdef(J, 16) = 0.47 : Cndef(J, 16) = 0.25 : Chdef(J, 16) = 0.04 : Omegadef(J, 16) = 1.9 : Phidef(J, 16) = 0.8
             PhiCan(J, 16) = 0.65 : Crmin(J, 16) = 1
         End If
 
         J = 4
-        Cw(J, 1) = 4 : Cphidef(J, 1) = 0.14 : Crdef(J, 1) = 0.35 : Cndef(J, 1) = 0.02 : Chdef(J, 1) = 1.75 : Phidef(J, 1) = 0.85
+        Cw(J, 1) = 4 : Crdef(J, 1) = 0.14 : Cndef(J, 1) = 0.35 : Chdef(J, 1) = 0.02 : Omegadef(J, 1) = 1.75 : Phidef(J, 1) = 0.85
         PhiCan(J, 1) = 0.75 : Crmin(J, 1) = 9
-        Cw(J, 2) = 13 : Cphidef(J, 2) = 0.23 : Crdef(J, 2) = 0.14 : Cndef(J, 2) = 0.01 : Chdef(J, 2) = 1.65 : Phidef(J, 2) = 0.9
+        Cw(J, 2) = 13 : Crdef(J, 2) = 0.23 : Cndef(J, 2) = 0.14 : Chdef(J, 2) = 0.01 : Omegadef(J, 2) = 1.65 : Phidef(J, 2) = 0.9
         PhiCan(J, 2) = 0.8 : Crmin(J, 2) = 5
-        Cw(J, 3) = 9 : Cphidef(J, 3) = 0.05 : Crdef(J, 3) = 0.16 : Cndef(J, 3) = 0.052 : Chdef(J, 3) = 1.75 : Phidef(J, 3) = 0.85
+        Cw(J, 3) = 9 : Crdef(J, 3) = 0.05 : Cndef(J, 3) = 0.16 : Chdef(J, 3) = 0.052 : Omegadef(J, 3) = 1.75 : Phidef(J, 3) = 0.85
         PhiCan(J, 3) = 0.75 : Crmin(J, 3) = 12
-        Cw(J, 4) = 24 : Cphidef(J, 4) = 0.07 : Crdef(J, 4) = 0.07 : Cndef(J, 4) = 0.04 : Chdef(J, 4) = 1.85 : Phidef(J, 4) = 0.8
+        Cw(J, 4) = 24 : Crdef(J, 4) = 0.07 : Cndef(J, 4) = 0.07 : Chdef(J, 4) = 0.04 : Omegadef(J, 4) = 1.85 : Phidef(J, 4) = 0.8
         PhiCan(J, 4) = 0.7 : Crmin(J, 4) = 12
-        Cw(J, 5) = 4 : Cphidef(J, 5) = 0.4 : Crdef(J, 5) = 0.6 : Cndef(J, 5) = 0.03 : Chdef(J, 5) = 1.8 : Phidef(J, 5) = 0.85
+        Cw(J, 5) = 4 : Crdef(J, 5) = 0.4 : Cndef(J, 5) = 0.6 : Chdef(J, 5) = 0.03 : Omegadef(J, 5) = 1.8 : Phidef(J, 5) = 0.85
         PhiCan(J, 5) = 0.7 : Crmin(J, 5) = 2
-        Cw(J, 6) = 13 : Cphidef(J, 6) = 0.32 : Crdef(J, 6) = 0.1 : Cndef(J, 6) = 0.01 : Chdef(J, 6) = 1.8 : Phidef(J, 6) = 0.85
+        Cw(J, 6) = 13 : Crdef(J, 6) = 0.32 : Cndef(J, 6) = 0.1 : Chdef(J, 6) = 0.01 : Omegadef(J, 6) = 1.8 : Phidef(J, 6) = 0.85
         PhiCan(J, 6) = 0.7 : Crmin(J, 6) = 1
-        Cw(J, 7) = 2 : Cphidef(J, 7) = 0.11 : Crdef(J, 7) = 0.37 : Cndef(J, 7) = 0.01 : Chdef(J, 7) = 2 : Phidef(J, 7) = 0.75
+        Cw(J, 7) = 2 : Crdef(J, 7) = 0.11 : Cndef(J, 7) = 0.37 : Chdef(J, 7) = 0.01 : Omegadef(J, 7) = 2 : Phidef(J, 7) = 0.75
         PhiCan(J, 7) = 0.65 : Crmin(J, 7) = 1
-        Cw(J, 8) = 13 : Cphidef(J, 8) = 0.47 : Crdef(J, 8) = 0.25 : Cndef(J, 8) = 0.04 : Chdef(J, 8) = 1.9 : Phidef(J, 8) = 0.8
+        Cw(J, 8) = 13 : Crdef(J, 8) = 0.47 : Cndef(J, 8) = 0.25 : Chdef(J, 8) = 0.04 : Omegadef(J, 8) = 1.9 : Phidef(J, 8) = 0.8
         PhiCan(J, 8) = 0.65 : Crmin(J, 8) = 1
-        Cw(J, 9) = 5 : Cphidef(J, 9) = 0.09 : Crdef(J, 9) = 0.02 : Cndef(J, 9) = 0.001 : Chdef(J, 9) = 1.8 : Phidef(J, 9) = 0.85
+        Cw(J, 9) = 5 : Crdef(J, 9) = 0.09 : Cndef(J, 9) = 0.02 : Chdef(J, 9) = 0.001 : Omegadef(J, 9) = 1.8 : Phidef(J, 9) = 0.85
         PhiCan(J, 9) = 0.75 : Crmin(J, 9) = 5
-        Cw(J, 10) = 13 : Cphidef(J, 10) = 0.23 : Crdef(J, 10) = 0.14 : Cndef(J, 10) = 0.01 : Chdef(J, 10) = 1.65 : Phidef(J, 10) = 0.9
+        Cw(J, 10) = 13 : Crdef(J, 10) = 0.23 : Cndef(J, 10) = 0.14 : Chdef(J, 10) = 0.01 : Omegadef(J, 10) = 1.65 : Phidef(J, 10) = 0.9
         PhiCan(J, 10) = 0.8 : Crmin(J, 10) = 5
-        Cw(J, 11) = 13 : Cphidef(J, 11) = 0.32 : Crdef(J, 11) = 0.05 : Cndef(J, 11) = 0.04 : Chdef(J, 11) = 1.65 : Phidef(J, 11) = 0.9
+        Cw(J, 11) = 13 : Crdef(J, 11) = 0.32 : Cndef(J, 11) = 0.05 : Chdef(J, 11) = 0.04 : Omegadef(J, 11) = 1.65 : Phidef(J, 11) = 0.9
         PhiCan(J, 11) = 0.8 : Crmin(J, 11) = 3
-        Cw(J, 12) = 24 : Cphidef(J, 12) = 0.52 : Crdef(J, 12) = 0.15 : Cndef(J, 12) = 0.001 : Chdef(J, 12) = 1.9 : Phidef(J, 12) = 0.8
+        Cw(J, 12) = 24 : Crdef(J, 12) = 0.52 : Cndef(J, 12) = 0.15 : Chdef(J, 12) = 0.001 : Omegadef(J, 12) = 1.9 : Phidef(J, 12) = 0.8
         PhiCan(J, 12) = 0.65 : Crmin(J, 12) = 3
-        Cw(J, 13) = 4 : Cphidef(J, 13) = 0.4 : Crdef(J, 13) = 0.6 : Cndef(J, 13) = 0.03 : Chdef(J, 13) = 1.8 : Phidef(J, 13) = 0.85
+        Cw(J, 13) = 4 : Crdef(J, 13) = 0.4 : Cndef(J, 13) = 0.6 : Chdef(J, 13) = 0.03 : Omegadef(J, 13) = 1.8 : Phidef(J, 13) = 0.85
         PhiCan(J, 13) = 0.7 : Crmin(J, 13) = 2
-        Cw(J, 14) = 13 : Cphidef(J, 14) = 0.32 : Crdef(J, 14) = 0.1 : Cndef(J, 14) = 0.01 : Chdef(J, 14) = 1.8 : Phidef(J, 14) = 0.85
+        Cw(J, 14) = 13 : Crdef(J, 14) = 0.32 : Cndef(J, 14) = 0.1 : Chdef(J, 14) = 0.01 : Omegadef(J, 14) = 1.8 : Phidef(J, 14) = 0.85
         PhiCan(J, 14) = 0.7 : Crmin(J, 14) = 1
-        Cw(J, 15) = 2 : Cphidef(J, 15) = 0.11 : Crdef(J, 15) = 0.37 : Cndef(J, 15) = 0.01 : Chdef(J, 15) = 2 : Phidef(J, 15) = 0.75
+        Cw(J, 15) = 2 : Crdef(J, 15) = 0.11 : Cndef(J, 15) = 0.37 : Chdef(J, 15) = 0.01 : Omegadef(J, 15) = 2 : Phidef(J, 15) = 0.75
         PhiCan(J, 15) = 0.65 : Crmin(J, 15) = 1
-        Cw(J, 16) = 13 : Cphidef(J, 16) = 0.47 : Crdef(J, 16) = 0.25 : Cndef(J, 16) = 0.04 : Chdef(J, 16) = 1.9 : Phidef(J, 16) = 0.8
+        Cw(J, 16) = 13 : Crdef(J, 16) = 0.47 : Cndef(J, 16) = 0.25 : Chdef(J, 16) = 0.04 : Omegadef(J, 16) = 1.9 : Phidef(J, 16) = 0.8
         PhiCan(J, 16) = 0.65 : Crmin(J, 16) = 1
 
-        ' Style 7: cases 11, 12, 15 and 16 are never filled. The branches differ only in Chdef,
+        ' Style 7: cases 11, 12, 15 and 16 are never filled. The branches differ only in Omegadef,
         ' Phidef and PhiCan of cases 2, 6, 10 and 14.
         J = 7
         If IsSpec2001(Param.Spec) = True Or IsSpec2004(Param.Spec) = True Then
-            Cw(J, 1) = 4 : Cphidef(J, 1) = 0.25 : Crdef(J, 1) = 0.68 : Cndef(J, 1) = 0.04 : Chdef(J, 1) = 2 : Phidef(J, 1) = 0.75
+            Cw(J, 1) = 4 : Crdef(J, 1) = 0.25 : Cndef(J, 1) = 0.68 : Chdef(J, 1) = 0.04 : Omegadef(J, 1) = 2 : Phidef(J, 1) = 0.75
             PhiCan(J, 1) = 0.65 : Crmin(J, 1) = 5
-            Cw(J, 2) = 17 : Cphidef(J, 2) = 0.13 : Crdef(J, 2) = 0.13 : Cndef(J, 2) = 0.04 : Chdef(J, 2) = 1.9 : Phidef(J, 2) = 0.8
+            Cw(J, 2) = 17 : Crdef(J, 2) = 0.13 : Cndef(J, 2) = 0.13 : Chdef(J, 2) = 0.04 : Omegadef(J, 2) = 1.9 : Phidef(J, 2) = 0.8
             PhiCan(J, 2) = 0.7 : Crmin(J, 2) = 10
-            Cw(J, 3) = 9 : Cphidef(J, 3) = 0.1 : Crdef(J, 3) = 0.07 : Cndef(J, 3) = 0.03 : Chdef(J, 3) = 1.75 : Phidef(J, 3) = 0.85
+            Cw(J, 3) = 9 : Crdef(J, 3) = 0.1 : Cndef(J, 3) = 0.07 : Chdef(J, 3) = 0.03 : Omegadef(J, 3) = 1.75 : Phidef(J, 3) = 0.85
             PhiCan(J, 3) = 0.75 : Crmin(J, 3) = 10
-            Cw(J, 4) = 10 : Cphidef(J, 4) = 0.14 : Crdef(J, 4) = 0.22 : Cndef(J, 4) = 0.02 : Chdef(J, 4) = 1.8 : Phidef(J, 4) = 0.85
+            Cw(J, 4) = 10 : Crdef(J, 4) = 0.14 : Cndef(J, 4) = 0.22 : Chdef(J, 4) = 0.02 : Omegadef(J, 4) = 1.8 : Phidef(J, 4) = 0.85
             PhiCan(J, 4) = 0.75 : Crmin(J, 4) = 10
-            Cw(J, 5) = 4 : Cphidef(J, 5) = 0.25 : Crdef(J, 5) = 0.68 : Cndef(J, 5) = 0.04 : Chdef(J, 5) = 2 : Phidef(J, 5) = 0.75
+            Cw(J, 5) = 4 : Crdef(J, 5) = 0.25 : Cndef(J, 5) = 0.68 : Chdef(J, 5) = 0.04 : Omegadef(J, 5) = 2 : Phidef(J, 5) = 0.75
             PhiCan(J, 5) = 0.65 : Crmin(J, 5) = 5
-            Cw(J, 6) = 17 : Cphidef(J, 6) = 0.13 : Crdef(J, 6) = 0.13 : Cndef(J, 6) = 0.04 : Chdef(J, 6) = 1.9 : Phidef(J, 6) = 0.8
+            Cw(J, 6) = 17 : Crdef(J, 6) = 0.13 : Cndef(J, 6) = 0.13 : Chdef(J, 6) = 0.04 : Omegadef(J, 6) = 1.9 : Phidef(J, 6) = 0.8
             PhiCan(J, 6) = 0.7 : Crmin(J, 6) = 10
-            Cw(J, 7) = 9 : Cphidef(J, 7) = 0.1 : Crdef(J, 7) = 0.07 : Cndef(J, 7) = 0.03 : Chdef(J, 7) = 1.75 : Phidef(J, 7) = 0.85
+            Cw(J, 7) = 9 : Crdef(J, 7) = 0.1 : Cndef(J, 7) = 0.07 : Chdef(J, 7) = 0.03 : Omegadef(J, 7) = 1.75 : Phidef(J, 7) = 0.85
             PhiCan(J, 7) = 0.75 : Crmin(J, 7) = 10
-            Cw(J, 8) = 10 : Cphidef(J, 8) = 0.14 : Crdef(J, 8) = 0.22 : Cndef(J, 8) = 0.02 : Chdef(J, 8) = 1.8 : Phidef(J, 8) = 0.85
+            Cw(J, 8) = 10 : Crdef(J, 8) = 0.14 : Cndef(J, 8) = 0.22 : Chdef(J, 8) = 0.02 : Omegadef(J, 8) = 1.8 : Phidef(J, 8) = 0.85
             PhiCan(J, 8) = 0.75 : Crmin(J, 8) = 10
-            Cw(J, 9) = 4 : Cphidef(J, 9) = 0.25 : Crdef(J, 9) = 0.68 : Cndef(J, 9) = 0.04 : Chdef(J, 9) = 2 : Phidef(J, 9) = 0.75
+            Cw(J, 9) = 4 : Crdef(J, 9) = 0.25 : Cndef(J, 9) = 0.68 : Chdef(J, 9) = 0.04 : Omegadef(J, 9) = 2 : Phidef(J, 9) = 0.75
             PhiCan(J, 9) = 0.65 : Crmin(J, 9) = 4
-            Cw(J, 10) = 17 : Cphidef(J, 10) = 0.13 : Crdef(J, 10) = 0.13 : Cndef(J, 10) = 0.04 : Chdef(J, 10) = 1.7 : Phidef(J, 10) = 0.9
+            Cw(J, 10) = 17 : Crdef(J, 10) = 0.13 : Cndef(J, 10) = 0.13 : Chdef(J, 10) = 0.04 : Omegadef(J, 10) = 1.7 : Phidef(J, 10) = 0.9
             PhiCan(J, 10) = 0.75 : Crmin(J, 10) = 4
-            Cw(J, 13) = 4 : Cphidef(J, 13) = 0.25 : Crdef(J, 13) = 0.68 : Cndef(J, 13) = 0.04 : Chdef(J, 13) = 2 : Phidef(J, 13) = 0.75
+            Cw(J, 13) = 4 : Crdef(J, 13) = 0.25 : Cndef(J, 13) = 0.68 : Chdef(J, 13) = 0.04 : Omegadef(J, 13) = 2 : Phidef(J, 13) = 0.75
             PhiCan(J, 13) = 0.65 : Crmin(J, 13) = 4
-            Cw(J, 14) = 17 : Cphidef(J, 14) = 0.13 : Crdef(J, 14) = 0.13 : Cndef(J, 14) = 0.04 : Chdef(J, 14) = 1.7 : Phidef(J, 14) = 0.9
+            Cw(J, 14) = 17 : Crdef(J, 14) = 0.13 : Cndef(J, 14) = 0.13 : Chdef(J, 14) = 0.04 : Omegadef(J, 14) = 1.7 : Phidef(J, 14) = 0.9
             PhiCan(J, 14) = 0.75 : Crmin(J, 14) = 4
         Else
-            Cw(J, 1) = 4 : Cphidef(J, 1) = 0.25 : Crdef(J, 1) = 0.68 : Cndef(J, 1) = 0.04 : Chdef(J, 1) = 2 : Phidef(J, 1) = 0.75
+            Cw(J, 1) = 4 : Crdef(J, 1) = 0.25 : Cndef(J, 1) = 0.68 : Chdef(J, 1) = 0.04 : Omegadef(J, 1) = 2 : Phidef(J, 1) = 0.75
             PhiCan(J, 1) = 0.65 : Crmin(J, 1) = 5
-            Cw(J, 2) = 17 : Cphidef(J, 2) = 0.13 : Crdef(J, 2) = 0.13 : Cndef(J, 2) = 0.04 : Chdef(J, 2) = 1.8 : Phidef(J, 2) = 0.85
+            Cw(J, 2) = 17 : Crdef(J, 2) = 0.13 : Cndef(J, 2) = 0.13 : Chdef(J, 2) = 0.04 : Omegadef(J, 2) = 1.8 : Phidef(J, 2) = 0.85
             PhiCan(J, 2) = 0.7 : Crmin(J, 2) = 10
-            Cw(J, 3) = 9 : Cphidef(J, 3) = 0.1 : Crdef(J, 3) = 0.07 : Cndef(J, 3) = 0.03 : Chdef(J, 3) = 1.75 : Phidef(J, 3) = 0.85
+            Cw(J, 3) = 9 : Crdef(J, 3) = 0.1 : Cndef(J, 3) = 0.07 : Chdef(J, 3) = 0.03 : Omegadef(J, 3) = 1.75 : Phidef(J, 3) = 0.85
             PhiCan(J, 3) = 0.75 : Crmin(J, 3) = 10
-            Cw(J, 4) = 10 : Cphidef(J, 4) = 0.14 : Crdef(J, 4) = 0.22 : Cndef(J, 4) = 0.02 : Chdef(J, 4) = 1.8 : Phidef(J, 4) = 0.85
+            Cw(J, 4) = 10 : Crdef(J, 4) = 0.14 : Cndef(J, 4) = 0.22 : Chdef(J, 4) = 0.02 : Omegadef(J, 4) = 1.8 : Phidef(J, 4) = 0.85
             PhiCan(J, 4) = 0.75 : Crmin(J, 4) = 10
-            Cw(J, 5) = 4 : Cphidef(J, 5) = 0.25 : Crdef(J, 5) = 0.68 : Cndef(J, 5) = 0.04 : Chdef(J, 5) = 2 : Phidef(J, 5) = 0.75
+            Cw(J, 5) = 4 : Crdef(J, 5) = 0.25 : Cndef(J, 5) = 0.68 : Chdef(J, 5) = 0.04 : Omegadef(J, 5) = 2 : Phidef(J, 5) = 0.75
             PhiCan(J, 5) = 0.65 : Crmin(J, 5) = 5
-            Cw(J, 6) = 17 : Cphidef(J, 6) = 0.13 : Crdef(J, 6) = 0.13 : Cndef(J, 6) = 0.04 : Chdef(J, 6) = 1.8 : Phidef(J, 6) = 0.85
+            Cw(J, 6) = 17 : Crdef(J, 6) = 0.13 : Cndef(J, 6) = 0.13 : Chdef(J, 6) = 0.04 : Omegadef(J, 6) = 1.8 : Phidef(J, 6) = 0.85
             PhiCan(J, 6) = 0.7 : Crmin(J, 6) = 10
-            Cw(J, 7) = 9 : Cphidef(J, 7) = 0.1 : Crdef(J, 7) = 0.07 : Cndef(J, 7) = 0.03 : Chdef(J, 7) = 1.75 : Phidef(J, 7) = 0.85
+            Cw(J, 7) = 9 : Crdef(J, 7) = 0.1 : Cndef(J, 7) = 0.07 : Chdef(J, 7) = 0.03 : Omegadef(J, 7) = 1.75 : Phidef(J, 7) = 0.85
             PhiCan(J, 7) = 0.75 : Crmin(J, 7) = 10
-            Cw(J, 8) = 10 : Cphidef(J, 8) = 0.14 : Crdef(J, 8) = 0.22 : Cndef(J, 8) = 0.02 : Chdef(J, 8) = 1.8 : Phidef(J, 8) = 0.85
+            Cw(J, 8) = 10 : Crdef(J, 8) = 0.14 : Cndef(J, 8) = 0.22 : Chdef(J, 8) = 0.02 : Omegadef(J, 8) = 1.8 : Phidef(J, 8) = 0.85
             PhiCan(J, 8) = 0.75 : Crmin(J, 8) = 10
-            Cw(J, 9) = 4 : Cphidef(J, 9) = 0.25 : Crdef(J, 9) = 0.68 : Cndef(J, 9) = 0.04 : Chdef(J, 9) = 2 : Phidef(J, 9) = 0.75
+            Cw(J, 9) = 4 : Crdef(J, 9) = 0.25 : Cndef(J, 9) = 0.68 : Chdef(J, 9) = 0.04 : Omegadef(J, 9) = 2 : Phidef(J, 9) = 0.75
             PhiCan(J, 9) = 0.65 : Crmin(J, 9) = 4
-            Cw(J, 10) = 17 : Cphidef(J, 10) = 0.13 : Crdef(J, 10) = 0.13 : Cndef(J, 10) = 0.04 : Chdef(J, 10) = 1.8 : Phidef(J, 10) = 0.85
+            Cw(J, 10) = 17 : Crdef(J, 10) = 0.13 : Cndef(J, 10) = 0.13 : Chdef(J, 10) = 0.04 : Omegadef(J, 10) = 1.8 : Phidef(J, 10) = 0.85
             PhiCan(J, 10) = 0.7 : Crmin(J, 10) = 4
-            Cw(J, 13) = 4 : Cphidef(J, 13) = 0.25 : Crdef(J, 13) = 0.68 : Cndef(J, 13) = 0.04 : Chdef(J, 13) = 2 : Phidef(J, 13) = 0.75
+            Cw(J, 13) = 4 : Crdef(J, 13) = 0.25 : Cndef(J, 13) = 0.68 : Chdef(J, 13) = 0.04 : Omegadef(J, 13) = 2 : Phidef(J, 13) = 0.75
             PhiCan(J, 13) = 0.65 : Crmin(J, 13) = 4
-            Cw(J, 14) = 17 : Cphidef(J, 14) = 0.13 : Crdef(J, 14) = 0.13 : Cndef(J, 14) = 0.04 : Chdef(J, 14) = 1.8 : Phidef(J, 14) = 0.85
+            Cw(J, 14) = 17 : Crdef(J, 14) = 0.13 : Cndef(J, 14) = 0.13 : Chdef(J, 14) = 0.04 : Omegadef(J, 14) = 1.8 : Phidef(J, 14) = 0.85
             PhiCan(J, 14) = 0.7 : Crmin(J, 14) = 4
         End If
 
@@ -390,70 +390,70 @@ Partial Friend Class Section
         ' cases 1, 5, 9, 13 and in the R/t limits of cases 10 and 14.
         J = 8
         If IsSpec2001(Param.Spec) Then
-            Cw(J, 1) = 3 : Cphidef(J, 1) = 0.08 : Crdef(J, 1) = 0.7 : Cndef(J, 1) = 0.055 : Chdef(J, 1) = 2.25 : Phidef(J, 1) = 0.65
+            Cw(J, 1) = 3 : Crdef(J, 1) = 0.08 : Cndef(J, 1) = 0.7 : Chdef(J, 1) = 0.055 : Omegadef(J, 1) = 2.25 : Phidef(J, 1) = 0.65
             PhiCan(J, 1) = 0.55 : Crmin(J, 1) = 7
-            Cw(J, 2) = 8 : Cphidef(J, 2) = 0.1 : Crdef(J, 2) = 0.17 : Cndef(J, 2) = 0.004 : Chdef(J, 2) = 1.75 : Phidef(J, 2) = 0.85
+            Cw(J, 2) = 8 : Crdef(J, 2) = 0.1 : Cndef(J, 2) = 0.17 : Chdef(J, 2) = 0.004 : Omegadef(J, 2) = 1.75 : Phidef(J, 2) = 0.85
             PhiCan(J, 2) = 0.75 : Crmin(J, 2) = 10
-            Cw(J, 3) = 9 : Cphidef(J, 3) = 0.12 : Crdef(J, 3) = 0.14 : Cndef(J, 3) = 0.04 : Chdef(J, 3) = 1.8 : Phidef(J, 3) = 0.85
+            Cw(J, 3) = 9 : Crdef(J, 3) = 0.12 : Cndef(J, 3) = 0.14 : Chdef(J, 3) = 0.04 : Omegadef(J, 3) = 1.8 : Phidef(J, 3) = 0.85
             PhiCan(J, 3) = 0.7 : Crmin(J, 3) = 10
-            Cw(J, 4) = 10 : Cphidef(J, 4) = 0.11 : Crdef(J, 4) = 0.21 : Cndef(J, 4) = 0.02 : Chdef(J, 4) = 1.75 : Phidef(J, 4) = 0.85
+            Cw(J, 4) = 10 : Crdef(J, 4) = 0.11 : Cndef(J, 4) = 0.21 : Chdef(J, 4) = 0.02 : Omegadef(J, 4) = 1.75 : Phidef(J, 4) = 0.85
             PhiCan(J, 4) = 0.75 : Crmin(J, 4) = 10
-            Cw(J, 5) = 3 : Cphidef(J, 5) = 0.08 : Crdef(J, 5) = 0.7 : Cndef(J, 5) = 0.055 : Chdef(J, 5) = 2.25 : Phidef(J, 5) = 0.65
+            Cw(J, 5) = 3 : Crdef(J, 5) = 0.08 : Cndef(J, 5) = 0.7 : Chdef(J, 5) = 0.055 : Omegadef(J, 5) = 2.25 : Phidef(J, 5) = 0.65
             PhiCan(J, 5) = 0.55 : Crmin(J, 5) = 7
-            Cw(J, 6) = 8 : Cphidef(J, 6) = 0.1 : Crdef(J, 6) = 0.17 : Cndef(J, 6) = 0.004 : Chdef(J, 6) = 1.75 : Phidef(J, 6) = 0.85
+            Cw(J, 6) = 8 : Crdef(J, 6) = 0.1 : Cndef(J, 6) = 0.17 : Chdef(J, 6) = 0.004 : Omegadef(J, 6) = 1.75 : Phidef(J, 6) = 0.85
             PhiCan(J, 6) = 0.75 : Crmin(J, 6) = 10
-            Cw(J, 7) = 9 : Cphidef(J, 7) = 0.12 : Crdef(J, 7) = 0.14 : Cndef(J, 7) = 0.04 : Chdef(J, 7) = 1.8 : Phidef(J, 7) = 0.85
+            Cw(J, 7) = 9 : Crdef(J, 7) = 0.12 : Cndef(J, 7) = 0.14 : Chdef(J, 7) = 0.04 : Omegadef(J, 7) = 1.8 : Phidef(J, 7) = 0.85
             PhiCan(J, 7) = 0.7 : Crmin(J, 7) = 10
-            Cw(J, 8) = 10 : Cphidef(J, 8) = 0.11 : Crdef(J, 8) = 0.21 : Cndef(J, 8) = 0.02 : Chdef(J, 8) = 1.75 : Phidef(J, 8) = 0.85
+            Cw(J, 8) = 10 : Crdef(J, 8) = 0.11 : Cndef(J, 8) = 0.21 : Chdef(J, 8) = 0.02 : Omegadef(J, 8) = 1.75 : Phidef(J, 8) = 0.85
             PhiCan(J, 8) = 0.75 : Crmin(J, 8) = 10
-            Cw(J, 9) = 3 : Cphidef(J, 9) = 0.08 : Crdef(J, 9) = 0.7 : Cndef(J, 9) = 0.055 : Chdef(J, 9) = 2.25 : Phidef(J, 9) = 0.65
+            Cw(J, 9) = 3 : Crdef(J, 9) = 0.08 : Cndef(J, 9) = 0.7 : Chdef(J, 9) = 0.055 : Omegadef(J, 9) = 2.25 : Phidef(J, 9) = 0.65
             PhiCan(J, 9) = 0.55 : Crmin(J, 9) = 7
-            Cw(J, 10) = 8 : Cphidef(J, 10) = 0.1 : Crdef(J, 10) = 0.17 : Cndef(J, 10) = 0.004 : Chdef(J, 10) = 1.75 : Phidef(J, 10) = 0.85
+            Cw(J, 10) = 8 : Crdef(J, 10) = 0.1 : Cndef(J, 10) = 0.17 : Chdef(J, 10) = 0.004 : Omegadef(J, 10) = 1.75 : Phidef(J, 10) = 0.85
             PhiCan(J, 10) = 0.75 : Crmin(J, 10) = 7
-            Cw(J, 11) = 6 : Cphidef(J, 11) = 0.16 : Crdef(J, 11) = 0.15 : Cndef(J, 11) = 0.05 : Chdef(J, 11) = 1.65 : Phidef(J, 11) = 0.9
+            Cw(J, 11) = 6 : Crdef(J, 11) = 0.16 : Cndef(J, 11) = 0.15 : Chdef(J, 11) = 0.05 : Omegadef(J, 11) = 1.65 : Phidef(J, 11) = 0.9
             PhiCan(J, 11) = 0.8 : Crmin(J, 11) = 5
-            Cw(J, 12) = 17 : Cphidef(J, 12) = 0.1 : Crdef(J, 12) = 0.1 : Cndef(J, 12) = 0.046 : Chdef(J, 12) = 1.65 : Phidef(J, 12) = 0.9
+            Cw(J, 12) = 17 : Crdef(J, 12) = 0.1 : Cndef(J, 12) = 0.1 : Chdef(J, 12) = 0.046 : Omegadef(J, 12) = 1.65 : Phidef(J, 12) = 0.9
             PhiCan(J, 12) = 0.8 : Crmin(J, 12) = 5
-            Cw(J, 13) = 3 : Cphidef(J, 13) = 0.08 : Crdef(J, 13) = 0.7 : Cndef(J, 13) = 0.055 : Chdef(J, 13) = 2.25 : Phidef(J, 13) = 0.65
+            Cw(J, 13) = 3 : Crdef(J, 13) = 0.08 : Cndef(J, 13) = 0.7 : Chdef(J, 13) = 0.055 : Omegadef(J, 13) = 2.25 : Phidef(J, 13) = 0.65
             PhiCan(J, 13) = 0.55 : Crmin(J, 13) = 7
-            Cw(J, 14) = 8 : Cphidef(J, 14) = 0.1 : Crdef(J, 14) = 0.17 : Cndef(J, 14) = 0.004 : Chdef(J, 14) = 1.75 : Phidef(J, 14) = 0.85
+            Cw(J, 14) = 8 : Crdef(J, 14) = 0.1 : Cndef(J, 14) = 0.17 : Chdef(J, 14) = 0.004 : Omegadef(J, 14) = 1.75 : Phidef(J, 14) = 0.85
             PhiCan(J, 14) = 0.75 : Crmin(J, 14) = 7
-            Cw(J, 15) = 6 : Cphidef(J, 15) = 0.16 : Crdef(J, 15) = 0.15 : Cndef(J, 15) = 0.05 : Chdef(J, 15) = 1.65 : Phidef(J, 15) = 0.9
+            Cw(J, 15) = 6 : Crdef(J, 15) = 0.16 : Cndef(J, 15) = 0.15 : Chdef(J, 15) = 0.05 : Omegadef(J, 15) = 1.65 : Phidef(J, 15) = 0.9
             PhiCan(J, 15) = 0.8 : Crmin(J, 15) = 5
-            Cw(J, 16) = 17 : Cphidef(J, 16) = 0.1 : Crdef(J, 16) = 0.1 : Cndef(J, 16) = 0.046 : Chdef(J, 16) = 1.65 : Phidef(J, 16) = 0.9
+            Cw(J, 16) = 17 : Crdef(J, 16) = 0.1 : Cndef(J, 16) = 0.1 : Chdef(J, 16) = 0.046 : Omegadef(J, 16) = 1.65 : Phidef(J, 16) = 0.9
             PhiCan(J, 16) = 0.8 : Crmin(J, 16) = 5
         Else
-            Cw(J, 1) = 4 : Cphidef(J, 1) = 0.04 : Crdef(J, 1) = 0.25 : Cndef(J, 1) = 0.025 : Chdef(J, 1) = 1.7 : Phidef(J, 1) = 0.9
+            Cw(J, 1) = 4 : Crdef(J, 1) = 0.04 : Cndef(J, 1) = 0.25 : Chdef(J, 1) = 0.025 : Omegadef(J, 1) = 1.7 : Phidef(J, 1) = 0.9
             PhiCan(J, 1) = 0.8 : Crmin(J, 1) = 20
-            Cw(J, 2) = 8 : Cphidef(J, 2) = 0.1 : Crdef(J, 2) = 0.17 : Cndef(J, 2) = 0.004 : Chdef(J, 2) = 1.75 : Phidef(J, 2) = 0.85
+            Cw(J, 2) = 8 : Crdef(J, 2) = 0.1 : Cndef(J, 2) = 0.17 : Chdef(J, 2) = 0.004 : Omegadef(J, 2) = 1.75 : Phidef(J, 2) = 0.85
             PhiCan(J, 2) = 0.75 : Crmin(J, 2) = 10
-            Cw(J, 3) = 9 : Cphidef(J, 3) = 0.12 : Crdef(J, 3) = 0.14 : Cndef(J, 3) = 0.04 : Chdef(J, 3) = 1.8 : Phidef(J, 3) = 0.85
+            Cw(J, 3) = 9 : Crdef(J, 3) = 0.12 : Cndef(J, 3) = 0.14 : Chdef(J, 3) = 0.04 : Omegadef(J, 3) = 1.8 : Phidef(J, 3) = 0.85
             PhiCan(J, 3) = 0.7 : Crmin(J, 3) = 10
-            Cw(J, 4) = 10 : Cphidef(J, 4) = 0.11 : Crdef(J, 4) = 0.21 : Cndef(J, 4) = 0.02 : Chdef(J, 4) = 1.75 : Phidef(J, 4) = 0.85
+            Cw(J, 4) = 10 : Crdef(J, 4) = 0.11 : Cndef(J, 4) = 0.21 : Chdef(J, 4) = 0.02 : Omegadef(J, 4) = 1.75 : Phidef(J, 4) = 0.85
             PhiCan(J, 4) = 0.75 : Crmin(J, 4) = 10
-            Cw(J, 5) = 4 : Cphidef(J, 5) = 0.04 : Crdef(J, 5) = 0.25 : Cndef(J, 5) = 0.025 : Chdef(J, 5) = 1.7 : Phidef(J, 5) = 0.9
+            Cw(J, 5) = 4 : Crdef(J, 5) = 0.04 : Cndef(J, 5) = 0.25 : Chdef(J, 5) = 0.025 : Omegadef(J, 5) = 1.7 : Phidef(J, 5) = 0.9
             PhiCan(J, 5) = 0.8 : Crmin(J, 5) = 20
-            Cw(J, 6) = 8 : Cphidef(J, 6) = 0.1 : Crdef(J, 6) = 0.17 : Cndef(J, 6) = 0.004 : Chdef(J, 6) = 1.75 : Phidef(J, 6) = 0.85
+            Cw(J, 6) = 8 : Crdef(J, 6) = 0.1 : Cndef(J, 6) = 0.17 : Chdef(J, 6) = 0.004 : Omegadef(J, 6) = 1.75 : Phidef(J, 6) = 0.85
             PhiCan(J, 6) = 0.75 : Crmin(J, 6) = 10
-            Cw(J, 7) = 9 : Cphidef(J, 7) = 0.12 : Crdef(J, 7) = 0.14 : Cndef(J, 7) = 0.04 : Chdef(J, 7) = 1.8 : Phidef(J, 7) = 0.85
+            Cw(J, 7) = 9 : Crdef(J, 7) = 0.12 : Cndef(J, 7) = 0.14 : Chdef(J, 7) = 0.04 : Omegadef(J, 7) = 1.8 : Phidef(J, 7) = 0.85
             PhiCan(J, 7) = 0.7 : Crmin(J, 7) = 10
-            Cw(J, 8) = 10 : Cphidef(J, 8) = 0.11 : Crdef(J, 8) = 0.21 : Cndef(J, 8) = 0.02 : Chdef(J, 8) = 1.75 : Phidef(J, 8) = 0.85
+            Cw(J, 8) = 10 : Crdef(J, 8) = 0.11 : Cndef(J, 8) = 0.21 : Chdef(J, 8) = 0.02 : Omegadef(J, 8) = 1.75 : Phidef(J, 8) = 0.85
             PhiCan(J, 8) = 0.75 : Crmin(J, 8) = 10
-            Cw(J, 9) = 3 : Cphidef(J, 9) = 0.04 : Crdef(J, 9) = 0.29 : Cndef(J, 9) = 0.028 : Chdef(J, 9) = 2.45 : Phidef(J, 9) = 0.6
+            Cw(J, 9) = 3 : Crdef(J, 9) = 0.04 : Cndef(J, 9) = 0.29 : Chdef(J, 9) = 0.028 : Omegadef(J, 9) = 2.45 : Phidef(J, 9) = 0.6
             PhiCan(J, 9) = 0.5 : Crmin(J, 9) = 20
-            Cw(J, 10) = 8 : Cphidef(J, 10) = 0.1 : Crdef(J, 10) = 0.17 : Cndef(J, 10) = 0.004 : Chdef(J, 10) = 1.75 : Phidef(J, 10) = 0.85
+            Cw(J, 10) = 8 : Crdef(J, 10) = 0.1 : Cndef(J, 10) = 0.17 : Chdef(J, 10) = 0.004 : Omegadef(J, 10) = 1.75 : Phidef(J, 10) = 0.85
             PhiCan(J, 10) = 0.75 : Crmin(J, 10) = 20
-            Cw(J, 11) = 6 : Cphidef(J, 11) = 0.16 : Crdef(J, 11) = 0.15 : Cndef(J, 11) = 0.05 : Chdef(J, 11) = 1.65 : Phidef(J, 11) = 0.9
+            Cw(J, 11) = 6 : Crdef(J, 11) = 0.16 : Cndef(J, 11) = 0.15 : Chdef(J, 11) = 0.05 : Omegadef(J, 11) = 1.65 : Phidef(J, 11) = 0.9
             PhiCan(J, 11) = 0.8 : Crmin(J, 11) = 5
-            Cw(J, 12) = 17 : Cphidef(J, 12) = 0.1 : Crdef(J, 12) = 0.1 : Cndef(J, 12) = 0.046 : Chdef(J, 12) = 1.65 : Phidef(J, 12) = 0.9
+            Cw(J, 12) = 17 : Crdef(J, 12) = 0.1 : Cndef(J, 12) = 0.1 : Chdef(J, 12) = 0.046 : Omegadef(J, 12) = 1.65 : Phidef(J, 12) = 0.9
             PhiCan(J, 12) = 0.8 : Crmin(J, 12) = 5
-            Cw(J, 13) = 3 : Cphidef(J, 13) = 0.04 : Crdef(J, 13) = 0.29 : Cndef(J, 13) = 0.028 : Chdef(J, 13) = 2.45 : Phidef(J, 13) = 0.6
+            Cw(J, 13) = 3 : Crdef(J, 13) = 0.04 : Cndef(J, 13) = 0.29 : Chdef(J, 13) = 0.028 : Omegadef(J, 13) = 2.45 : Phidef(J, 13) = 0.6
             PhiCan(J, 13) = 0.5 : Crmin(J, 13) = 20
-            Cw(J, 14) = 8 : Cphidef(J, 14) = 0.1 : Crdef(J, 14) = 0.17 : Cndef(J, 14) = 0.004 : Chdef(J, 14) = 1.75 : Phidef(J, 14) = 0.85
+            Cw(J, 14) = 8 : Crdef(J, 14) = 0.1 : Cndef(J, 14) = 0.17 : Chdef(J, 14) = 0.004 : Omegadef(J, 14) = 1.75 : Phidef(J, 14) = 0.85
             PhiCan(J, 14) = 0.75 : Crmin(J, 14) = 20
-            Cw(J, 15) = 6 : Cphidef(J, 15) = 0.16 : Crdef(J, 15) = 0.15 : Cndef(J, 15) = 0.05 : Chdef(J, 15) = 1.65 : Phidef(J, 15) = 0.9
+            Cw(J, 15) = 6 : Crdef(J, 15) = 0.16 : Cndef(J, 15) = 0.15 : Chdef(J, 15) = 0.05 : Omegadef(J, 15) = 1.65 : Phidef(J, 15) = 0.9
             PhiCan(J, 15) = 0.8 : Crmin(J, 15) = 5
-            Cw(J, 16) = 17 : Cphidef(J, 16) = 0.1 : Crdef(J, 16) = 0.1 : Cndef(J, 16) = 0.046 : Chdef(J, 16) = 1.65 : Phidef(J, 16) = 0.9
+            Cw(J, 16) = 17 : Crdef(J, 16) = 0.1 : Cndef(J, 16) = 0.1 : Chdef(J, 16) = 0.046 : Omegadef(J, 16) = 1.65 : Phidef(J, 16) = 0.9
             PhiCan(J, 16) = 0.8 : Crmin(J, 16) = 5
         End If
 
@@ -628,26 +628,23 @@ Partial Friend Class Section
                         If Param.Zend >= 1.5 * W Then J = J + 1
                     End If
 
-                    ' The arrays are used apart from their names. Cphidef multiplies sqrt(R/t) and
-                    ' prints as Cr. Crdef multiplies sqrt(N/t) and prints as Cn. Cndef multiplies
-                    ' sqrt(h/t) and prints as Ch. Chdef is the safety factor. Each factor is
-                    ' floored at zero so Pne cannot turn negative for large ratios.
-                    C1 = 1 - Cphidef(Style, J) * Sqrt(R / Thk)
+                    ' Each factor is floored at zero so Pne cannot turn negative for large ratios.
+                    C1 = 1 - Crdef(Style, J) * Sqrt(R / Thk)
                     If C1 < 0 Then C1 = 0
-                    C2 = 1 + Crdef(Style, J) * Sqrt(N / Thk)
+                    C2 = 1 + Cndef(Style, J) * Sqrt(N / Thk)
                     If C2 < 0 Then C2 = 0
-                    C3 = 1 - Cndef(Style, J) * Sqrt(W / Thk)
+                    C3 = 1 - Chdef(Style, J) * Sqrt(W / Thk)
                     If C3 < 0 Then C3 = 0
                     ' Example for Style 2, case 1 (4, 0.14, 0.35, 0.02) with t=0.06, R=0.12, N=3,
                     ' h=6, Fy=50 and 90 degrees: C1 = 1-0.14*1.414 = 0.802, C2 = 1+0.35*7.071 =
                     ' 3.475, C3 = 1-0.02*10 = 0.8, Pne = 4*0.0036*50*0.802*3.475*0.8, about 1.61.
                     Pne = Cw(Style, J) * Thk * Thk * Fy * Sin(Ang) * C1 * C2 * C3
 
-                    Omega = Chdef(Style, J)
+                    Omega = Omegadef(Style, J)
                     Phi = Phidef(Style, J)
 
                     ' Under IsSpecCan the resistance factor comes from PhiCan. Omega always comes
-                    ' from Chdef.
+                    ' from Omegadef.
                     If IsSpecCan(Param.Spec) Then Phi = PhiCan(Style, J)
 
                     ' Labels the row with the web style display followed by the case name from
@@ -656,9 +653,9 @@ Partial Friend Class Section
 
                     Notation = "  " & Part(I).Name & " element " & CStr(B) & vbNewLine
                     Notation = Notation & "    t=" & Units.DisplayLen1(Thk, 0, True, "", 0, 0) & ", C=" & Units.DisplayNone(Cw(Style, J), "", 0, 0) & ", " & CFSBase.Symbol("q") & "=" & Units.DisplayAngle(Ang, 0, True, "", 0, 0) & vbNewLine
-                    Notation = Notation & "    R=" & Units.DisplayLen1(R, 0, True, "", 0, 0) & ", Cr=" & Units.DisplayNone(Cphidef(Style, J), "", 0, 0) & vbNewLine
-                    Notation = Notation & "    N=" & Units.DisplayLen1(N, 0, True, "", 0, 0) & ", Cn=" & Units.DisplayNone(Crdef(Style, J), "", 0, 0) & vbNewLine
-                    Notation = Notation & "    h=" & Units.DisplayLen1(W, 0, True, "", 0, 0) & ", Ch=" & Units.DisplayNone(Cndef(Style, J), "", 0, 0) & vbNewLine
+                    Notation = Notation & "    R=" & Units.DisplayLen1(R, 0, True, "", 0, 0) & ", Cr=" & Units.DisplayNone(Crdef(Style, J), "", 0, 0) & vbNewLine
+                    Notation = Notation & "    N=" & Units.DisplayLen1(N, 0, True, "", 0, 0) & ", Cn=" & Units.DisplayNone(Cndef(Style, J), "", 0, 0) & vbNewLine
+                    Notation = Notation & "    h=" & Units.DisplayLen1(W, 0, True, "", 0, 0) & ", Ch=" & Units.DisplayNone(Chdef(Style, J), "", 0, 0) & vbNewLine
                     Notation = Notation & "    Pn=" & Units.DisplayForce(Pne, 0, True, "", 0, 0) & vbTab & Notation3 & vbNewLine
                     Notation = Notation & "    " & CFSBase.Symbol("W") & "w=" & CStr(Omega) & ", " & CFSBase.Symbol("f") & "w=" & CStr(Phi) & vbNewLine & vbNewLine
 
