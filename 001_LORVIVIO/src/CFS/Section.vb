@@ -350,10 +350,10 @@ Partial Friend Class Section
             Exit Sub
         End If
         Dim Eps As Single, P As Single, Pxp As Single, Pyp As Single, Pxm As Single, Pym As Single
-        Dim Pep As Single, Iyp As Single, Ixyp As Single, WxPc As Single, WyPc As Single
+        Dim Iyp As Single, Ixp As Single, Ixyp As Single, WxPc As Single, WyPc As Single
         Dim WxyPc As Single, WyxPc As Single, Avxp As Single, Avyp As Single, Ixcp As Single
         Dim Iycp As Single, Ixwp As Single, Iywp As Single, Cwp As Single, Jp As Single
-        Dim pn As Single, Pxpn As Single, Pypn As Single, Penp As Single, Iynp As Single
+        Dim pn As Single, Pxpn As Single, Pypn As Single, Iynp As Single, Ixnp As Single
         Dim Ixynp As Single, WxnPc As Single, WynPc As Single, WxynPc As Single
         Dim WyxnPc As Single, Ixcnp As Single, Iycnp As Single, Ixwnp As Single, Iywnp As Single
         Dim Cwnp As Single, Jnp As Single
@@ -400,7 +400,7 @@ Partial Friend Class Section
                 ' Sums are taken about the global origin, with each part placed by its centroid
                 ' position. After the loop, P times the squared centroid is subtracted
                 ' (parallel-axis theorem).
-                Pep += .A * Pxp * Pxp + .Iy : Iyp += .A * Pyp * Pyp + .Ix : Ixyp += .A * Pxp * Pyp + .Ixy
+                Iyp += .A * Pxp * Pxp + .Iy : Ixp += .A * Pyp * Pyp + .Ix : Ixyp += .A * Pxp * Pyp + .Ixy
                 ' Third moments are moved from each part's centroid to the origin. They are moved
                 ' to the section centroid after the loop.
                 WxPc += .SAX3 + 3 * .Iy * Pxp + .A * Pxp * Pxp * Pxp
@@ -414,7 +414,7 @@ Partial Friend Class Section
                 ' The net pass places each part by its net centroid instead of its gross centroid.
                 Pxp = .XPosition - .Xcg + .Xcgn : Pyp = .YPosition - .Ycg + .Ycgn
                 pn += .An : Pxpn += .An * Pxp : Pypn += .An * Pyp
-                Penp += .An * Pxp * Pxp + .Iyn : Iynp += .An * Pyp * Pyp + .Ixn
+                Iynp += .An * Pxp * Pxp + .Iyn : Ixnp += .An * Pyp * Pyp + .Ixn
                 Ixynp += .An * Pxp * Pyp + .Ixyn
                 WxnPc += .SAX3n + 3 * .Iyn * Pxp + .An * Pxp * Pxp * Pxp
                 WynPc += .SAY3n + 3 * .Ixn * Pyp + .An * Pyp * Pyp * Pyp
@@ -426,7 +426,7 @@ Partial Friend Class Section
         Next i
         With Me.Prop
             .A = P : .Xcg = Pxm / P : .Ycg = Pym / P
-            .Ix = Iyp - P * .Ycg * .Ycg : .Iy = Pep - P * .Xcg * .Xcg
+            .Ix = Ixp - P * .Ycg * .Ycg : .Iy = Iyp - P * .Xcg * .Xcg
             .Ixy = Ixyp - P * .Ycg * .Xcg : .Xo = Ixwp / Ixcp - .Xcg
             .Yo = Iywp / Iycp - .Ycg
             .Ic = .Ix + .Iy : .Io = .Ic + P * (.Xo * .Xo + .Yo * .Yo)
@@ -476,7 +476,7 @@ Partial Friend Class Section
             If Math.Abs(.Ixy) / .Ic < 0.05 Then .Symmetry = .Symmetry Or 2
             .Weight = .A * 3.4 / 12000.0#
             .An = pn : .Xcgn = Pxpn / pn : .Ycgn = Pypn / pn
-            .Ixn = Iynp - pn * .Ycgn * .Ycgn : .Iyn = Penp - pn * .Xcgn * .Xcgn
+            .Ixn = Ixnp - pn * .Ycgn * .Ycgn : .Iyn = Iynp - pn * .Xcgn * .Xcgn
             .Ixyn = Ixynp - pn * .Xcgn * .Ycgn : .Xon = Ixwnp / Ixcnp - .Xcgn
             .Yon = Iywnp / Iycnp - .Ycgn
             .Icn = .Ixn + .Iyn
