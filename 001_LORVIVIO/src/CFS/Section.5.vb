@@ -196,8 +196,8 @@ Partial Class Section
       Exit Function
     End If
     Dim intElem1, intElem, intElem2, nElement As Int16
-    Dim Ko As Single = Material.Eo(2)
-    Dim Eo As Single = Material.Eo(5)
+    Dim E As Single = Material.Eo(2)
+    Dim G As Single = Material.Eo(5)
     Dim Fy As Single = Material.Fy(2)
     Dim t, Wd, Theta1, Lcrd, Leff, Fcrlx, Fcrdx, Fgx, Fgd, Fcrd, Fyd As Single
     Dim Kf As Single
@@ -296,8 +296,8 @@ Partial Class Section
                                 ' Skips candidates whose effective length is not greater than the
                                 ' thickness.
                                 If Leff > t Then
-                                    Fcrlx = (Math.PI / Leff) ^ 4 * Ko * (Ix * (Xo - hx) ^ 2 + Cw - Ixy ^ 2 / Iy * (Xo - hx) ^ 2) + (Math.PI / Leff) ^ 2 * Eo * J
-                                    Fcrdx = Ko * tw ^ 3 / (6 * DistLength * 0.91)
+                                    Fcrlx = (Math.PI / Leff) ^ 4 * E * (Ix * (Xo - hx) ^ 2 + Cw - Ixy ^ 2 / Iy * (Xo - hx) ^ 2) + (Math.PI / Leff) ^ 2 * G * J
+                                    Fcrdx = E * tw ^ 3 / (6 * DistLength * 0.91)
                                     Fgx = (Math.PI / Leff) ^ 2 * (A * ((Xo - hx) ^ 2 * (Ixy / Iy) ^ 2 - 2 * Yo * (Xo - hx) * (Ixy / Iy) + hx ^ 2 + Yo ^ 2) + Ix + Iy)
                                     Fgd = (Math.PI / Leff) ^ 2 * tw * DistLength ^ 3 / 60
                                     ' No rotational restraint is applied for axial load, because
@@ -324,10 +324,10 @@ Partial Class Section
                                 End If
                                 DistCal = False
                             End If
-                            ' Slenderness limit at full yield. With Ko = 29500 and Fy = 50, Fyd =
+                            ' Slenderness limit at full yield. With E = 29500 and Fy = 50, Fyd =
                             ' 1.28 * sqrt(590) = 31.1, so elements with w/t above about 10.2
                             ' qualify.
-                            Fyd = 1.28 * Math.Sqrt(Ko / Fy)
+                            Fyd = 1.28 * Math.Sqrt(E / Fy)
                             'adjusted check for distorsional buckling ratio to reduce
                             If intElement <> intElem1 And Wd / t > 0.328 * Fyd Then
                                 intElem2 = intElement
@@ -387,8 +387,8 @@ Partial Class Section
             Exit Function
         End If
         Dim intElem1, intElem, intElem2, nElement As Int16
-        Dim Ko As Single = Material.Eo(2)
-        Dim Eo As Single = Material.Eo(5)
+        Dim E As Single = Material.Eo(2)
+        Dim G As Single = Material.Eo(5)
         Dim Fy As Single = Material.Fy(2)
         Dim t, Wd, Theta1, Lcrd, Leff, Fcrlx, Fcrdx, Fgx, Fcrd, Fyd, Sx As Single
         Dim Kf As Single
@@ -504,10 +504,10 @@ Partial Class Section
                                 Leff = Lcrd
                                 If Param.Lm < Leff Then Leff = Param.Lm
                                 If Leff > t Then
-                                    Fcrlx = (Math.PI / Leff) ^ 4 * Ko * (Ix * (Xo - hx) ^ 2 + Cw - Ixy ^ 2 / Iy * (Xo - hx) ^ 2) + (Math.PI / Leff) ^ 2 * Eo * J
+                                    Fcrlx = (Math.PI / Leff) ^ 4 * E * (Ix * (Xo - hx) ^ 2 + Cw - Ixy ^ 2 / Iy * (Xo - hx) ^ 2) + (Math.PI / Leff) ^ 2 * G * J
                                     ' Web stiffness here depends on Leff, unlike the load case's
                                     ' constant ho-only term.
-                                    Fcrdx = Ko * tw ^ 3 / 10.92 * (3 / DistLength + (Math.PI / Leff) ^ 2 * 19 * DistLength / 60 + (Math.PI / Leff) ^ 4 * (DistLength) ^ 3 / 240)
+                                    Fcrdx = E * tw ^ 3 / 10.92 * (3 / DistLength + (Math.PI / Leff) ^ 2 * 19 * DistLength / 60 + (Math.PI / Leff) ^ 4 * (DistLength) ^ 3 / 240)
                                     Fgx = (Math.PI / Leff) ^ 2 * (A * ((Xo - hx) ^ 2 * (Ixy / Iy) ^ 2 - 2 * Yo * (Xo - hx) * (Ixy / Iy) + hx ^ 2 + Yo ^ 2) + Ix + Iy)
                                     ' alp is the stress gradient across the web, where 0 means
                                     ' uniform stress. With y0 = 4 and y1 = -4, alp = 2. A web
@@ -553,7 +553,7 @@ Partial Class Section
                             ' Guards the division by yavg below.
                             If yavg = 0 Then Exit For
                             'use stress in the distortional buckling calculations
-                            Fyd = 1.28 * Math.Sqrt(Ko / (Fy * yavg / ybar))
+                            Fyd = 1.28 * Math.Sqrt(E / (Fy * yavg / ybar))
                             If intElement <> intElem1 And Wd / t > 0.328 * Fyd Then
                                 intElem2 = intElement
                                 DistCal = True
