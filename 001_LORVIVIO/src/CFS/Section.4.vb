@@ -92,7 +92,7 @@ Partial Friend Class Section
 
             Dim Cosp As Single
 
-            Dim Pi As Single
+            Dim Ang As Single
 
             Dim Eh As Single
 
@@ -146,9 +146,9 @@ Partial Friend Class Section
 
                     If Pt > 0 Then
 
-                        Pi = Part.Element(j).Ang
-                        Sinp = CSng(Sin(Pi))
-                        Cosp = CSng(Cos(Pi))
+                        Ang = Part.Element(j).Ang
+                        Sinp = CSng(Sin(Ang))
+                        Cosp = CSng(Cos(Ang))
 
                         ' This is the hole centroid relative to the section: the part position
                         ' minus the part centroid, plus the midpoint of the hole ends.
