@@ -1141,13 +1141,13 @@ namespace IXRARIX.ConcreteSection.Data.Structure.Model
                 new Point3D(xMin + location.X, depth + location.Y),
                 new Point3D(xMin + location.X, yMin + location.Y)
             };
-            var relus = points.Select(pt => Boundary.HitTest(pt));
+            var hits = points.Select(pt => Boundary.HitTest(pt));
 
-            if (relus.Any(t => t == ETAreaHit.HOLE_HIT))
+            if (hits.Any(t => t == ETAreaHit.HOLE_HIT))
                 return "A bar is inside a hole";
 
             //might be odd but make sure the whole bar is within the boundary, touching is ok
-            if (relus.Any(t => t == ETAreaHit.NO_HIT))
+            if (hits.Any(t => t == ETAreaHit.NO_HIT))
                 return "A bar lies outside the shape";
 
             return null;
@@ -1772,10 +1772,10 @@ namespace IXRARIX.ConcreteSection.Data.Structure.Model
 
             if (control.ExportReinforcement)
             {
-                IReadOnlyList<Reinforcement> debarList = mReinforcement;
+                IReadOnlyList<Reinforcement> bars = mReinforcement;
                 if (control.UseSelectedItems)
-                    debarList = Reinforcement.Where(p => p.IsSelected).ToList();
-                foreach (Reinforcement pt in debarList)
+                    bars = Reinforcement.Where(p => p.IsSelected).ToList();
+                foreach (Reinforcement pt in bars)
                 {
                     // Every exported point is divided by the unit factor. With the Y/Z swap, X is
                     // also negated to keep the handedness.
@@ -1789,10 +1789,10 @@ namespace IXRARIX.ConcreteSection.Data.Structure.Model
 
             if (control.ExportVertices)
             {
-                IEnumerable<IPoint3D> debarList = Vertices;
+                IEnumerable<IPoint3D> vertices = Vertices;
                 if (control.UseSelectedItems)
-                    debarList = Vertices.Where(p => p.IsSelected).ToList();
-                foreach (IPoint3D pt in debarList)
+                    vertices = Vertices.Where(p => p.IsSelected).ToList();
+                foreach (IPoint3D pt in vertices)
                 {
                     Point3D sc = Point3DTodxf(pt, unitFactor, swapYandZ);
                     vertexExports.Add(sc);
@@ -1805,10 +1805,10 @@ namespace IXRARIX.ConcreteSection.Data.Structure.Model
 
             if (control.ExportAreas)
             {
-                IReadOnlyList<Area> debarList = Areas;
+                IReadOnlyList<Area> areas = Areas;
                 if (control.UseSelectedItems)
-                    debarList = Areas.Where(p => p.IsSelected).ToList();
-                foreach (Area area in debarList)
+                    areas = Areas.Where(p => p.IsSelected).ToList();
+                foreach (Area area in areas)
                 {
                     var po = new Polygon3D();
 
@@ -1922,10 +1922,10 @@ namespace IXRARIX.ConcreteSection.Data.Structure.Model
 
             //get number of objects in file for file progress count
             List<DXFSupport.CadFileInformation> fileInformationTypes;
-            Point3D totalReinforcmentCount;
-            Point3D totalDbInfo;
-            DXFSupport.Instance.GetCadFileCounts(filePath, out fileInformationTypes, out totalReinforcmentCount, out totalDbInfo);
-            control.SetInitialCounts(fileInformationTypes, totalReinforcmentCount, totalDbInfo);
+            Point3D totalPointLineCircleCount;
+            Point3D totalPolylineEllipseSolidCount;
+            DXFSupport.Instance.GetCadFileCounts(filePath, out fileInformationTypes, out totalPointLineCircleCount, out totalPolylineEllipseSolidCount);
+            control.SetInitialCounts(fileInformationTypes, totalPointLineCircleCount, totalPolylineEllipseSolidCount);
 
             //get settings from user
             if (!control.CollectInput())
@@ -1946,9 +1946,9 @@ namespace IXRARIX.ConcreteSection.Data.Structure.Model
                 out List<Tuple<Line3D, string>> dbLine2, false,
                 out List<Tuple<Line3D, string>> dbLine3, control.ImportSlabCircles,
                 out List<Tuple<Polygon3D, string>> cadPolygonsCircles, control.ImportSlabEllipse,
-                out List<Tuple<Polygon3D, string>> cadPolygons, control.ImportSlabPolylines,
-                out List<Tuple<Polygon3D, string>> dxfSolid, control.ImportSlabSolids,
-                out List<Tuple<Polygon3D, string>> dbPoly, control.ImportLayers,
+                out List<Tuple<Polygon3D, string>> cadEllipses, control.ImportSlabPolylines,
+                out List<Tuple<Polygon3D, string>> cadPolylines, control.ImportSlabSolids,
+                out List<Tuple<Polygon3D, string>> cadSolids, control.ImportLayers,
                 control.ArcCircleSegments);
 
             // Prompts are turned back on at the start of each import run.
@@ -1978,7 +1978,7 @@ namespace IXRARIX.ConcreteSection.Data.Structure.Model
                     return;
             }
 
-            foreach (var data in cadPolygons)
+            foreach (var data in cadEllipses)
             {
                 if (control.UserLayerNames)
                     SetSmartNamePrefix(typeof(Area), slab.Name + data.Item2);
@@ -1991,7 +1991,7 @@ namespace IXRARIX.ConcreteSection.Data.Structure.Model
                     return;
             }
 
-            foreach (var data in dbPoly)
+            foreach (var data in cadSolids)
             {
                 if (control.UserLayerNames)
                     SetSmartNamePrefix(typeof(Area), slab.Name + data.Item2);
@@ -2004,7 +2004,7 @@ namespace IXRARIX.ConcreteSection.Data.Structure.Model
                     return;
             }
 
-            foreach (var data in dxfSolid)
+            foreach (var data in cadPolylines)
             {
                 if (control.UserLayerNames)
                     SetSmartNamePrefix(typeof(Area), slab.Name + data.Item2);
@@ -2282,8 +2282,8 @@ namespace IXRARIX.ConcreteSection.Data.Structure.Model
             public void MergeAreas(Change change)
             {
                 Merger.Merge(mVertices, mAreas, mCriteria.NodalTolerance,
-                                    (pt, c) => FindOrCreateVertex(pt, c as Change),
-                                    (hole, c) => AddArea(hole.CornerPoints, (string)null, c as Change).Map(a => a.IsHole = true), change);
+                                    (pt, c) => FindOrCreateVertex(pt, c),
+                                    (hole, c) => AddArea(hole.CornerPoints, (string)null, c).Map(a => a.IsHole = true), change);
 
             }
 
