@@ -174,15 +174,15 @@ namespace IXRARIX.ConcreteSection.Data
         {
             var change = StartLoadChange();
 
-            Load multiplier = null;
+            Load template = null;
             foreach (Load l in loads)
             {
-                multiplier = new Load(l);
-                multiplier.Scale(copyInformation.LoadMultiplier, 0d);
+                template = new Load(l);
+                template.Scale(copyInformation.LoadMultiplier, 0d);
                 break;
             }
 
-            mLoadManager.CopyLoadsToOtherCases(multiplier, copyInformation.CopyToCases(), change, out var superimpose);
+            mLoadManager.CopyLoadsToOtherCases(template, copyInformation.CopyToCases(), change, out var superimpose);
 
 
             if (!change.HasError && superimpose && wantSuperpositionMessage)

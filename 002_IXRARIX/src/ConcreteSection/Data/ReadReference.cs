@@ -19,12 +19,12 @@ namespace IXRARIX.ConcreteSection.Data
         private readonly List<string> mErrorMessages;
         private readonly List<string> mWarningMessages;
         private readonly Dictionary<int, IID> mObjects;
-        private Steel fab;
+        private Steel mLegacyReinforcement;
 
         public Steel LegacyReinforcement
         {
-            get { return fab; }
-            set { fab = value; }
+            get { return mLegacyReinforcement; }
+            set { mLegacyReinforcement = value; }
         }
 
         public ReadReference()

@@ -270,7 +270,7 @@ namespace IXRARIX.ConcreteSection.Dialogs
 
       public bool SwapYandZ
       {
-         get { return mSwapXandZCheckbox.IsChecked.Value; }
+         get { return mSwapYandZCheckbox.IsChecked.Value; }
       }
 
       #endregion

@@ -40,9 +40,9 @@ namespace IXRARIX.ConcreteSection.Dialogs
                 {
                     mList.Items.Add(data.Name);
                 }
-                else if (item is ResultCase grade)
+                else if (item is ResultCase resultCase)
                 {
-                    mList.Items.Add(grade.FullName);
+                    mList.Items.Add(resultCase.FullName);
                 }
             }
 

@@ -35,7 +35,7 @@ namespace IXRARIX.ConcreteSection.Filters
         private List<string> mServiceCaseList;
         private List<string> mResultCaseList;
 
-        private ExtremeFilterBuilder clz;
+        private ExtremeFilterBuilder mExtremes;
 
         static readonly Dictionary<string, Enum> mDataFilterMap = new Dictionary<string, Enum>()
         {
@@ -344,7 +344,7 @@ namespace IXRARIX.ConcreteSection.Filters
                 CS.Controller.ActiveReportWidthType(value);
         }
 
-        public ExtremeFilterBuilder Extremes { get => clz; private set => clz = value; }
+        public ExtremeFilterBuilder Extremes { get => mExtremes; private set => mExtremes = value; }
 
         #endregion
 

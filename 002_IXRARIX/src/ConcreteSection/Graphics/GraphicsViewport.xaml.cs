@@ -1535,7 +1535,7 @@ namespace IXRARIX.ConcreteSection.Graphics
             // camera width, target X/Y/Z, attitude, bank, heading, offset X/Y/Z, then the trailing
             // marker. Older versions carry extra doubles that are skipped further down.
             int version = ReadFile.CheckVersion(stream, "UIGraphics", 20170928);
-            double Encoding = stream.ReadDouble();
+            double cameraWidth = stream.ReadDouble();
             Box3D boundsOut = Controller.Project.Model.BoundingBox(false);
             // An empty model gives a zero box, which would make every limit below zero. A fixed
             // 37-unit box keeps the sanity checks and fallbacks finite.
@@ -1548,13 +1548,13 @@ namespace IXRARIX.ConcreteSection.Graphics
             // A stored width more than badFactor times the largest model extent is replaced by
             // twice that extent. For example, with a largest extent of 20 and badFactor 1000,
             // anything above 20000 becomes 40.
-            if (Encoding > maxsize * badFactor)
+            if (cameraWidth > maxsize * badFactor)
             {
                 mCamera.CameraWidth = maxsize * 2;
             }
             else
             {
-                mCamera.CameraWidth = Encoding;
+                mCamera.CameraWidth = cameraWidth;
             }
             double x = stream.ReadDouble();
             double y = stream.ReadDouble();

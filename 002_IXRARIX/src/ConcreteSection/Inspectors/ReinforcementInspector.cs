@@ -141,12 +141,12 @@ namespace IXRARIX.ConcreteSection.Inspectors
         {
             // The first selected bar seeds each dialog, but the chosen result is applied to every
             // selected bar.
-            Reinforcement tagalong = mObjects[0].WrappedReinforcement;
+            Reinforcement firstBar = mObjects[0].WrappedReinforcement;
             if (propertyName == "ParametricShape")
             {
                 // A clone is passed so that cancelling the dialog leaves the existing section
                 // untouched.
-                ISection newSize = ParametricDialog.ShowShapeDialog(tagalong.Section.ParametricClone());
+                ISection newSize = ParametricDialog.ShowShapeDialog(firstBar.Section.ParametricClone());
                 if (newSize != null)
                 {
                     Controller.ModifyReinforcement(mObjects.Select(m => m.WrappedReinforcement), newSize);
@@ -154,7 +154,7 @@ namespace IXRARIX.ConcreteSection.Inspectors
             }
             else if (propertyName == "DatabaseShape")
             {
-                DB_Base newSize = MainWindow.ShowReinforcementDB(tagalong.Section.DatabaseClone());
+                DB_Base newSize = MainWindow.ShowReinforcementDB(firstBar.Section.DatabaseClone());
                 if (newSize != null)
                 {
                     Controller.ModifyReinforcement(mObjects.Select(m => m.WrappedReinforcement), newSize);
@@ -162,7 +162,7 @@ namespace IXRARIX.ConcreteSection.Inspectors
             }
             else if (propertyName == "Steel")
             {
-                Steel newSteel = MaterialDialog.ShowSteel(tagalong.Steel) as Steel;
+                Steel newSteel = MaterialDialog.ShowSteel(firstBar.Steel) as Steel;
                 if (newSteel != null)
                 {
                     Controller.ModifyMaterial(mObjects.Select(m => m.WrappedReinforcement), newSteel);

@@ -299,8 +299,8 @@ namespace IXRARIX.ConcreteSection.Data.Analysis
 				yield return -1000 * full;
 
 				{
-					double bivalent = 2;
-					double i = -bivalent * full;
+					double startFactor = 2;
+					double i = -startFactor * full;
 					double change = (top + 0.1 - i) / (mPointsPerSlice - 2);
 					for (int j = 0; j < mPointsPerSlice - 1; j++)
 					{
@@ -1091,8 +1091,8 @@ namespace IXRARIX.ConcreteSection.Data.Analysis
 				e =>
 				{
 					var result = BuildSurface(e, null);
-					InteractionSurface bivalent = result.Item;
-					slice = slicer(bivalent);
+					InteractionSurface surface = result.Item;
+					slice = slicer(surface);
 					return Dist(xTarget, yTarget, slice);
 				}, 0.00001);
 			DiagramPoint intersect = InteractionSlicer.Intersect(xTarget, yTarget, slice);
@@ -1114,8 +1114,8 @@ namespace IXRARIX.ConcreteSection.Data.Analysis
 				e =>
 				{
 					var result = BuildSurface(me0, e); 
-					InteractionSurface bivalent = result.Item;
-					slice = slicer(bivalent);
+					InteractionSurface surface = result.Item;
+					slice = slicer(surface);
 					return Dist(xTarget, yTarget, slice);
 				}, 0.00001);
 			DiagramPoint intersect = InteractionSlicer.Intersect(xTarget, yTarget, slice);

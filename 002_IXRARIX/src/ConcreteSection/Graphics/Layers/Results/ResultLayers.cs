@@ -517,10 +517,10 @@ namespace IXRARIX.ConcreteSection.Graphics.Layers.Results
 			{
 				// Every child of the reinforcement layer is assumed to be a
 				// ReinforcementResultVisual; any other child type throws an InvalidCastException.
-				foreach (ReinforcementResultVisual rlrg in mReinforcementResultLayer.Children)
+				foreach (ReinforcementResultVisual visual in mReinforcementResultLayer.Children)
 				{
-					double[] textur = ReinforcementTextureValues(rlrg);
-					rlrg.SetTexture(textur, currGradBrush);
+					double[] textur = ReinforcementTextureValues(visual);
+					visual.SetTexture(textur, currGradBrush);
 				}
 			}
 		}
