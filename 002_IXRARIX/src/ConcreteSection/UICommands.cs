@@ -127,48 +127,48 @@ namespace IXRARIX.ConcreteSection
             UICommands.SetupHotKeys();
             // A null override image means the icon file is named after cmdName, for example
             // "ExitApplication32.png" and "ExitApplication20.png".
-            UICommands.ExitApplication = UICommands.CreateCommand("Exit", "ExitApplication", "Shut down the ConcreteSection application, prompting you to save your work, if necessary.", (string)null);
+            UICommands.ExitApplication = UICommands.CreateCommand("Exit", "ExitApplication", "Shut down the ConcreteSection application, prompting you to save your work, if necessary.");
             // With override "File_DXF" the large icon resolves to
             // ".../RibbonImages/32x32/File_DXF32.png" rather than one named after "ExportDXF".
             UICommands.ExportDXF = UICommands.CreateCommand("Export DXF/DWG File", "ExportDXF", "Export basic model geometry out to a CAD drawing exchange or AUTOCAD dwg file.", "File_DXF");
             UICommands.ImportDXF = UICommands.CreateCommand("Import DXF/DWG File", "ImportDXF", "Import model objects and geometry from a CAD drawing exchange or AutoCAD dwg file into the open project.", "File_DXF");
-            UICommands.NewProject = UICommands.CreateCommand("New Project", "NewProject", "Start a new blank project, where you can sketch your custom cross section.", (string)null);
-            UICommands.OpenExample = UICommands.CreateCommand("Open Example Project", "OpenExample", "Open an IXRARIX example ConcreteSection project file (.csp).", (string)null);
-            UICommands.OpenProject = UICommands.CreateCommand("Open Project", "OpenProject", "Open an existing ConcreteSection project file (.csp).", (string)null);
-            UICommands.OpenRecentFile = UICommands.CreateCommand("Open Recent File", "OpenRecentFile", "Open a recently saved project file.", (string)null);
-            UICommands.PageSetup = UICommands.CreateCommand("Page Setup", "PageSetup", "Define the print, page orientation, and other print settings.", (string)null);
-            UICommands.Print = UICommands.CreateCommand("Print", "Print", "Prints the active window.", (string)null);
-            UICommands.PrintPreview = UICommands.CreateCommand("Print Preview", "PrintPreview", "Preview how the active report will look when printed.", (string)null);
-            UICommands.SaveProject = UICommands.CreateCommand("Save Project", "SaveProject", "Save the open ConcreteSection project to a file.", (string)null);
-            UICommands.SaveProjectAs = UICommands.CreateCommand("Save Project As", "SaveProjectAs", "Save the open ConcreteSection project to a file, specifying a filename and location.", (string)null);
-            UICommands.Copy = UICommands.CreateCommand("Copy", "Copy", "Copy the selected items to the clipboard. Copies the Graphic window as an image.", (string)null);
-            UICommands.Delete = UICommands.CreateCommand("Delete", "Delete", "Remove the selected items.", (string)null);
-            UICommands.Paste = UICommands.CreateCommand("Paste", "Paste", "Generate copies. Paste items from the clipboard.", (string)null);
-            UICommands.Preferences = UICommands.CreateCommand("Preferences", "Preferences", "Customize your settings for colors, sizes, fonts, reports, files, warnings, etc...", (string)null);
-            UICommands.Redo = UICommands.CreateCommand("Redo", "Redo", "Restore the previous undo operation.", (string)null);
-            UICommands.Undo = UICommands.CreateCommand("Undo", "Undo", "Repeal the last command action.", (string)null);
-            UICommands.InvertSelection = UICommands.CreateCommand("Invert", "InvertSelection", "Toggle the selection status of objects in the view.", (string)null);
-            UICommands.PanDown = UICommands.CreateCommand("Pan Down", "PanDown", "Pan the view to the downward.", (string)null);
-            UICommands.PanLeft = UICommands.CreateCommand("Pan Left", "PanLeft", "Pan the view to the left.", (string)null);
-            UICommands.PanRight = UICommands.CreateCommand("Pan Right", "PanRight", "Pan the view to the right.", (string)null);
-            UICommands.PanUp = UICommands.CreateCommand("Pan Up", "PanUp", "Pan the view upward.", (string)null);
-            UICommands.RotateAboutHorizontal = UICommands.CreateCommand("Rotate Horizontal", "RotateAboutHorizontal", "Spin the view up a bit about the screen horizontal axis. (Shift+Click rotates down)", (string)null);
-            UICommands.RotateAboutVertical = UICommands.CreateCommand("Rotate Vertical", "RotateAboutVertical", "Spin the view left a bit about the screen vertical axis. (Shift+Click rotates right)", (string)null);
-            UICommands.ZoomArea = UICommands.CreateCommand("Zoom Area", "ZoomArea", "Draw a box around the area to view.", (string)null);
-            UICommands.ZoomIn = UICommands.CreateCommand("Zoom In", "ZoomIn", "Get a closer look at the structure. Hint: Use the mouse wheel to zoom into a specific location.", (string)null);
-            UICommands.ZoomOut = UICommands.CreateCommand("Zoom Out", "ZoomOut", "Back out the view, making the structure smaller.", (string)null);
-            UICommands.ZoomToFit = UICommands.CreateCommand("Zoom All", "ZoomToFit", "Fit the entire structure in the window.", (string)null);
+            UICommands.NewProject = UICommands.CreateCommand("New Project", "NewProject", "Start a new blank project, where you can sketch your custom cross section.");
+            UICommands.OpenExample = UICommands.CreateCommand("Open Example Project", "OpenExample", "Open an IXRARIX example ConcreteSection project file (.csp).");
+            UICommands.OpenProject = UICommands.CreateCommand("Open Project", "OpenProject", "Open an existing ConcreteSection project file (.csp).");
+            UICommands.OpenRecentFile = UICommands.CreateCommand("Open Recent File", "OpenRecentFile", "Open a recently saved project file.");
+            UICommands.PageSetup = UICommands.CreateCommand("Page Setup", "PageSetup", "Define the print, page orientation, and other print settings.");
+            UICommands.Print = UICommands.CreateCommand("Print", "Print", "Prints the active window.");
+            UICommands.PrintPreview = UICommands.CreateCommand("Print Preview", "PrintPreview", "Preview how the active report will look when printed.");
+            UICommands.SaveProject = UICommands.CreateCommand("Save Project", "SaveProject", "Save the open ConcreteSection project to a file.");
+            UICommands.SaveProjectAs = UICommands.CreateCommand("Save Project As", "SaveProjectAs", "Save the open ConcreteSection project to a file, specifying a filename and location.");
+            UICommands.Copy = UICommands.CreateCommand("Copy", "Copy", "Copy the selected items to the clipboard. Copies the Graphic window as an image.");
+            UICommands.Delete = UICommands.CreateCommand("Delete", "Delete", "Remove the selected items.");
+            UICommands.Paste = UICommands.CreateCommand("Paste", "Paste", "Generate copies. Paste items from the clipboard.");
+            UICommands.Preferences = UICommands.CreateCommand("Preferences", "Preferences", "Customize your settings for colors, sizes, fonts, reports, files, warnings, etc...");
+            UICommands.Redo = UICommands.CreateCommand("Redo", "Redo", "Restore the previous undo operation.");
+            UICommands.Undo = UICommands.CreateCommand("Undo", "Undo", "Repeal the last command action.");
+            UICommands.InvertSelection = UICommands.CreateCommand("Invert", "InvertSelection", "Toggle the selection status of objects in the view.");
+            UICommands.PanDown = UICommands.CreateCommand("Pan Down", "PanDown", "Pan the view to the downward.");
+            UICommands.PanLeft = UICommands.CreateCommand("Pan Left", "PanLeft", "Pan the view to the left.");
+            UICommands.PanRight = UICommands.CreateCommand("Pan Right", "PanRight", "Pan the view to the right.");
+            UICommands.PanUp = UICommands.CreateCommand("Pan Up", "PanUp", "Pan the view upward.");
+            UICommands.RotateAboutHorizontal = UICommands.CreateCommand("Rotate Horizontal", "RotateAboutHorizontal", "Spin the view up a bit about the screen horizontal axis. (Shift+Click rotates down)");
+            UICommands.RotateAboutVertical = UICommands.CreateCommand("Rotate Vertical", "RotateAboutVertical", "Spin the view left a bit about the screen vertical axis. (Shift+Click rotates right)");
+            UICommands.ZoomArea = UICommands.CreateCommand("Zoom Area", "ZoomArea", "Draw a box around the area to view.");
+            UICommands.ZoomIn = UICommands.CreateCommand("Zoom In", "ZoomIn", "Get a closer look at the structure. Hint: Use the mouse wheel to zoom into a specific location.");
+            UICommands.ZoomOut = UICommands.CreateCommand("Zoom Out", "ZoomOut", "Back out the view, making the structure smaller.");
+            UICommands.ZoomToFit = UICommands.CreateCommand("Zoom All", "ZoomToFit", "Fit the entire structure in the window.");
             // The caption is derived from the command name by splitting camel case, so renaming
             // cmdName also changes the visible text.
-            UICommands.ToggleFindTool = UICommands.CreateCommand(StringHelpers.SplitCamelCase("ToggleFindTool"), "ToggleFindTool", "Show or hide the find tool", (string)null);
-            UICommands.ToggleProjectManager = UICommands.CreateCommand(StringHelpers.SplitCamelCase("ToggleProjectManager"), "ToggleProjectManager", "Show or hide the project manager", (string)null);
-            UICommands.DrawAreas = UICommands.CreateCommand("Draw Arbitrary", "DrawAreas", "Set drawing mode: Draw a boundary for the cross section. Once drawn you can toggle its 'Is a Hole' property.", (string)null);
-            UICommands.DrawRectangularBoundary = UICommands.CreateCommand("Draw Rectangular", "DrawRectangularBoundary", "Set drawing mode: Draw a rectangular section boundary or hole.", (string)null);
-            UICommands.DrawCircularBoundary = UICommands.CreateCommand("Draw Circular", "DrawCircularBoundary", "Set drawing mode: Draw a circular section boundary or hole.", (string)null);
-            UICommands.DrawPolygonBoundary = UICommands.CreateCommand("Draw Polygon", "DrawPolygonBoundary", "Set drawing mode: Draw a regular polygon section boundary or hole.", (string)null);
-            UICommands.PlaceReinforcement = UICommands.CreateCommand("Place Rebar", "PlaceReinforcement", "Set drawing mode: Place reinforcing steel by clicking on any grid point. You may edit location after placing.", (string)null);
-            UICommands.CreateReinforcementGroup = UICommands.CreateCommand("Create Rebar Group", "CreateReinforcementGroup", "Create a reinforcing pattern by selecting a shape and then making copies of it.", (string)null);
-            UICommands.DrawNothing = UICommands.CreateCommand("Draw Nothing", "DrawNothing", "Disable drawing mode: Mouse clicks or drags do not create anything.", (string)null);
+            UICommands.ToggleFindTool = UICommands.CreateCommand(StringHelpers.SplitCamelCase("ToggleFindTool"), "ToggleFindTool", "Show or hide the find tool");
+            UICommands.ToggleProjectManager = UICommands.CreateCommand(StringHelpers.SplitCamelCase("ToggleProjectManager"), "ToggleProjectManager", "Show or hide the project manager");
+            UICommands.DrawAreas = UICommands.CreateCommand("Draw Arbitrary", "DrawAreas", "Set drawing mode: Draw a boundary for the cross section. Once drawn you can toggle its 'Is a Hole' property.");
+            UICommands.DrawRectangularBoundary = UICommands.CreateCommand("Draw Rectangular", "DrawRectangularBoundary", "Set drawing mode: Draw a rectangular section boundary or hole.");
+            UICommands.DrawCircularBoundary = UICommands.CreateCommand("Draw Circular", "DrawCircularBoundary", "Set drawing mode: Draw a circular section boundary or hole.");
+            UICommands.DrawPolygonBoundary = UICommands.CreateCommand("Draw Polygon", "DrawPolygonBoundary", "Set drawing mode: Draw a regular polygon section boundary or hole.");
+            UICommands.PlaceReinforcement = UICommands.CreateCommand("Place Rebar", "PlaceReinforcement", "Set drawing mode: Place reinforcing steel by clicking on any grid point. You may edit location after placing.");
+            UICommands.CreateReinforcementGroup = UICommands.CreateCommand("Create Rebar Group", "CreateReinforcementGroup", "Create a reinforcing pattern by selecting a shape and then making copies of it.");
+            UICommands.DrawNothing = UICommands.CreateCommand("Draw Nothing", "DrawNothing", "Disable drawing mode: Mouse clicks or drags do not create anything.");
             // The override image argument is left out here, so it defaults to null and the icon
             // follows cmdName, for example "QuickRectangle32.png".
             UICommands.QuickRectangle = UICommands.CreateCommand("Rectangle", "QuickRectangle", "Quickly create a reinforced concrete section");
@@ -179,31 +179,31 @@ namespace IXRARIX.ConcreteSection
             UICommands.QuickEncasedRectangle = UICommands.CreateCommand("Encased Rectangle", "QuickEncasedRectangle", "Quickly create a reinforced concrete section");
             UICommands.QuickEncasedCircle = UICommands.CreateCommand("Encased Circle", "QuickEncasedCircle", "Quickly create a reinforced concrete section");
             UICommands.GenerateCopies = UICommands.CreateCommand("Generate Copies", "GenerateCopies", "Make copies of selected model and load items.");
-            UICommands.MergeSelectedAreas = UICommands.CreateCommand("Merge Boundaries", "MergeSelectedAreas", "Combine selected boundaries.", (string)null);
-            UICommands.Move = UICommands.CreateCommand("Move Model", "Move", "Relocate the entire model in the global coordinate system, or just the selected portion.", (string)null);
-            UICommands.Rotate = UICommands.CreateCommand("Rotate Model", "Rotate", "Rotate the model or selected items about an arbitrary point and axis.  Areas will be changed to customized vertex areas.", (string)null);
-            UICommands.AddVerticalColumnLine = UICommands.CreateCommand("Add Column Line Y", "AddVerticalColumnLine", "Add a column line, parallel to the global Y direction, at the X position you specify.", (string)null);
-            UICommands.AddHorizontalColumnLine = UICommands.CreateCommand("Add Column Line X", "AddHorizontalColumnLine", "Add a column line, parallel to the global X direction, at the Y position you specify.", (string)null);
-            UICommands.InsertVertex = UICommands.CreateCommand("Insert Vertex", "InsertVertex", "Add a vertex between the two selected vertices.", (string)null);
-            UICommands.CopySelectedLoadsToOtherCases = UICommands.CreateCommand("Copy Loads to Cases", "CopySelectedLoadsToOtherCases", "Copy and scales loads from one service case to others.", (string)null);
+            UICommands.MergeSelectedAreas = UICommands.CreateCommand("Merge Boundaries", "MergeSelectedAreas", "Combine selected boundaries.");
+            UICommands.Move = UICommands.CreateCommand("Move Model", "Move", "Relocate the entire model in the global coordinate system, or just the selected portion.");
+            UICommands.Rotate = UICommands.CreateCommand("Rotate Model", "Rotate", "Rotate the model or selected items about an arbitrary point and axis.  Areas will be changed to customized vertex areas.");
+            UICommands.AddVerticalColumnLine = UICommands.CreateCommand("Add Column Line Y", "AddVerticalColumnLine", "Add a column line, parallel to the global Y direction, at the X position you specify.");
+            UICommands.AddHorizontalColumnLine = UICommands.CreateCommand("Add Column Line X", "AddHorizontalColumnLine", "Add a column line, parallel to the global X direction, at the Y position you specify.");
+            UICommands.InsertVertex = UICommands.CreateCommand("Insert Vertex", "InsertVertex", "Add a vertex between the two selected vertices.");
+            UICommands.CopySelectedLoadsToOtherCases = UICommands.CreateCommand("Copy Loads to Cases", "CopySelectedLoadsToOtherCases", "Copy and scales loads from one service case to others.");
             UICommands.CreateLoad = UICommands.CreateCommand("Apply Load", "CreateLoad", "Create a load on any selected slabs, load points, beams or walls in the active load case.");
             UICommands.LoadCaseManager = UICommands.CreateCommand("Load Case Manager", "LoadCaseManager", "View or make changes to load cases and combinations. Manage building code combinations and create custom combinations.");
-            UICommands.ReportSelectedItems = UICommands.CreateCommand("Report Selected", "ReportSelectedItems", "Create a quick report for selected items in the active window.", (string)null);
-            UICommands.EmptyReport = UICommands.CreateCommand("Create Custom Report", "EmptyReport", "Creates a new empty report and shows it for you.  Tables of your choice can be added.", (string)null);
-            UICommands.ReportFullProject = UICommands.CreateCommand("Report All", "ReportFullProject", "Creates a new report which shows most relevant project information as well as graphic images, using many of the current window settings.", (string)null);
-            UICommands.AddStickyNote = UICommands.CreateCommand("Add Sticky Note", "AddStickyNote", "Place a note on the screen with your own text, saves with the project, and prints.", (string)null);
+            UICommands.ReportSelectedItems = UICommands.CreateCommand("Report Selected", "ReportSelectedItems", "Create a quick report for selected items in the active window.");
+            UICommands.EmptyReport = UICommands.CreateCommand("Create Custom Report", "EmptyReport", "Creates a new empty report and shows it for you.  Tables of your choice can be added.");
+            UICommands.ReportFullProject = UICommands.CreateCommand("Report All", "ReportFullProject", "Creates a new report which shows most relevant project information as well as graphic images, using many of the current window settings.");
+            UICommands.AddStickyNote = UICommands.CreateCommand("Add Sticky Note", "AddStickyNote", "Place a note on the screen with your own text, saves with the project, and prints.");
             UICommands.ChangeUnits = UICommands.CreateCommand("Manage Units", "ChangeUnits", "Customize unit styles available for the display of physical quantities.");
             // The tooltip comes from a shared precision helper rather than a literal, so it
             // changes wherever that text is edited.
-            UICommands.IncreasePrecision = UICommands.CreateCommand("Precision", "IncreasePrecision", IXRARIX.Core.Units.Support.DisplayPrecision.PrecisionTooltip, (string)null);
-            UICommands.About = UICommands.CreateCommand("About", "About", "Get copyright, build, license and system information. Check for IXRARIX updates.", (string)null);
-            UICommands.FAQ = UICommands.CreateCommand("FAQ Answers", "FAQ", "IXRARIX licensing and business policy answers, available 24/7.", (string)null);
-            UICommands.Help = UICommands.CreateCommand("Help", "Help", "View User's Guide", (string)null);
-            UICommands.OpenCustomData = UICommands.CreateCommand("Custom Data", "OpenCustomData", "Open the folder that contains your custom shapes, materials, unit styles, and more.", (string)null);
-            UICommands.CustomColumnLines = UICommands.CreateCommand("Custom Column Lines", "CustomColumnLines", "Open a dialog to create custom column lines.", (string)null);
-            UICommands.SoftwareLicense = UICommands.CreateCommand("License", "SoftwareLicense", "View, refresh, or deactivate your current license.", (string)null);
-            UICommands.TechnicalSupport = UICommands.CreateCommand("Support", "TechnicalSupport", "Visit vendor.example to get information regarding technical support.", (string)null);
-            UICommands.ViewTraining = UICommands.CreateCommand("Training", "ViewTraining", "Visit vendor.example to see free training videos on how to use ConcreteSection.", (string)null);
+            UICommands.IncreasePrecision = UICommands.CreateCommand("Precision", "IncreasePrecision", IXRARIX.Core.Units.Support.DisplayPrecision.PrecisionTooltip);
+            UICommands.About = UICommands.CreateCommand("About", "About", "Get copyright, build, license and system information. Check for IXRARIX updates.");
+            UICommands.FAQ = UICommands.CreateCommand("FAQ Answers", "FAQ", "IXRARIX licensing and business policy answers, available 24/7.");
+            UICommands.Help = UICommands.CreateCommand("Help", "Help", "View User's Guide");
+            UICommands.OpenCustomData = UICommands.CreateCommand("Custom Data", "OpenCustomData", "Open the folder that contains your custom shapes, materials, unit styles, and more.");
+            UICommands.CustomColumnLines = UICommands.CreateCommand("Custom Column Lines", "CustomColumnLines", "Open a dialog to create custom column lines.");
+            UICommands.SoftwareLicense = UICommands.CreateCommand("License", "SoftwareLicense", "View, refresh, or deactivate your current license.");
+            UICommands.TechnicalSupport = UICommands.CreateCommand("Support", "TechnicalSupport", "Visit vendor.example to get information regarding technical support.");
+            UICommands.ViewTraining = UICommands.CreateCommand("Training", "ViewTraining", "Visit vendor.example to see free training videos on how to use ConcreteSection.");
         }
 
         /// <summary>

@@ -244,12 +244,12 @@ namespace IXRARIX.ConcreteSection.Graphics.Layers.Model
                     // layer or was added earlier in this loop.
                     if (!scl.Contains(l.Parent) && !list.Any(lay => lay == l.Parent))
                     {
-                        list.Add((ServiceCase) l.Parent);
+                        list.Add(l.Parent);
                         var lay = mServiceCaseLayers.FirstOrDefault(m => m.LoadCaseID == l.Parent.ID);
                         if (lay == null)
                         {
                             lay = new ServiceCaseLayer(l.Parent, this);
-                            mServiceCaseLayers.Add((ServiceCaseLayer)lay);
+                            mServiceCaseLayers.Add(lay);
                         }
                         if (!mAllChildLayers.Contains(lay))
                         {
@@ -378,7 +378,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Layers.Model
                 var lines = mColumnLineLayer.VisibleVisualObjects();
                 foreach (var clv in lines)
                 {
-                    ((BaseVisual3D)clv).Update();
+                    clv.Update();
                 }
                
             }

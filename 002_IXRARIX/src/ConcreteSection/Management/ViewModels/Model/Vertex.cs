@@ -358,11 +358,9 @@ namespace IXRARIX.ConcreteSection.Management.ViewModels.Model
         {
             get
             {
-                // Only a location template that is a Vertex is returned; any other type yields
-                // null.
                 if (mUILocation.Template != null)
                 {
-                    return mUILocation.Template as Vertex;
+                    return mUILocation.Template;
                 }
                 return null;
             }
@@ -563,7 +561,7 @@ namespace IXRARIX.ConcreteSection.Management.ViewModels.Model
             {
                 if (mTemplate == null && mLocation.Template != null)
                 {
-                    mTemplate = mLocation.Template as Vertex;
+                    mTemplate = mLocation.Template;
                 }
 
                 return mTemplate;

@@ -197,16 +197,14 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Results
             foreach (RebarResult bar in mResult.PlateResults)
             {
                 var points = new List<System.Windows.Point>();
-                RebarResult seg = bar;
-                foreach (IPoint3D corner in seg.Plate.Boundary.CornerPoints)
+                foreach (IPoint3D corner in bar.Plate.Boundary.CornerPoints)
                 {
                     points.Add(new System.Windows.Point(corner.X - this.modelOffset.X, corner.Y - this.modelOffset.Y));
                 }
                 Curve.Add(points);
             }
-            new Model3DGroup();
             var meshGeometry = CreateExtrudedMeshGeometry(Curve, new List<List<System.Windows.Point>>(), true);
-            this.pictureViewObject.Geometry = (Geometry3D)meshGeometry;
+            this.pictureViewObject.Geometry = meshGeometry;
             this.pictureViewObject.Material = this.Material;
             this.pictureViewObject.Transform = this.pictureViewTransform.Transform;
             this.pictureViewVisuals.Children.Clear();
@@ -243,11 +241,9 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Results
         {
             get
             {
-                int order = 1;
                 // Gives a constant length of 3 model units, centred on the bar position in
                 // SetTransformation.
-                double length = 2 + order;
-                return length;
+                return 3;
             }
         }
 
@@ -692,7 +688,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Results
                 MeshGeometry3D plateMesh = (MeshGeometry3D)pictureViewObject.Geometry;
                 if (plateMesh == null) return;
                 PointCollection texcords = new System.Windows.Media.PointCollection();
-                int plateCount = (int)mResult.StressStrain.Count;
+                int plateCount = mResult.StressStrain.Count;
                 for (int i = 0; i < plateCount; i++)
                 {
                     // Three values are read per mesh result, so values must hold at least three
@@ -718,7 +714,7 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Results
                 MeshGeometry3D concreteMesh = (MeshGeometry3D)lineViewPlane.Geometry;
                 if (concreteMesh == null) return;
                 PointCollection texcords = new System.Windows.Media.PointCollection();
-                int concreteCount = (int)mResult.StressStrain.Count;
+                int concreteCount = mResult.StressStrain.Count;
                 for (int i = 0; i < concreteCount; i++)
                 {
                     Point tex1 = new System.Windows.Point(mTextures[i * 3], 0.5);
