@@ -9,6 +9,9 @@ using System.Windows.Input;
 using static IXRARIX.ConcreteSection.Management.CS;
 using IXRARIX.Core.Utility;
 using IXRARIX.Data.Report;
+using IXRARIX.ConcreteSection.Data.Reporting.LoadTables;
+using IXRARIX.ConcreteSection.Data.Reporting.ProjectTables;
+using IXRARIX.ConcreteSection.Data.Reporting.ResultTables;
 
 namespace IXRARIX.ConcreteSection.Controls
 {
@@ -95,7 +98,7 @@ namespace IXRARIX.ConcreteSection.Controls
                 var error = meshInfo.Error;
                 return new GenericItem(StatusType.Failure, error.Heading, null,
                     error.Details.Any() ? error.Details.WordWrap(30) : null,
-                    GetTables(t => t.Title == "Warnings/Errors"));
+                    GetTables(t => t.Title == WarningsTable.TitleString));
             }
 
             if (Controller.Project.MeshingInfo?.HasWarning ?? false)
@@ -130,7 +133,7 @@ namespace IXRARIX.ConcreteSection.Controls
             {
                 return new LoadStatusItem(StatusType.Okay, "Load Status", null,
                     $"The project contains {Controller.Project.Loads.Count()} load(s).\nClick for more information.",
-                    GetTables(t => t.Title == "Loads" || t.Title == "Service Load Cases" || t.Title == "Factored Load Combinations"));
+                    GetTables(t => t.Title == PointLoadTable.TitleString || t.Title == ServiceCaseTable.TitleString || t.Title == FactoredCombinationTable.TitleString));
             }
             return new LoadStatusItem(StatusType.Warning, "No Loads", null,
                 "The project does not contain any applied loads.\nAdd loads to see concrete and rebar specific results.",
@@ -151,7 +154,7 @@ namespace IXRARIX.ConcreteSection.Controls
             {
                 return new AnalysisItem(StatusType.Failure, "Analysis Failed", null,
                     new[] { analysisInfo.Error.Print() }.WordWrap(50),
-                    GetTables(t => t.Title == "Analysis Log"));
+                    GetTables(t => t.Title == AnalysisLogTable.TitleString));
             }
             var hasResults = Controller.Project.Results.Any();
             // The control name must match the literal tested in the click handler for navigation
@@ -161,7 +164,7 @@ namespace IXRARIX.ConcreteSection.Controls
             if (analysisInfo.HasWarning)
             {
                 return new AnalysisItem(StatusType.Warning, "Analysis Done", control,
-                    $"{analysisInfo.CombinedWarning()}\nClick for more information.", string.IsNullOrEmpty(control) ? GetTables(t => t.Title == "Analysis Log") : null);
+                    $"{analysisInfo.CombinedWarning()}\nClick for more information.", string.IsNullOrEmpty(control) ? GetTables(t => t.Title == AnalysisLogTable.TitleString) : null);
             }
             var message = "The Analysis was successful.";
             if (hasResults)
@@ -182,11 +185,11 @@ namespace IXRARIX.ConcreteSection.Controls
             {
                 return new AnalysisItem(StatusType.Failure, "Moment Unity > 1.0", null,
                     "The moment unity value has exceeded 1.0 for at least one Result Case.\nClick for more information.",
-                    GetTables(t => t.Title == "Moment Unity Checks"));
+                    GetTables(t => t.Title == UnityCheckTable.TitleString));
             }
             return new AnalysisItem(StatusType.Okay, "Moment Unity OK", null,
                 "The moment unity value is less than 1.0 for all Result Cases.\nClick for more information.",
-                GetTables(t => t.Title == "Moment Unity Checks"));
+                GetTables(t => t.Title == UnityCheckTable.TitleString));
         }
 
         private static IReadOnlyList<IReportTable> GetTables(System.Func<IReportTable, bool> predicFunc)

@@ -628,7 +628,7 @@ namespace IXRARIX.ConcreteSection.Management.ViewModels
     [Category("Miscellaneous")]
     [DisplayName("Location Tolerance")]
     [Description("A setting specifying how close verticies may be placed before ConcreteSection combines them.")]
-    [Units(ETUnit.LENGTH_SMALL_UNIT, ETUnitRange.SPECIFIED_RANGE, .001, 36)]
+    [Units(ETUnit.LENGTH_SMALL_UNIT, ETUnitRange.SPECIFIED_RANGE, Criteria.LOW_NODE_TOLERANCE, Criteria.HIGH_NODE_TOLERANCE)]
     public double NodalTolerance
     {
       get { return WrappedCriteria.NodalTolerance; }
