@@ -16,9 +16,8 @@ using Xunit;
 namespace IXRARIX.ConcreteSection.Tests.Data
 {
     /// <summary>
-    /// The controller's new, save, open, undo and redo. Project and CS can't be built yet (they need
-    /// the materials, loads, reports and meshing of later issues), so a small project of vertices
-    /// and areas, written like Project and read back through the controller like CS, stands in.
+    /// The controller's new, save, open, undo and redo, over a small project of vertices and areas,
+    /// written like Project and read back through the controller like CS.
     /// </summary>
     public class ControllerTests : IDisposable
     {

@@ -41,7 +41,7 @@ namespace IXRARIX.ConcreteSection.Tests.Validation
         {
             var folder = Directory.CreateTempSubdirectory().FullName;
             File.WriteAllText(Path.Combine(folder, "Column.csp"), "");
-            File.WriteAllText(Path.Combine(folder, "Column.txt"), "// a check that passes, then one that fails\nTestWait\n\nTestValue \"Case 1\" 3\n");
+            File.WriteAllText(Path.Combine(folder, "Column" + Validator.ScriptExtension), "// a check that passes, then one that fails\nTestWait\n\nTestValue \"Case 1\" 3\n");
             string opened = null;
             var report = new StringWriter();
 

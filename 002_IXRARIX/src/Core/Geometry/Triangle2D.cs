@@ -88,11 +88,9 @@ namespace IXRARIX.Core.Geometry
 
         public double Integrate(double[] function)
         {
-            double rtn = 0.0;
-
             // Exactly one value per vertex is required; any other length yields 0.
             if (function.Length != 3)
-                return rtn;
+                return 0.0;
 
             Point3D[] arrPts = new Point3D[3];
 
@@ -109,13 +107,10 @@ namespace IXRARIX.Core.Geometry
             // of the three vertex values, so the integral is that average times the area. With
             // values 1, 2, 3 and area 6 the result is 12.
             double z = -(plane3d.Normal.X * offSetPoint.X + plane3d.Normal.Y * offSetPoint.Y - plane3d.D) / plane3d.Normal.Z;
-            double area;
-
             // A vertical plane occurs only for a degenerate triangle; in that case the result is 0
             // and z above is not used.
             if (DoubleUtility.IsZero(plane3d.Normal.Z))
             {
-                area = Area();
                 return 0.0;
             }
 

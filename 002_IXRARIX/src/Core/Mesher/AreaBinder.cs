@@ -78,7 +78,7 @@ namespace IXRARIX.Core.Mesher
 
         private static Polygon3D ToPolygon(PathD path)
         {
-            return new Polygon3D(path.Select(p => (IPoint3D)new Point3D(p.x, p.y)));
+            return new Polygon3D(path.Select(p => new Point3D(p.x, p.y)));
         }
     }
 }

@@ -318,7 +318,7 @@ namespace IXRARIX.Data.Report
                 {
                     var cell = GeneratedCell(r, c);
                     values[c] = table.Columns[c].DataType == typeof(double)
-                        ? (object)(cell.IsNumber ? cell.Value * Unit.unitFactor(((TableColumn)mIncludedColumns[c]).UnitType) : double.NaN)
+                        ? (object)(cell.IsNumber ? cell.Value * Unit.unitFactor(mIncludedColumns[c].UnitType) : double.NaN)
                         : cell.Text;
                 }
                 table.Rows.Add(values);

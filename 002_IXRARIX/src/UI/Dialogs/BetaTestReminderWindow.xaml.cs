@@ -76,13 +76,13 @@ namespace IXRARIX.UI.Dialogs
 		{
 			// Hidden while the form is open and shown again afterwards, whatever the result.
 			this.Visibility = Visibility.Hidden;
-			BetaTestFeedbackForm bFBx = new BetaTestFeedbackForm(this.mCanSaveProject);
-			bFBx.Owner = this;
+			BetaTestFeedbackForm feedbackForm = new BetaTestFeedbackForm(this.mCanSaveProject);
+			feedbackForm.Owner = this;
 
-			bool? flag = bFBx.ShowDialog();
+			bool? flag = feedbackForm.ShowDialog();
 			// Submission runs only on a confirmed form; a false return from the callback shows the
 			// warning.
-			if (flag == true && !this.mSubmitFeedback(bFBx.Area, bFBx.ReportType, bFBx.Message, bFBx.SendProjectFile, bFBx.SendGraphic))
+			if (flag == true && !this.mSubmitFeedback(feedbackForm.Area, feedbackForm.ReportType, feedbackForm.Message, feedbackForm.SendProjectFile, feedbackForm.SendGraphic))
 			{
 				System.Windows.MessageBox.Show("Please check your internet connection and try again. If you are still unable to contact us, please email us at support@software-vendor.example.", Product.Information.Name, MessageBoxButton.OK, MessageBoxImage.Exclamation);
 			}

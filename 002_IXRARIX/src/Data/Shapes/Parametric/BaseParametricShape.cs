@@ -60,7 +60,7 @@ namespace IXRARIX.Data.Shapes.Parametric
         public IPolygon3D OutlinePolygon(int partNumber)
         {
             Debugging.AssertCondition(partNumber == 0, "a parametric shape has one outline");
-            return new Polygon3D(Corners.Select(p => (IPoint3D)new Point3D(p.X - CentroidX, p.Y - CentroidY)));
+            return new Polygon3D(Corners.Select(p => new Point3D(p.X - CentroidX, p.Y - CentroidY)));
         }
 
         public IPolygon3D HolePolygon(int partNumber) => throw new IXRARIXException("A parametric shape has no holes.");

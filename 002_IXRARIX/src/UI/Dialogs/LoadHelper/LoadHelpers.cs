@@ -24,9 +24,9 @@ namespace IXRARIX.UI.Dialogs.LoadHelper
         public static string stripLoadName(string fullText)
         {
             // Removes the first two characters only when the text starts with " (".
-            string i = " (";
-            if (fullText.StartsWith(i, StringComparison.Ordinal))
-                fullText = fullText.Remove(0, i.Length);
+            string prefix = " (";
+            if (fullText.StartsWith(prefix, StringComparison.Ordinal))
+                fullText = fullText.Remove(0, prefix.Length);
             int index = fullText.LastIndexOf('(');
             // Cuts the character before the last "(", so "Dead (2 kPa)" gives "Dead".
             if (index > 0)
