@@ -179,23 +179,23 @@ namespace IXRARIX.Core.Geometry
           Vector2D _diff1 = new Vector2D(_point2, _point1);
           Vector2D _diff2 = new Vector2D(_l.point(2), _l.point(1));
           Vector2D _diff3 = new Vector2D(_point1, _l.point(1));
-          double _cross4 = _diff1.Dot(_diff1);
-          double _cross1 = _diff1.Dot(_diff2);
-          double _cross2 = _diff2.Dot(_diff2);
-          double _cross3 = _diff1.Dot(_diff3);
-          double _cross5 = _diff2.Dot(_diff3);
-          double _denom = _cross4 * _cross2 - _cross1 * _cross1;
+          double _dot11 = _diff1.Dot(_diff1);
+          double _dot12 = _diff1.Dot(_diff2);
+          double _dot22 = _diff2.Dot(_diff2);
+          double _dot13 = _diff1.Dot(_diff3);
+          double _dot23 = _diff2.Dot(_diff3);
+          double _denom = _dot11 * _dot22 - _dot12 * _dot12;
           double _s;
           double _t;
           if (_denom < DoubleUtility.Tolerance * 10.0)
           {
             _s = 0.0;
-            _t = _cross1 > _cross2 ? _cross3 / _cross1 : _cross5 / _cross2;
+            _t = _dot12 > _dot22 ? _dot13 / _dot12 : _dot23 / _dot22;
           }
           else
           {
-            _s = (_cross1 * _cross5 - _cross2 * _cross3) / _denom;
-            _t = (_cross4 * _cross5 - _cross1 * _cross3) / _denom;
+            _s = (_dot12 * _dot23 - _dot22 * _dot13) / _denom;
+            _t = (_dot11 * _dot23 - _dot12 * _dot13) / _denom;
           }
 
           Vector2D _xs = new Vector2D(_diff3 + _diff1 * _s - _diff2 * _t);
@@ -222,12 +222,12 @@ namespace IXRARIX.Core.Geometry
           Vector2D _diff1 = new Vector2D(_point2, _point1);
           Vector2D _diff2 = new Vector2D(_l.point(2), _l.point(1));
           Vector2D _diff3 = new Vector2D(_point1, _l.point(1));
-          double _cross4 = _diff1.Dot(_diff1);
-          double _cross1 = _diff1.Dot(_diff2);
-          double _cross5 = _diff2.Dot(_diff2);
-          double _cross2 = _diff1.Dot(_diff3);
-          double _cross3 = _diff2.Dot(_diff3);
-          double _denom = _cross4 * _cross5 - _cross1 * _cross1;
+          double _dot11 = _diff1.Dot(_diff1);
+          double _dot12 = _diff1.Dot(_diff2);
+          double _dot22 = _diff2.Dot(_diff2);
+          double _dot13 = _diff1.Dot(_diff3);
+          double _dot23 = _diff2.Dot(_diff3);
+          double _denom = _dot11 * _dot22 - _dot12 * _dot12;
           double _t;
           double _s;
           // Near-parallel case: this segment's parameter is pinned at 0 and the other is found by
@@ -235,12 +235,12 @@ namespace IXRARIX.Core.Geometry
           if (_denom < DoubleUtility.Tolerance * 10.0)
           {
             _t = 0.0;
-            _s = _cross1 > _cross5 ? _cross2 / _cross1 : _cross3 / _cross5;
+            _s = _dot12 > _dot22 ? _dot13 / _dot12 : _dot23 / _dot22;
           }
           else
           {
-            _t = (_cross1 * _cross3 - _cross5 * _cross2) / _denom;
-            _s = (_cross4 * _cross3 - _cross1 * _cross2) / _denom;
+            _t = (_dot12 * _dot23 - _dot22 * _dot13) / _denom;
+            _s = (_dot11 * _dot23 - _dot12 * _dot13) / _denom;
           }
 
           Vector2D _xs = new Vector2D(_diff3 + _diff1 * _t - _diff2 * _s);
@@ -264,12 +264,12 @@ namespace IXRARIX.Core.Geometry
           Vector2D _diff1 = new Vector2D(_point2, _point1);
           Vector2D _diff2 = new Vector2D(_l.point(2), _l.point(1));
           Vector2D _diff3 = new Vector2D(_point1, _l.point(1));
-          double _cross1 = _diff1.Dot(_diff1);
-          double _cross2 = _diff1.Dot(_diff2);
-          double _cross3 = _diff2.Dot(_diff2);
-          double _cross4 = _diff1.Dot(_diff3);
-          double _cross5 = _diff2.Dot(_diff3);
-          double _denom = _cross1 * _cross3 - _cross2 * _cross2;
+          double _dot11 = _diff1.Dot(_diff1);
+          double _dot12 = _diff1.Dot(_diff2);
+          double _dot22 = _diff2.Dot(_diff2);
+          double _dot13 = _diff1.Dot(_diff3);
+          double _dot23 = _diff2.Dot(_diff3);
+          double _denom = _dot11 * _dot22 - _dot12 * _dot12;
           double _sN;
           double _sD = _denom;
           double _tN;
@@ -280,24 +280,24 @@ namespace IXRARIX.Core.Geometry
           {
             _sN = 0.0;
             _sD = 1.0;
-            _tN = _cross5;
-            _tD = _cross3;
+            _tN = _dot23;
+            _tD = _dot22;
           }
           else
           {
-            _sN = _cross2 * _cross5 - _cross3 * _cross4;
-            _tN = _cross1 * _cross5 - _cross2 * _cross4;
+            _sN = _dot12 * _dot23 - _dot22 * _dot13;
+            _tN = _dot11 * _dot23 - _dot12 * _dot13;
             if (_sN < 0.0)
             {
               _sN = 0.0;
-              _tN = _cross5;
-              _tD = _cross3;
+              _tN = _dot23;
+              _tD = _dot22;
             }
             else if (_sN > _sD)
             {
               _sN = _sD;
-              _tN = _cross5 + _cross2;
-              _tD = _cross3;
+              _tN = _dot23 + _dot12;
+              _tD = _dot22;
             }
           }
 
@@ -306,35 +306,35 @@ namespace IXRARIX.Core.Geometry
           if (_tN < 0.0)
           {
             _tN = 0.0;
-            if (-_cross4 < 0.0)
+            if (-_dot13 < 0.0)
             {
               _sN = 0.0;
             }
-            else if (-_cross4 > _cross1)
+            else if (-_dot13 > _dot11)
             {
               _sN = _sD;
             }
             else
             {
-              _sN = -_cross4;
-              _sD = _cross1;
+              _sN = -_dot13;
+              _sD = _dot11;
             }
           }
           else if (_tN > _tD)
           {
             _tN = _tD;
-            if (-_cross4 + _cross2 < 0.0)
+            if (-_dot13 + _dot12 < 0.0)
             {
               _sN = 0.0;
             }
-            else if (-_cross4 + _cross2 > _cross1)
+            else if (-_dot13 + _dot12 > _dot11)
             {
               _sN = _sD;
             }
             else
             {
-              _sN = -_cross4 + _cross2;
-              _sD = _cross1;
+              _sN = -_dot13 + _dot12;
+              _sD = _dot11;
             }
           }
           double _sc = Math.Abs(_sN) < DoubleUtility.Tolerance ? 0.0 : _sN / _sD;
