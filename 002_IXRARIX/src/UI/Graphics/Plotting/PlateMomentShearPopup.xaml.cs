@@ -230,12 +230,9 @@ namespace IXRARIX.UI.Graphics.Plotting
         /// </summary>
         private void mMyCheckBox_Click(object sender, RoutedEventArgs e)
         {
-            Nullable<Boolean> AA;
-
-            AA = this.mMyCheckBox.IsChecked;
             // IsChecked is read through Value, so a checkbox in the indeterminate state would
             // throw here. These checkboxes are not declared three-state.
-            if (AA.Value == true)
+            if (this.mMyCheckBox.IsChecked.Value == true)
             {
                 this.mPlot4.Visibility = System.Windows.Visibility.Visible;
             }
@@ -252,10 +249,7 @@ namespace IXRARIX.UI.Graphics.Plotting
         }
         private void mVyCheckBox_Click(object sender, RoutedEventArgs e)
         {
-            Nullable<Boolean> AA;
-
-            AA = this.mVyCheckBox.IsChecked;
-            if (AA.Value == true)
+            if (this.mVyCheckBox.IsChecked.Value == true)
             {
                 this.mPlot3.Visibility = System.Windows.Visibility.Visible;
             }
@@ -268,10 +262,7 @@ namespace IXRARIX.UI.Graphics.Plotting
         }
         private void mVxCheckBox_Click(object sender, RoutedEventArgs e)
         {
-            Nullable<Boolean> AA;
-
-            AA = this.mVxCheckBox.IsChecked;
-            if (AA.Value == true)
+            if (this.mVxCheckBox.IsChecked.Value == true)
             {
                 this.mPlot1.Visibility = System.Windows.Visibility.Visible;
             }
@@ -284,10 +275,7 @@ namespace IXRARIX.UI.Graphics.Plotting
         }
         private void mMxCheckBox_Click(object sender, RoutedEventArgs e)
         {
-            Nullable<Boolean> AA;
-
-            AA = this.mMxCheckBox.IsChecked;
-            if (AA.Value == true)
+            if (this.mMxCheckBox.IsChecked.Value == true)
             {
                 this.mPlot2.Visibility = System.Windows.Visibility.Visible;
             }
@@ -300,10 +288,7 @@ namespace IXRARIX.UI.Graphics.Plotting
         }
         private void mBearingCheckBox_Click(object sender, RoutedEventArgs e)
         {
-            Nullable<Boolean> AA;
-
-            AA = this.mBearingCheckBox.IsChecked;
-            if (AA.Value == true)
+            if (this.mBearingCheckBox.IsChecked.Value == true)
             {
                 this.mPlot5.Visibility = System.Windows.Visibility.Visible;
             }
@@ -322,15 +307,15 @@ namespace IXRARIX.UI.Graphics.Plotting
         /// </summary>
         private void PlateMomentShearPopup_Loaded(object sender, RoutedEventArgs e)
         {
-            Double ALLOTTEDWIDTH;
+            Double allottedWidth;
             // The fonts are applied before any measuring, because ComputeDesiredTextBlockWidth
             // reads the TextBlock's current font.
             IXRARIX.UI.Utilities.TextUtility.SetTextBlockFont(this.mTextFont.FontValue, this.mCoordinateText);
             IXRARIX.UI.Utilities.TextUtility.SetTextBlockFont(this.mTextFont.FontValue, this.mResultCaseText);
 
             // Coordinates, Resultcase
-            ALLOTTEDWIDTH = ((this.ActualWidth - this.mGrid.Margin.Left) - this.mGrid.Margin.Right) / 2.0;
-            if (ComputeDesiredTextBlockWidth(mCoordinateText) > ALLOTTEDWIDTH)
+            allottedWidth = ((this.ActualWidth - this.mGrid.Margin.Left) - this.mGrid.Margin.Right) / 2.0;
+            if (ComputeDesiredTextBlockWidth(mCoordinateText) > allottedWidth)
             {
                 // The dots are appended before measuring, so the width the loop tests already
                 // includes them.
@@ -340,31 +325,31 @@ namespace IXRARIX.UI.Graphics.Plotting
                 // The loop aims for 95% of the allotted width to leave a small gap, and stops once
                 // the text is shorter than five characters so Substring never gets a negative
                 // length.
-                while (ComputeDesiredTextBlockWidth(mCoordinateText) > ALLOTTEDWIDTH * 0.95 && mCoordinateText.Text.Length >= 5)
+                while (ComputeDesiredTextBlockWidth(mCoordinateText) > allottedWidth * 0.95 && mCoordinateText.Text.Length >= 5)
                     mCoordinateText.Text = mCoordinateText.Text.Substring(0, mCoordinateText.Text.Length - 4) + "...";
             }
 
-            if (ComputeDesiredTextBlockWidth(mResultCaseText) > ALLOTTEDWIDTH)
+            if (ComputeDesiredTextBlockWidth(mResultCaseText) > allottedWidth)
             {
                 mResultCaseText.Text += "...";
-                while (ComputeDesiredTextBlockWidth(mResultCaseText) > ALLOTTEDWIDTH * 0.95 && mResultCaseText.Text.Length >= 5)
+                while (ComputeDesiredTextBlockWidth(mResultCaseText) > allottedWidth * 0.95 && mResultCaseText.Text.Length >= 5)
                     mResultCaseText.Text = mResultCaseText.Text.Substring(0, mResultCaseText.Text.Length - 4) + "...";
             }
 
             // Engineer, Project
-            ALLOTTEDWIDTH = ((this.ActualWidth - this.mGrid.Margin.Left) - this.mGrid.Margin.Right) * 0.67;
-            if (ComputeDesiredTextBlockWidth(mProjectTitle) > ALLOTTEDWIDTH)
+            allottedWidth = ((this.ActualWidth - this.mGrid.Margin.Left) - this.mGrid.Margin.Right) * 0.67;
+            if (ComputeDesiredTextBlockWidth(mProjectTitle) > allottedWidth)
             {
                 mProjectTitle.Text += "...";
-                while (ComputeDesiredTextBlockWidth(mProjectTitle) > ALLOTTEDWIDTH * 0.95 && mProjectTitle.Text.Length >= 5)
+                while (ComputeDesiredTextBlockWidth(mProjectTitle) > allottedWidth * 0.95 && mProjectTitle.Text.Length >= 5)
                     mProjectTitle.Text = mProjectTitle.Text.Substring(0, mProjectTitle.Text.Length - 4) + "...";
             }
 
-            ALLOTTEDWIDTH = ((this.ActualWidth - this.mGrid.Margin.Left) - this.mGrid.Margin.Right) * 0.33;
-            if (ComputeDesiredTextBlockWidth(mEngineerName) > ALLOTTEDWIDTH)
+            allottedWidth = ((this.ActualWidth - this.mGrid.Margin.Left) - this.mGrid.Margin.Right) * 0.33;
+            if (ComputeDesiredTextBlockWidth(mEngineerName) > allottedWidth)
             {
                 mEngineerName.Text += "...";
-                while (ComputeDesiredTextBlockWidth(mEngineerName) > ALLOTTEDWIDTH * 0.95 && mEngineerName.Text.Length >= 5)
+                while (ComputeDesiredTextBlockWidth(mEngineerName) > allottedWidth * 0.95 && mEngineerName.Text.Length >= 5)
                     mEngineerName.Text = mEngineerName.Text.Substring(0, mEngineerName.Text.Length - 4) + "...";
             }
         }
