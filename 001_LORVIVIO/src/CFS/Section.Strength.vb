@@ -297,7 +297,7 @@ Partial Friend Class Section
 
             'Shear
             Vn = Prop.Avx * Material.Fy(5)
-            EffectiveProperties.ResetProp(Me, 0)
+            EffectiveProperties.ResetProp(Me, EffectivePropertiesTypes.effNet)
 
             If Material.N(2) > 0.0! Then
                 'Welded round tubes
@@ -899,9 +899,9 @@ Partial Friend Class Section
                 PropEff.A = Pn / Fy
             Else
                 'Get effective area
-                EffectiveProperties.ResetProp(Me, 0)
+                EffectiveProperties.ResetProp(Me, EffectivePropertiesTypes.effNet)
                 ' The axial load passed to EffProp is PropEff.A * Fy as it stands after the reset.
-                EffectiveProperties.EffProp(Me, PropEff.A * Fy, 0, 0, 0, Spec)
+                EffectiveProperties.EffProp(Me, PropEff.A * Fy, 0, 0, EffectivePropertiesTypes.effNet, Spec)
                 Strength.Msg = Strength.Msg & PropEff.Msg
                 If CFS.blnTraceEffProp Then
                     strTrace = strTrace & PropEff.Trace & vbCrLf
@@ -964,7 +964,7 @@ Partial Friend Class Section
                 PropEff.Sxt = Prop.Sxt * PropEff.Sx / Prop.Sx
                 PropEff.Sxb = Prop.Sxb * PropEff.Sx / Prop.Sx
             Else
-                EffectiveProperties.ResetProp(Me, 0)
+                EffectiveProperties.ResetProp(Me, EffectivePropertiesTypes.effNet)
                 ' EffProp runs at least once. Iteration ends when PropEff.Iterate is False or when
                 ' Mnx changes by less than 0.1%. Both exit tests come before the EffProp call, so
                 ' on an early exit Mnx was computed from the PropEff now held.
@@ -988,7 +988,7 @@ Partial Friend Class Section
                     End If
                     If i > 1 AndAlso PropEff.Iterate = False Then Exit For
                     If i > 1 AndAlso Math.Abs(Mnx / Mnxopo - 1.0!) < 0.001! Then Exit For
-                    EffectiveProperties.EffProp(Me, 0, Mnx, 0, 0, Spec)
+                    EffectiveProperties.EffProp(Me, 0, Mnx, 0, EffectivePropertiesTypes.effNet, Spec)
                     Mnxopo = Mnx
                 Next
                 If CFS.blnTraceEffProp Then
@@ -1054,7 +1054,7 @@ Partial Friend Class Section
                 PropEff.Sxt = Prop.Sxt * PropEff.Sx / Prop.Sx
                 PropEff.Sxb = Prop.Sxb * PropEff.Sx / Prop.Sx
             Else
-                EffectiveProperties.ResetProp(Me, 0)
+                EffectiveProperties.ResetProp(Me, EffectivePropertiesTypes.effNet)
                 For i = 1 To 10 'limit of 10 iterations
                     If Material.N(2) > 0 Then
                         'Bending about the x axis
@@ -1074,7 +1074,7 @@ Partial Friend Class Section
                     End If
                     If i > 1 AndAlso PropEff.Iterate = False Then Exit For
                     If i > 1 AndAlso Math.Abs(Mnx / Mnxopo - 1.0!) < 0.001! Then Exit For
-                    EffectiveProperties.EffProp(Me, 0, -Mnx, 0, 0, Spec)
+                    EffectiveProperties.EffProp(Me, 0, -Mnx, 0, EffectivePropertiesTypes.effNet, Spec)
                     Mnxopo = Mnx
                 Next
                 If CFS.blnTraceEffProp Then
@@ -1137,7 +1137,7 @@ Partial Friend Class Section
                 PropEff.Syr = Prop.Syr * PropEff.Sy / Prop.Sy
                 PropEff.Syl = Prop.Syl * PropEff.Sy / Prop.Sy
             Else
-                EffectiveProperties.ResetProp(Me, 0)
+                EffectiveProperties.ResetProp(Me, EffectivePropertiesTypes.effNet)
                 For i = 1 To 10 'limit of 10 iterations
                     If Material.N(2) > 0 Then
                         'Bending about the y axis
@@ -1157,7 +1157,7 @@ Partial Friend Class Section
                     End If
                     If i > 1 AndAlso PropEff.Iterate = False Then Exit For
                     If i > 1 AndAlso Math.Abs(Mny / Mnyopo - 1.0!) < 0.001! Then Exit For
-                    EffectiveProperties.EffProp(Me, 0, 0, Mny, 0, Spec)
+                    EffectiveProperties.EffProp(Me, 0, 0, Mny, EffectivePropertiesTypes.effNet, Spec)
                     Mnyopo = Mny
                 Next
                 If CFS.blnTraceEffProp Then
@@ -1220,7 +1220,7 @@ Partial Friend Class Section
                 PropEff.Syr = Prop.Syr * PropEff.Sy / Prop.Sy
                 PropEff.Syl = Prop.Syl * PropEff.Sy / Prop.Sy
             Else
-                EffectiveProperties.ResetProp(Me, 0)
+                EffectiveProperties.ResetProp(Me, EffectivePropertiesTypes.effNet)
                 For i = 1 To 10 'limit of 10 iterations
                     If Material.N(2) > 0 Then
                         'Bending about the y axis
@@ -1238,7 +1238,7 @@ Partial Friend Class Section
                     End If
                     If i > 1 AndAlso PropEff.Iterate = False Then Exit For
                     If i > 1 AndAlso Math.Abs(Mny / Mnyopo - 1.0!) < 0.001! Then Exit For
-                    EffectiveProperties.EffProp(Me, 0, 0, -Mny, 0, Spec)
+                    EffectiveProperties.EffProp(Me, 0, 0, -Mny, EffectivePropertiesTypes.effNet, Spec)
                     Mnyopo = Mny
                 Next
                 If CFS.blnTraceEffProp Then

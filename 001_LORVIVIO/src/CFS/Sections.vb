@@ -324,14 +324,14 @@ Partial Friend Class Section
       Check.My = Param.My
 
       'initialize effective properties object
-      ResetProp(Me, 1)
+      ResetProp(Me, EffectivePropertiesTypes.effGross)
 
       'ignore P-delta with DSM
       If DSM.UseDSM And DSM.Pcrl > 0 Then blnFixCG = True
       'ignore P-delta with new direct strength design spec
       If Material.N(2) = 0 And CFS.SpecYear(Param.Spec) >= 2016 Then blnFixCG = True
       'find effective properties for P
-      If Param.P > 0 And Not blnFixCG Then EffProp(Me, Param.P, 0, 0, 1, Param.Spec)
+      If Param.P > 0 And Not blnFixCG Then EffProp(Me, Param.P, 0, 0, EffectivePropertiesTypes.effGross, Param.Spec)
 
       'calculate additional moments due to eccentricity of P
       If KLx > 0 Then Check.Mx = Check.Mx + Param.P * (Param.ey - PropEff.Ycg)
@@ -359,8 +359,8 @@ Partial Friend Class Section
       If nPart = 1 And Part(1).nElem = 2 And Prop.Symmetry > 1 And Param.P > 0 Then
 
          ' This overwrites PropEff, so the eccentric moments above must already be computed.
-         ResetProp(Me, 1)
-         EffProp(Me, Ag * Stress.Fyacf, 0, 0, 1, Param.Spec)
+         ResetProp(Me, EffectivePropertiesTypes.effGross)
+         EffProp(Me, Ag * Stress.Fyacf, 0, 0, EffectivePropertiesTypes.effGross, Param.Spec)
          ' The PL/1000 moment applies for 1999 specs, for angles not fully effective at yield, or
          ' for unequal legs.
          If CFS.IsSpec1999(Param.Spec) Or PropEff.A < Ag Or Part(1).Element(1).Len <> Part(1).Element(2).Len Then
@@ -786,8 +786,8 @@ Partial Friend Class Section
             Else
                strTrace = strTrace & "  Local buckling (EWM)" & vbCrLf
                'compute effective area at stress Fn
-               ResetProp(Me, 0)
-               EffProp(Me, PropEff.A * Fn, 0, 0, 0, Param.Spec)
+               ResetProp(Me, EffectivePropertiesTypes.effNet)
+               EffProp(Me, PropEff.A * Fn, 0, 0, EffectivePropertiesTypes.effNet, Param.Spec)
                If blnTraceEffProp Then strTrace = strTrace & PropEff.Trace & vbCrLf
                Pn = PropEff.A * Fn
                eqRefPnl = eqRefPnlEWM
@@ -983,7 +983,7 @@ Partial Friend Class Section
             PhiBL = 0.85
             PhiBD = 0.85
             PhiBR = 0.85
-            effType = 1
+            effType = EffectivePropertiesTypes.effGross
          Else
             OmegaB = 1.67
             PhiB = 0.9
@@ -2300,9 +2300,9 @@ SkipBasicStrengthY2:
       If Check.Ae = 0 Or Check.Ixe = 0 Or Check.Iye = 0 Then
 
          'return effective properties at specified loads
-         ResetProp(Me, 2)
+         ResetProp(Me, EffectivePropertiesTypes.effDefl)
          ' Fills PropEff at the combined applied P, Mx and My.
-         EffProp(Me, Param.P, Check.Mx, Check.My, 2, Param.Spec)
+         EffProp(Me, Param.P, Check.Mx, Check.My, EffectivePropertiesTypes.effDefl, Param.Spec)
 
          If Check.Ae = 0 Then Check.Ae = PropEff.A
          If Check.Ixe = 0 Then Check.Ixe = PropEff.Ix : Check.Sxte = PropEff.Sxt : Check.Sxbe = PropEff.Sxb
