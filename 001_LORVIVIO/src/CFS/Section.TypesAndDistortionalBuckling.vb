@@ -400,22 +400,22 @@ Partial Class Section
         ' centroid toward the compression face. For any other intFlg both stay zero, the scan
         ' exits at once and the sentinel returns.
         Select Case intFlg
-            Case 2
+            Case Flanges.flgTop
                 'top of section
                 Sign = 1
                 ybar = Ymax - Prop.Ycg
                 Sx = Prop.Sxt
-            Case 1
+            Case Flanges.flgBottom
                 'bottom of section
                 Sign = -1
                 ybar = Prop.Ycg - Ymin
                 Sx = Prop.Sxb
-            Case 3
+            Case Flanges.flgLeft
                 'left of section
                 SignX = -1
                 ybar = Prop.Xcg - Xmin
                 Sx = Prop.Syl
-            Case 4
+            Case Flanges.flgRight
                 'right of section
                 SignX = 1
                 ybar = Xmax - Prop.Xcg

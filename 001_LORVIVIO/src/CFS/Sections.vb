@@ -1214,7 +1214,7 @@ SkipBasicStrengthX1:
                   End If
                   ' The integer selects the direction: 2 for positive Mx, 1 for negative Mx, 4 for
                   ' positive My, 3 for negative My.
-                  Mcrd = DistortionalBucklingMoment(Param, 2)
+                  Mcrd = DistortionalBucklingMoment(Param, Flanges.flgTop)
                End If
                If Not Strength.MxpQual Then OmegaM = OmegaRA : PhiM = PhiRA
                LambdaL = Math.Sqrt(Myield / Mcrd)
@@ -1407,7 +1407,7 @@ SkipBasicStrengthX2:
                      Myield = Prop.Sx * Stress.Fyaxnf
                      MyNet = Myield
                   End If
-                  Mcrd = DistortionalBucklingMoment(Param, 1)
+                  Mcrd = DistortionalBucklingMoment(Param, Flanges.flgBottom)
                End If
                If Not Strength.MxnQual Then OmegaM = OmegaRA : PhiM = PhiRA
                LambdaL = Math.Sqrt(Myield / Mcrd)
@@ -1612,7 +1612,7 @@ SkipBasicStrengthY1:
                      Myield = Prop.Sy * Stress.Fyaypf
                      MyNet = Myield
                   End If
-                  Mcrd = DistortionalBucklingMoment(Param, 4)
+                  Mcrd = DistortionalBucklingMoment(Param, Flanges.flgRight)
                End If
                If Not Strength.MypQual Then OmegaM = OmegaRA : PhiM = PhiRA
                LambdaL = Math.Sqrt(Myield / Mcrd)
@@ -1793,7 +1793,7 @@ SkipBasicStrengthY2:
                      Myield = Prop.Sy * Stress.Fyaynf
                      MyNet = Myield
                   End If
-                  Mcrd = DistortionalBucklingMoment(Param, 3)
+                  Mcrd = DistortionalBucklingMoment(Param, Flanges.flgLeft)
                End If
                If Not Strength.MynQual Then OmegaM = OmegaRA : PhiM = PhiRA
                LambdaL = Math.Sqrt(Myield / Mcrd)
