@@ -90,8 +90,7 @@ namespace IXRARIX.ConcreteSection.Management.ViewModels.Model
 
                     // For a polygon the radius compared here is the inscribed radius, which is the
                     // radius the layout actually shrinks from.
-                    return coverConfinmentBarPlus >= (mShape.Type == Area.AreaType.EqualSidedPolygon ?
-                               mShape.Radius * Math.Cos(Math.PI / mShape.SideCount) : mShape.Radius) ?
+                    return coverConfinmentBarPlus >= (mShape.Type == Area.AreaType.EqualSidedPolygon ? InscribedRadius : mShape.Radius) ?
                         "Cover + Confinement + Bar must be less than the shape radius." :
                         null;
                 case Area.AreaType.Rectangle:
@@ -123,13 +122,16 @@ namespace IXRARIX.ConcreteSection.Management.ViewModels.Model
             return RectanglePolygonBarPoints(barPath);
         }
 
+        /// <summary>
+        /// The polygon's distance from centre to a side: the vertex radius times the cosine of half
+        /// the central angle of one side.
+        /// </summary>
+        private double InscribedRadius => mShape.Radius * Math.Cos(Math.PI / mShape.SideCount);
+
         private IEnumerable<IPoint3D> PolygonBarLocations()
         {
             var facePoint = CoverPlusStirrup() + Rebar.RebarDiameter(BarSize) * 0.5;
-            // Half the central angle of one side; the vertex radius times its cosine gives the
-            // inscribed radius, the distance from centre to a side.
-            var vertexAngle = Math.PI/mShape.SideCount;
-            var origCircRadius = mShape.Radius*Math.Cos(vertexAngle);
+            var origCircRadius = InscribedRadius;
             var newCircRadius = origCircRadius - facePoint;
             // Fractional shrink that pulls every side in by facePoint. Example: inscribed radius
             // 10 and facePoint 2 give 1 - 8/10 = 0.2.
