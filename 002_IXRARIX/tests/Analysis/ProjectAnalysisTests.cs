@@ -91,15 +91,20 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
         /// <summary>
         /// Runs the pipeline from the model and waits for its analysis-done message.
         /// </summary>
-        internal static Change Analyze()
+        internal static Change Analyze() => FirstChange(CS.Controller.RunAnalysis, TimeSpan.FromMinutes(2), ChangeType.AnalysisDone);
+
+        /// <summary>
+        /// Does the action and waits for the first message of one of the given types.
+        /// </summary>
+        private static Change FirstChange(Action action, TimeSpan wait, params ChangeType[] types)
         {
             var done = new TaskCompletionSource<Change>();
-            EventHandler<Change> handler = (s, c) => { if (c.Type == ChangeType.AnalysisDone) done.TrySetResult(c); };
+            EventHandler<Change> handler = (s, c) => { if (types.Contains(c.Type)) done.TrySetResult(c); };
             ValidationUI.Instance.MessageEvent += handler;
             try
             {
-                CS.Controller.RunAnalysis();
-                Assert.True(done.Task.Wait(TimeSpan.FromMinutes(2)), "analysis did not finish");
+                action();
+                Assert.True(done.Task.Wait(wait), "no " + string.Join(" or ", types) + " message came");
                 return done.Task.Result;
             }
             finally
@@ -185,13 +190,9 @@ namespace IXRARIX.ConcreteSection.Tests.Analysis
             // Delete All Results drops the mesh too, so the next load edit meshes again before it
             // analyses (closing the project then stops that analysis).
             CS.Controller.DeleteAllResults();
-            var next = new TaskCompletionSource<Change>();
-            EventHandler<Change> first = (s, c) => { if (c.Type == ChangeType.MeshingDone || c.Type == ChangeType.AnalysisDone) next.TrySetResult(c); };
-            ValidationUI.Instance.MessageEvent += first;
-            Assert.True(CS.Controller.ModifyLoads(new ModificationSet<Load> { new ModificationPair<Load>(dead.Load, new Load(dead.Load) { Axial = 50 }) }));
-            Assert.True(next.Task.Wait(TimeSpan.FromMinutes(1)));
-            ValidationUI.Instance.MessageEvent -= first;
-            Assert.Equal(ChangeType.MeshingDone, next.Task.Result.Type);
+            var next = FirstChange(() => Assert.True(CS.Controller.ModifyLoads(new ModificationSet<Load> { new ModificationPair<Load>(dead.Load, new Load(dead.Load) { Axial = 50 }) })),
+                                   TimeSpan.FromMinutes(1), ChangeType.MeshingDone, ChangeType.AnalysisDone);
+            Assert.Equal(ChangeType.MeshingDone, next.Type);
             Assert.NotNull(project.Mesh);
             CS.Controller.CloseProject(IXRARIX.Core.Utility.ProjectFile.CloseOption.SilentForceClose);
         }
