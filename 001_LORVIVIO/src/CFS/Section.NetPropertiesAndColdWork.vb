@@ -336,15 +336,15 @@ Partial Friend Class Section
 
                         'right edge
                         If .Element(.nElem).K = 0.0# _
-                            And Sign(.Element(.nElem).X1 - .Xcg) = iSign Then
+                            And Sign(dx + .Element(.nElem).X1) = iSign Then
 
                             If .nElem = 1 Then
                                 IsUnstiffened = True
                                 Exit For
                             Else
-                                If Sign(.Element(.nElem).X0) <> iSign _
-                                    Or Sign(.Element(.nElem - 1).X1) <> iSign _
-                                    Or Sign(.Element(.nElem - 1).X0) <> iSign Then
+                                If Sign(dx + .Element(.nElem).X0) <> iSign _
+                                    Or Sign(dx + .Element(.nElem - 1).X1) <> iSign _
+                                    Or Sign(dx + .Element(.nElem - 1).X0) <> iSign Then
 
                                     IsUnstiffened = True
                                     Exit For
