@@ -1206,7 +1206,7 @@ SkipBasicStrengthX1:
                If DSM.UseDSM And DSM.Mcrdxp > 0 Then
                   Mcrd = DSM.Mcrdxp * Myield
                   strTraceDB = "  Distortional buckling (DSM)" & vbCrLf
-                  strTraceDB = strTraceDB & "    Mcrd=" & Units.DisplayForce(Mcrd) & vbCrLf
+                  strTraceDB = strTraceDB & "    Mcrd=" & Units.DisplayMoment(Mcrd) & vbCrLf
                Else
                   If CFS.SpecYear(Param.Spec) < 2016 Then
                      Myield = Prop.Sx * Stress.Fyaxpf
@@ -1401,7 +1401,7 @@ SkipBasicStrengthX2:
                If DSM.UseDSM And DSM.Mcrdxn > 0 Then
                   Mcrd = DSM.Mcrdxn * Myield
                   strTraceDB = "  Distortional buckling (DSM)" & vbCrLf
-                  strTraceDB = strTraceDB & "    Mcrd=" & Units.DisplayForce(Mcrd) & vbCrLf
+                  strTraceDB = strTraceDB & "    Mcrd=" & Units.DisplayMoment(Mcrd) & vbCrLf
                Else
                   If CFS.SpecYear(Param.Spec) < 2016 Then
                      Myield = Prop.Sx * Stress.Fyaxnf
@@ -1606,7 +1606,7 @@ SkipBasicStrengthY1:
                If DSM.UseDSM And DSM.Mcrdyp > 0 Then
                   Mcrd = DSM.Mcrdyp * Myield
                   strTraceDB = "  Distortional buckling (DSM)" & vbCrLf
-                  strTraceDB = strTraceDB & "    Mcrd=" & Units.DisplayForce(Mcrd) & vbCrLf
+                  strTraceDB = strTraceDB & "    Mcrd=" & Units.DisplayMoment(Mcrd) & vbCrLf
                Else
                   If CFS.SpecYear(Param.Spec) < 2016 Then
                      Myield = Prop.Sy * Stress.Fyaypf
@@ -1787,7 +1787,7 @@ SkipBasicStrengthY2:
                If DSM.UseDSM And DSM.Mcrdyn > 0 Then
                   Mcrd = DSM.Mcrdyn * Myield
                   strTraceDB = "  Distortional buckling (DSM)" & vbCrLf
-                  strTraceDB = strTraceDB & "    Mcrd=" & Units.DisplayForce(Mcrd) & vbCrLf
+                  strTraceDB = strTraceDB & "    Mcrd=" & Units.DisplayMoment(Mcrd) & vbCrLf
                Else
                   If CFS.SpecYear(Param.Spec) < 2016 Then
                      Myield = Prop.Sy * Stress.Fyaynf
