@@ -21,6 +21,7 @@ Namespace CFS10
 
         NF = FreeFile()
         FileOpen(NF, Filename, OpenMode.Binary, OpenAccess.Read)
+        Try
         Me._Filename = Filename
 
         'read header block
@@ -100,8 +101,10 @@ Namespace CFS10
 
         Next
 
-        ' Reached only if every read succeeds.
+        Finally
+        ' Reached whether or not every read succeeds.
         FileClose(NF)
+        End Try
 
     End Sub
 
