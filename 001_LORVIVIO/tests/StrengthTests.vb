@@ -79,6 +79,24 @@ Public Class StrengthTests
     End Sub
 
     <Fact>
+    Public Sub BackToBackChannelsBentAboutYTakeOneFactorForBothFlanges()
+        ' Placed as CreateSection places a double channel, the webs meet at the centroid, so each
+        ' flange lies on its web's side. Before 2010, LRFD then counts the top flange as it counts
+        ' the bottom one, not unstiffened, and gives 0.95 rather than 0.90.
+        Dim Sct As Section = Channel(8, 2, 0.06, 50), Flag As Boolean, Msg As String = String.Empty
+        ReDim Preserve Sct.Part(2)
+        Sct.Part(2) = Sct.Part(1).Clone()
+        Sct.Part(2).Element(1).Ang = 0 : Sct.Part(2).Element(3).Ang = Math.PI
+        Sct.Part(2).Geometry(Flag, Msg)
+        Sct.Part(1).XPosition = Sct.Part(1).Xleft
+        Sct.Part(2).XPosition = -Sct.Part(2).Xright : Sct.Part(2).iXPosition = 2
+        Sct.nPart = 2
+        Sct.CalcProperties(Msg, False)
+        Sct.CalcStrength(Specifications.spc2007USLRFD)
+        Assert.Equal(0.95 * 1.67, Sct.Strength.QMnytop / Sct.Strength.Maytop, 4)
+    End Sub
+
+    <Fact>
     Public Sub MemberCheckUnderSmallLoadIsFullyEffective()
         Dim Sct As Section = Channel(8, 2, 0.06, 50)
         Sct.CalcStrength(Specifications.spc2016USASD)
