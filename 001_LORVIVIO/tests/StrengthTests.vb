@@ -128,4 +128,27 @@ Public Class StrengthTests
         Assert.Equal(Pn, Check.SPn, 3)
         Assert.Equal(Pn / 1.8, Check.SPa, 3)
     End Sub
+    <Fact>
+    Public Sub WebCripplingOfClosedTubeTakesTheBendAtEachWebsBearingEnd()
+        ' A 4 x 8 tube drawn from its bottom flange, with the bottom bends tighter than the top
+        ' ones. The last element is the left web; its bearing bend is the one before element 1, so
+        ' both webs mirror each other and carry the same Pn.
+        Dim Sct As Section = Channel(8, 2, 0.06, 50), Flag As Boolean, Msg As String = String.Empty
+        Dim L() As Single = {0, 4, 8, 4, 8}, Rad() As Single = {0, 0.1, 0.1, 0.3, 0.3}
+        With Sct.Part(1)
+            For i As Integer = 1 To 4
+                .Element(i).Len = L(i) : .Element(i).Ang = CSng((i - 1) * Math.PI / 2) : .Element(i).Rad = Rad(i) : .Element(i).Web = 2
+            Next
+            .nElem = 4 : .Closed = True
+            .Geometry(Flag, Msg)
+        End With
+        Sct.CalcProperties(Msg, False)
+        Sct.CalcStrength(Specifications.spc2016USASD)
+        Dim Param As New WebCripParameters With {.Dir = 1, .P = 1, .N = 3, .Zend = 0, .Zload = 100,
+                                                 .Fastened = False, .Spec = Specifications.spc2016USASD}
+        Dim Check As New WebCripCheck()
+        Sct.WebCripCheck(Param, Check)
+        Assert.Equal(2, Check.nEq)
+        Assert.Equal(Check.Pne(1), Check.Pne(2), 4)
+    End Sub
 End Class

@@ -493,8 +493,8 @@ Partial Friend Class Section
                     ' previous one. With P = 0 the previous element is taken.
                     If Param.Dir = LoadDirections.dirY And Sign(.Element(B).Y0 - .Element(B).Y1) = Sign(Param.P) Then E = B + 1
                     If Param.Dir = LoadDirections.dirX And Sign(.Element(B).X0 - .Element(B).X1) = Sign(Param.P) Then E = B + 1
-                    ' Closed parts wrap around. On an open part E becomes 0 or nElem+1, which is
-                    ' the free edge handled below.
+                    ' Closed parts wrap around, and a wrapped E stays the previous or next element. On
+                    ' an open part E becomes 0 or nElem+1, which is the free edge handled below.
                     If E = 0 And .Closed Then E = .nElem
                     If E > .nElem And .Closed Then E = 1
                     W = .Element(B).Wid
@@ -507,10 +507,10 @@ Partial Friend Class Section
                     ElseIf E > .nElem Then
                         R = 0 : Ang = PI / 2
                         X0 = .Element(B).X1 : Y0 = .Element(B).Y1
-                    ElseIf E < B Then
+                    ElseIf E = B - 1 Or E = B - 1 + .nElem Then
                         R = .Element(B).Rad : Ang = Abs(.Element(B).Arc)
                         X0 = .Element(E).X1 : Y0 = .Element(E).Y1
-                    ElseIf E > B Then
+                    Else
                         R = .Element(E).Rad : Ang = Abs(.Element(E).Arc)
                         X0 = .Element(E).X0 : Y0 = .Element(E).Y0
                     End If
