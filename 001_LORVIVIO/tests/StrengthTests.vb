@@ -129,6 +129,25 @@ Public Class StrengthTests
         Assert.Equal(Pn / 1.8, Check.SPa, 3)
     End Sub
     <Fact>
+    Public Sub WebCripplingOverTheLimitIsMarkedUnderACommaCulture()
+        ' 0.9 against 0.782 prints as "0,900" under de-DE; the text must still show it exceeded.
+        Dim Sct As Section = Channel(8, 2, 0.06, 50), Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Sct.CalcStrength(Specifications.spc2016USASD)
+        Dim Param As New WebCripParameters With {.Dir = 1, .P = 1, .N = 3, .Zend = 0, .Zload = 100,
+                                                 .Fastened = False, .Spec = Specifications.spc2016USASD}
+        Dim Check As New WebCripCheck()
+        Sct.WebCripCheck(Param, Check)
+        Param.P = 0.9 * Check.SPn / 0.91
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Sct.WebCripCheck(Param, Check)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
+        Assert.Contains("0,900 >  0,782", Check.EqText(1))
+    End Sub
+
+    <Fact>
     Public Sub WebCripplingOfClosedTubeTakesTheBendAtEachWebsBearingEnd()
         ' A 4 x 8 tube drawn from its bottom flange, with the bottom bends tighter than the top
         ' ones. The last element is the left web; its bearing bend is the one before element 1, so

@@ -986,7 +986,7 @@ Nxt_B:
             ' The Mid statement never changes string length, so "> " overwrites exactly "<=". For
             ' example "1.520 <= 1.420" becomes "1.520 >  1.420". The comparison uses the rounded
             ' text so the sign agrees with the printed digits.
-            If Val(H.ToString(Notation)) > C8 Then Mid(Check.EqText(1), InStr(Check.EqText(1), "<="), Integer.MaxValue) = "> "
+            If Val(H.ToString(Notation, Globalization.CultureInfo.InvariantCulture)) > C8 Then Mid(Check.EqText(1), InStr(Check.EqText(1), "<="), Integer.MaxValue) = "> "
             ' Dividing by the limit makes Eq a utilisation ratio. Example: A=0.6 and W=0.9 give
             ' 1.5/1.42 = 1.056, above 1.
             Check.Eq(1) /= C8
@@ -1037,7 +1037,7 @@ Nxt_B:
             If W > R Then W = R
             If H > R Then H = R
             Check.EqText(2) &= A.ToString(Notation) & " + " & W.ToString(Notation) & " = " & H.ToString(Notation) & " <= " & C8.ToString(Notation)
-            If Val(H.ToString(Notation)) > C8 Then Mid(Check.EqText(2), InStr(Check.EqText(2), "<="), Integer.MaxValue) = "> "
+            If Val(H.ToString(Notation, Globalization.CultureInfo.InvariantCulture)) > C8 Then Mid(Check.EqText(2), InStr(Check.EqText(2), "<="), Integer.MaxValue) = "> "
             Check.Eq(2) /= C8
             If Material.N(4) > 0 Then
                 Check.EqText(3) = "NAS Eq. C3.5.2-3 (M, P)   "
@@ -1091,7 +1091,7 @@ Nxt_B:
             If W > R Then W = R
             If H > R Then H = R
             Check.EqText(3) &= A.ToString(Notation) & " + " & W.ToString(Notation) & " = " & H.ToString(Notation) & " <= " & C8.ToString(Notation)
-            If Val(H.ToString(Notation)) > C8 Then Mid(Check.EqText(3), InStr(Check.EqText(3), "<="), Integer.MaxValue) = "> "
+            If Val(H.ToString(Notation, Globalization.CultureInfo.InvariantCulture)) > C8 Then Mid(Check.EqText(3), InStr(Check.EqText(3), "<="), Integer.MaxValue) = "> "
             Check.Eq(3) /= C8
 
         Else
@@ -1146,7 +1146,7 @@ Nxt_B:
             If W > R Then W = R
             If H > R Then H = R
             Check.EqText(1) &= A.ToString(Notation) & " + " & W.ToString(Notation) & " = " & H.ToString(Notation) & " <= " & C8.ToString(Notation)
-            If Val(H.ToString(Notation)) > C8 Then Mid(Check.EqText(1), InStr(Check.EqText(1), "<="), Integer.MaxValue) = "> "
+            If Val(H.ToString(Notation, Globalization.CultureInfo.InvariantCulture)) > C8 Then Mid(Check.EqText(1), InStr(Check.EqText(1), "<="), Integer.MaxValue) = "> "
             Check.Eq(1) /= C8
 
             If Material.N(4) > 0 Then
@@ -1196,7 +1196,7 @@ Nxt_B:
             If W > R Then W = R
             If H > R Then H = R
             Check.EqText(2) &= A.ToString(Notation) & " + " & W.ToString(Notation) & " = " & H.ToString(Notation) & " <= " & C8.ToString(Notation)
-            If Val(H.ToString(Notation)) > C8 Then Mid(Check.EqText(2), InStr(Check.EqText(2), "<="), Integer.MaxValue) = "> "
+            If Val(H.ToString(Notation, Globalization.CultureInfo.InvariantCulture)) > C8 Then Mid(Check.EqText(2), InStr(Check.EqText(2), "<="), Integer.MaxValue) = "> "
             Check.Eq(2) /= C8
 
             If Material.N(4) > 0 Then
@@ -1252,7 +1252,7 @@ Nxt_B:
             If W > R Then W = R
             If H > R Then H = R
             Check.EqText(3) &= A.ToString(Notation) & " + " & W.ToString(Notation) & " = " & H.ToString(Notation) & " <= " & C8.ToString(Notation)
-            If Val(H.ToString(Notation)) > C8 Then Mid(Check.EqText(3), InStr(Check.EqText(3), "<="), Integer.MaxValue) = "> "
+            If Val(H.ToString(Notation, Globalization.CultureInfo.InvariantCulture)) > C8 Then Mid(Check.EqText(3), InStr(Check.EqText(3), "<="), Integer.MaxValue) = "> "
             Check.Eq(3) /= C8
 
         End If

@@ -1880,7 +1880,7 @@ SkipBasicStrengthY2:
                               Ratio3.ToString(fmt) & " = " & RatioSum.ToString(fmt) & " <= 1.0"
             ' The pass/fail mark follows the rounded printed sum: 1.0004 prints as 1.000 <= 1.0.
             ' Mid overwrites the two characters "<=" with "> ", so the text length is unchanged.
-            If Val(RatioSum.ToString(fmt)) > 1 Then Mid(Check.EqText(1), InStr(Check.EqText(1), "<=")) = "> "
+            If Val(RatioSum.ToString(fmt, Globalization.CultureInfo.InvariantCulture)) > 1 Then Mid(Check.EqText(1), InStr(Check.EqText(1), "<=")) = "> "
 
             'interaction equation 2
             Ratio1 = Math.Abs(Check.Mx) / Check.QMnx
@@ -1897,7 +1897,7 @@ SkipBasicStrengthY2:
             If RatioSum < -RatioMax Then RatioSum = -RatioMax
             Check.EqText(2) = Check.EqText(2) & Ratio1.ToString(fmt) & " + " & Ratio2.ToString(fmt) & " - " &
                               Ratio3.ToString(fmt) & " = " & RatioSum.ToString(fmt) & " <= 1.0"
-            If Val(RatioSum.ToString(fmt)) > 1 Then Mid(Check.EqText(2), InStr(Check.EqText(2), "<=")) = "> "
+            If Val(RatioSum.ToString(fmt, Globalization.CultureInfo.InvariantCulture)) > 1 Then Mid(Check.EqText(2), InStr(Check.EqText(2), "<=")) = "> "
 
          Else
 
@@ -1950,7 +1950,7 @@ SkipBasicStrengthY2:
             If RatioSum > RatioMax Then RatioSum = RatioMax
             Check.EqText(1) = Check.EqText(1) & Ratio1.ToString(fmt) & " + " & Ratio2.ToString(fmt) & " + " &
                               Ratio3.ToString(fmt) & " = " & RatioSum.ToString(fmt) & " <= 1.0"
-            If Val(RatioSum.ToString(fmt)) > 1 Then Mid(Check.EqText(1), InStr(Check.EqText(1), "<=")) = "> "
+            If Val(RatioSum.ToString(fmt, Globalization.CultureInfo.InvariantCulture)) > 1 Then Mid(Check.EqText(1), InStr(Check.EqText(1), "<=")) = "> "
 
             'interaction equation 2
             If Material.N(2) > 0 Or CFS.SpecYear(Param.Spec) < 2016 Then
@@ -1967,7 +1967,7 @@ SkipBasicStrengthY2:
                If RatioSum > RatioMax Then RatioSum = RatioMax
                Check.EqText(2) = Check.EqText(2) & Ratio1.ToString(fmt) & " + " & Ratio2.ToString(fmt) & " + " &
                                  Ratio3.ToString(fmt) & " = " & RatioSum.ToString(fmt) & " <= 1.0"
-               If Val(RatioSum.ToString(fmt)) > 1 Then Mid(Check.EqText(2), InStr(Check.EqText(2), "<=")) = "> "
+               If Val(RatioSum.ToString(fmt, Globalization.CultureInfo.InvariantCulture)) > 1 Then Mid(Check.EqText(2), InStr(Check.EqText(2), "<=")) = "> "
             End If
 
          End If
@@ -2014,7 +2014,7 @@ SkipBasicStrengthY2:
          Else
             Check.EqText(3) = Check.EqText(3) & " = " & RatioSum.ToString(fmt) & " <= 1.0"
          End If
-         If Val(RatioSum.ToString(fmt)) > 1 Then Mid(Check.EqText(3), InStr(Check.EqText(3), "<=")) = "> "
+         If Val(RatioSum.ToString(fmt, Globalization.CultureInfo.InvariantCulture)) > 1 Then Mid(Check.EqText(3), InStr(Check.EqText(3), "<=")) = "> "
 
          'bending and shear about y
          If Check.My >= 0 Then
@@ -2035,7 +2035,7 @@ SkipBasicStrengthY2:
          Else
             Check.EqText(4) = Check.EqText(4) & " = " & RatioSum.ToString(fmt) & " <= 1.0"
          End If
-         If Val(RatioSum.ToString(fmt)) > 1 Then Mid(Check.EqText(4), InStr(Check.EqText(4), "<=")) = "> "
+         If Val(RatioSum.ToString(fmt, Globalization.CultureInfo.InvariantCulture)) > 1 Then Mid(Check.EqText(4), InStr(Check.EqText(4), "<=")) = "> "
 
       Else
 
@@ -2065,7 +2065,7 @@ SkipBasicStrengthY2:
             If RatioSum > RatioMax Then RatioSum = RatioMax
             Check.EqText(1) = Check.EqText(1) & Ratio1.ToString(fmt) & " + " & Ratio2.ToString(fmt) & " + " &
                               Ratio3.ToString(fmt) & " = " & RatioSum.ToString(fmt) & " <= 1.0"
-            If Val(RatioSum.ToString(fmt)) > 1 Then Mid(Check.EqText(1), InStr(Check.EqText(1), "<=")) = "> "
+            If Val(RatioSum.ToString(fmt, Globalization.CultureInfo.InvariantCulture)) > 1 Then Mid(Check.EqText(1), InStr(Check.EqText(1), "<=")) = "> "
 
             'interaction equation 2
             Ratio1 = Math.Abs(Check.Mx) / Check.Max
@@ -2080,7 +2080,7 @@ SkipBasicStrengthY2:
             If RatioSum < -RatioMax Then RatioSum = -RatioMax
             Check.EqText(2) = Check.EqText(2) & Ratio1.ToString(fmt) & " + " & Ratio2.ToString(fmt) & " - " &
                               Ratio3.ToString(fmt) & " = " & RatioSum.ToString(fmt) & " <= 1.0"
-            If Val(RatioSum.ToString(fmt)) > 1 Then Mid(Check.EqText(2), InStr(Check.EqText(2), "<=")) = "> "
+            If Val(RatioSum.ToString(fmt, Globalization.CultureInfo.InvariantCulture)) > 1 Then Mid(Check.EqText(2), InStr(Check.EqText(2), "<=")) = "> "
 
          Else
 
@@ -2131,7 +2131,7 @@ SkipBasicStrengthY2:
             If RatioSum > RatioMax Then RatioSum = RatioMax
             Check.EqText(1) = Check.EqText(1) & Ratio1.ToString(fmt) & " + " & Ratio2.ToString(fmt) & " + " &
                               Ratio3.ToString(fmt) & " = " & RatioSum.ToString(fmt) & " <= 1.0"
-            If Val(RatioSum.ToString(fmt)) > 1 Then Mid(Check.EqText(1), InStr(Check.EqText(1), "<=")) = "> "
+            If Val(RatioSum.ToString(fmt, Globalization.CultureInfo.InvariantCulture)) > 1 Then Mid(Check.EqText(1), InStr(Check.EqText(1), "<=")) = "> "
 
             'interaction equation 2
             If Material.N(2) > 0 Or CFS.SpecYear(Param.Spec) < 2016 Then
@@ -2147,7 +2147,7 @@ SkipBasicStrengthY2:
                If RatioSum > RatioMax Then RatioSum = RatioMax
                Check.EqText(2) = Check.EqText(2) & Ratio1.ToString(fmt) & " + " & Ratio2.ToString(fmt) & " + " &
                                  Ratio3.ToString(fmt) & " = " & RatioSum.ToString(fmt) & " <= 1.0"
-               If Val(RatioSum.ToString(fmt)) > 1 Then Mid(Check.EqText(2), InStr(Check.EqText(2), "<=")) = "> "
+               If Val(RatioSum.ToString(fmt, Globalization.CultureInfo.InvariantCulture)) > 1 Then Mid(Check.EqText(2), InStr(Check.EqText(2), "<=")) = "> "
             End If
 
          End If
@@ -2188,7 +2188,7 @@ SkipBasicStrengthY2:
          Else
             Check.EqText(3) = Check.EqText(3) & " = " & RatioSum.ToString(fmt) & " <= 1.0"
          End If
-         If Val(RatioSum.ToString(fmt)) > 1 Then Mid(Check.EqText(3), InStr(Check.EqText(3), "<=")) = "> "
+         If Val(RatioSum.ToString(fmt, Globalization.CultureInfo.InvariantCulture)) > 1 Then Mid(Check.EqText(3), InStr(Check.EqText(3), "<=")) = "> "
 
          'bending and shear about y
          If Check.My >= 0 Then
@@ -2209,7 +2209,7 @@ SkipBasicStrengthY2:
          Else
             Check.EqText(4) = Check.EqText(4) & " = " & RatioSum.ToString(fmt) & " <= 1.0"
          End If
-         If Val(RatioSum.ToString(fmt)) > 1 Then Mid(Check.EqText(4), InStr(Check.EqText(4), "<=")) = "> "
+         If Val(RatioSum.ToString(fmt, Globalization.CultureInfo.InvariantCulture)) > 1 Then Mid(Check.EqText(4), InStr(Check.EqText(4), "<=")) = "> "
 
       End If
 
