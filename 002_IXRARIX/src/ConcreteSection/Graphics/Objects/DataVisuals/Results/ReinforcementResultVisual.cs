@@ -307,6 +307,9 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Results
                 // Clears old colouring because its values belong to the previous result and may
                 // not match its plate count.
                 mTextures = null;
+                // The cross section is rebuilt for the new plates here, since RefreshGeometry keeps
+                // the existing mesh.
+                SetTransformation(ETGraphicChangeType.Shape);
                 RefreshGeometry();
             }
         }
