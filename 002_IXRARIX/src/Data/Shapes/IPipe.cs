@@ -23,8 +23,7 @@ namespace IXRARIX.Data.Shapes
 
 		#region Cross-Section Properties
 		/// <summary>
-		/// C and D_t carry section modulus units, although D/t is a plain ratio, so unit conversion
-		/// will scale it.
+		/// C carries section modulus units, while D/t is a plain ratio and carries none.
 		/// </summary>
 		[Core.Utility.Reflection.Units( Core.Units.ETUnit.SECTION_MODULUS_UNIT )]
 		[Category( "Cross-Section Properties" ), DisplayName( "C" ), Description( "HSS torsional constant, relating to pure torsional shear stress (See AISC 360, section H3), length^3 units." )]
@@ -33,7 +32,7 @@ namespace IXRARIX.Data.Shapes
 		/// <summary>
 		/// For example, an outer diameter of 10 with thickness 0.5 gives D/t of 20.
 		/// </summary>
-		[Core.Utility.Reflection.Units( Core.Units.ETUnit.SECTION_MODULUS_UNIT )]
+		[Core.Utility.Reflection.Units( Core.Units.ETUnit.UNITLESS_UNIT )]
 		[Category( "Cross-Section Properties" ), DisplayName( "D/t" ), Description("Slenderness ratio, diameter / thickness")]
 		double D_t { get; }
 		#endregion

@@ -38,10 +38,9 @@ namespace IXRARIX.ConcreteSection.Management.ViewModels.Results
         }
 
         /// <summary>
-        /// Strain is tagged with the stress unit here, while reinforcement strains use the unitless
-        /// unit.
+        /// Strain is unitless, as the reinforcement strains are.
         /// </summary>
-        [ DisplayName( "Strain" ), Category( "Concrete" ), Description( "The strain range in the reinforcement." ), Units( ETUnit.STRESS_UNIT, ETUnitRange.ANY_VALUE ) ]
+        [ DisplayName( "Strain" ), Category( "Concrete" ), Description( "The strain range in the reinforcement." ), Units( ETUnit.UNITLESS_UNIT, ETUnitRange.ANY_VALUE ) ]
         public ResultRange Strain
         {
             get
