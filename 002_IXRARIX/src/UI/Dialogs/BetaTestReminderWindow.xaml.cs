@@ -43,8 +43,8 @@ namespace IXRARIX.UI.Dialogs
 		}
 
 		/// <summary>
-		/// A maximized owner leaves visibility and position unchanged, so the window keeps its last
-		/// place.
+		/// A maximized owner shows the window again but leaves its position unchanged, so the
+		/// window keeps its last place.
 		/// </summary>
 		private void OnOwnerChanged(object sender, EventArgs e)
 		{
@@ -56,6 +56,10 @@ namespace IXRARIX.UI.Dialogs
 			{
 				this.Visibility = Visibility.Visible;
 				this.UpdatePosition();
+			}
+			else
+			{
+				this.Visibility = Visibility.Visible;
 			}
 		}
 
