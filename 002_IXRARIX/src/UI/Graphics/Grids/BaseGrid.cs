@@ -814,23 +814,23 @@ namespace IXRARIX.UI.Graphics.Grids
         }
 
         /// <summary>
-        /// ext is the full size, split evenly about the origin. Example: origin X 10, ext X 600
-        /// gives 10-300 to 10+300 = -290..310.
+        /// ext is the full size, split evenly about zero, because the origin is added later to
+        /// every point. Example: ext X 600 gives -300..300.
         /// </summary>
         public virtual void setExtents(Point3D ext)
         {
             // location of 1st index - at start
-            m_pStart[0] = m_origin.X - ext.X / 2;
+            m_pStart[0] = -ext.X / 2;
             // location of 2nd index - at start
-            m_pStart[1] = m_origin.Y - ext.Y / 2;
+            m_pStart[1] = -ext.Y / 2;
             // location of 3rd index - at start
-            m_pStart[2] = m_origin.Z - ext.Z / 2;
+            m_pStart[2] = -ext.Z / 2;
             // location of 1st index - at end
-            m_pEnd[0] = m_origin.X + ext.X / 2;
+            m_pEnd[0] = ext.X / 2;
             // location of 2nd index - at end
-            m_pEnd[1] = m_origin.Y + ext.Y / 2;
+            m_pEnd[1] = ext.Y / 2;
             // location of 3rd index - at end
-            m_pEnd[2] = m_origin.Z + ext.Z / 2;
+            m_pEnd[2] = ext.Z / 2;
             UpdateGridData();
         }
 
@@ -924,17 +924,17 @@ namespace IXRARIX.UI.Graphics.Grids
             double height = ext2.Y;
             double depth = ext2.Z;
             // Location of 1st Index - at start
-            m_pStart[0] = m_origin.X - width;
+            m_pStart[0] = -width;
             // Location of 2nd Index - at start
-            m_pStart[1] = m_origin.Y - height;
+            m_pStart[1] = -height;
             // Location of 3rd Index - at start
-            m_pStart[2] = m_origin.Z - depth;
+            m_pStart[2] = -depth;
             // Location of 1st Index - at end
-            m_pEnd[0] = m_origin.X + width;
+            m_pEnd[0] = width;
             // Location of 2nd Index - at end
-            m_pEnd[1] = m_origin.Y + height;
+            m_pEnd[1] = height;
             // Location of 3rd Index - at end
-            m_pEnd[2] = m_origin.Z + depth;
+            m_pEnd[2] = depth;
 
             UpdateGridData();
         }
@@ -978,17 +978,17 @@ namespace IXRARIX.UI.Graphics.Grids
             // Location of 1st Index - at start
 
 
-            m_pStart[0] = m_origin.X - width / 2;
+            m_pStart[0] = -width / 2;
             // Location of 2nd Index - at start
-            m_pStart[1] = m_origin.Y - height / 2;
+            m_pStart[1] = -height / 2;
             // Location of 3rd Index - at start
-            m_pStart[2] = m_origin.Z - depth / 2;
+            m_pStart[2] = -depth / 2;
             // Location of 1st Index - at end
-            m_pEnd[0] = m_origin.X + width / 2;
+            m_pEnd[0] = width / 2;
             // Location of 2nd Index - at end
-            m_pEnd[1] = m_origin.Y + height / 2;
+            m_pEnd[1] = height / 2;
             // Location of 3rd Index - at end
-            m_pEnd[2] = m_origin.Z + depth / 2;
+            m_pEnd[2] = depth / 2;
 
             UpdateGridData();
            

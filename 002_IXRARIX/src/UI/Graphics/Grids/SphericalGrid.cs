@@ -61,30 +61,30 @@ namespace IXRARIX.UI.Graphics.Grids
       if (m_nDivisions[2] != 0.0)
          spacing.Z = ext.Z / m_nDivisions[2];
 
-      m_pStart[0] = m_origin.X;
-      m_pStart[1] = m_origin.Y;
-      m_pStart[2] = m_origin.Z;
-      m_pEnd[0] = m_origin.X + ext.X;
-      m_pEnd[1] = m_origin.Y + ext.Y;
+      m_pStart[0] = 0;
+      m_pStart[1] = 0;
+      m_pStart[2] = 0;
+      m_pEnd[0] = ext.X;
+      m_pEnd[1] = ext.Y;
       // Only half the phi extent is added here, while setSpacing then recomputes the end from
       // divisions times spacing.
-      m_pEnd[2] = m_origin.Z + ext.Z / 2.0;
+      m_pEnd[2] = ext.Z / 2.0;
 
       setSpacing(spacing);
     }
 
     public override void setSpacing(Point3D sp)
     {
-      m_pStart[0] = m_origin.X;
-      m_pStart[1] = m_origin.Y;
-      m_pStart[2] = m_origin.Z;
+      m_pStart[0] = 0;
+      m_pStart[1] = 0;
+      m_pStart[2] = 0;
 
       Point3D ext = new Point3D(m_nDivisions[0] * sp.X, m_nDivisions[1] * sp.Y, m_nDivisions[2] * sp.Z);
       double xExtent = ext.X, yExtent = ext.Y, zExtent = ext.Z;
 
-      m_pEnd[0] = m_origin.X + xExtent;
-      m_pEnd[1] = m_origin.Y + yExtent;
-      m_pEnd[2] = m_origin.Z + zExtent;
+      m_pEnd[0] = xExtent;
+      m_pEnd[1] = yExtent;
+      m_pEnd[2] = zExtent;
 
       m_theta = sp.Y;
       m_phi = sp.Z;
@@ -122,12 +122,12 @@ namespace IXRARIX.UI.Graphics.Grids
         m_nDivisions[2] = (int)(2 * size.Z / sp.Z);
       }
 
-      m_pStart[0] = m_origin.X;
-      m_pStart[1] = m_origin.Y;
-      m_pStart[2] = m_origin.Z;
-      m_pEnd[0] = m_origin.X + size.X;
-      m_pEnd[1] = m_origin.Y + size.Y;
-      m_pEnd[2] = m_origin.Z + size.Z;
+      m_pStart[0] = 0;
+      m_pStart[1] = 0;
+      m_pStart[2] = 0;
+      m_pEnd[0] = size.X;
+      m_pEnd[1] = size.Y;
+      m_pEnd[2] = size.Z;
 
       m_theta = sp.Y;
       m_phi = sp.Z;
@@ -156,12 +156,12 @@ namespace IXRARIX.UI.Graphics.Grids
       double yExtent = m_nDivisions[1] * sp.Y;
       double zExtent = m_nDivisions[2] * sp.Z;
 
-      m_pStart[0] = m_origin.X;
-      m_pStart[1] = m_origin.Y;
-      m_pStart[2] = m_origin.Z;
-      m_pEnd[0] = m_origin.X + xExtent;
-      m_pEnd[1] = m_origin.Y + yExtent;
-      m_pEnd[2] = m_origin.Z + zExtent;
+      m_pStart[0] = 0;
+      m_pStart[1] = 0;
+      m_pStart[2] = 0;
+      m_pEnd[0] = xExtent;
+      m_pEnd[1] = yExtent;
+      m_pEnd[2] = zExtent;
 
       m_theta = sp.Y;
       m_phi = sp.Z;
