@@ -1097,9 +1097,9 @@ namespace IXRARIX.Design.Members.Steel
 					case SteelShape.ShapeType.RectangularTube:
 						{
 							double side = isWeak ? shape.Width : shape.Depth;
-							// Tubes use two walls' clear depth minus 3t, times one wall thickness.
-							// Example: side 200 and t 10 give 1700.
-							return (side - 3.0 * shape.Tw) * shape.Tw;
+							// Tubes count both webs, each the side minus 3t deep and one wall
+							// thick. Example: side 200 and t 10 give 2 x 170 x 10 = 3400.
+							return 2.0 * (side - 3.0 * shape.Tw) * shape.Tw;
 						}
 					case SteelShape.ShapeType.Rectangle:
 					case SteelShape.ShapeType.Circle:
