@@ -281,9 +281,9 @@ namespace IXRARIX.ConcreteSection.Graphics.Objects.DataVisuals.Results
                             break;
                         }
                     case ETGraphicChangeType.Shape:
-                        // The extruded cross section is only built in high quality; otherwise only
-                        // the cloned thin line is shown.
-                        if (DrawingQuality == GraphicObjectLayer.DrawingQualityType.PICTURE_VIEW_QUALITY && refreshing==false)
+                        // The extruded cross section and the cloned thin line are built together in
+                        // every quality, since line view shows and colours the line.
+                        if (refreshing==false)
                         {
                             SetupCrossSection();
                         }
