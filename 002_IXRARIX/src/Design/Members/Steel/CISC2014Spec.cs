@@ -1173,9 +1173,9 @@ namespace IXRARIX.Design.Members.Steel
 				// Section capacities only, without LTB and without the 0.9 factor.
 				double capacityZr = SectionBendingCapacity(shape, strongFlange, strongWeb, false).Capacity;
 				double capacityYr = SectionBendingCapacity(shape, weakFlange, weakWeb, true).Capacity;
-				// Moment ratios against unfactored section capacity.
-				double portionZ = Mzru / capacityZr;
-				double portionY = Myru / capacityYr;
+				// Moment ratios by size, whatever the sign, against unfactored section capacity.
+				double portionZ = Math.Abs(Mzru) / capacityZr;
+				double portionY = Math.Abs(Myru) / capacityYr;
 				string method = "Overall: IXRARIX-Revised";
 				return new CheckUnity((double)unityPu + portionZ + portionY, method).WithDetail("Pr", (double)unityPu, ETUnit.UNITLESS_UNIT).WithDetail("Mzr Portion", portionZ, ETUnit.UNITLESS_UNIT).WithDetail("Myr Portion", portionY, ETUnit.UNITLESS_UNIT);
 			}
